@@ -18,6 +18,10 @@ Module Utilities
     Public Const gHKEY_LOCAL_MACHINE As Integer = &H80000002
     Public Const gHKLM_NAME As String = "HKEY_LOCAL_MACHINE"
     Public Const gHKCU_NAME As String = "HKEY_CURRENT_USER"
+    Public Const HKEY_CURRENT_USER As Integer = gHKEY_CURRENT_USER
+    Public Const HKEY_LOCAL_MACHINE As Integer = gHKEY_LOCAL_MACHINE
+    Public Const enuHKEY_CURRENT_USER As Integer = gHKEY_CURRENT_USER
+    Public Const enuHKEY_LOCAL_MACHINE As Integer = gHKEY_LOCAL_MACHINE
 
     Private Const gSYNCHRONIZE As Integer = &H100000
     Private Const gSTANDARD_RIGHTS_READ As Integer = &H20000
@@ -64,6 +68,11 @@ Module Utilities
     Public Const gDRIVE_REMOTE As Short = 4
     Public Const gDRIVE_CDROM As Short = 5
     Public Const gDRIVE_RAMDISK As Short = 6
+    Public Const DRIVE_REMOVABLE As Short = gDRIVE_REMOVABLE
+    Public Const DRIVE_FIXED As Short = gDRIVE_FIXED
+    Public Const DRIVE_REMOTE As Short = gDRIVE_REMOTE
+    Public Const DRIVE_CDROM As Short = gDRIVE_CDROM
+    Public Const DRIVE_RAMDISK As Short = gDRIVE_RAMDISK
 
     Public Const glngUserLength As Short = 256
 
@@ -73,6 +82,8 @@ Module Utilities
     ''for getting screen resolution
     Public Const gSM_CXSCREEN As Short = 0
     Public Const gSM_CYSCREEN As Short = 1
+    Public Const SM_CXSCREEN As Short = gSM_CXSCREEN
+    Public Const SM_CYSCREEN As Short = gSM_CYSCREEN
 
     '*******************************************************************************
     '
@@ -310,6 +321,8 @@ Module Utilities
     Public Const SW_SHOWDEFAULT As Short = 10
     Public Const GW_HWNDNEXT As Short = 2
     Public Const SW_MAXIMIZE As Short = 3
+    Public Const SW_SHOWMAXIMIZED As Short = SW_MAXIMIZE
+    Public Const DQUOTE As String = """"
 
 
     'APIs used for kb_Main

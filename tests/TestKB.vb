@@ -1,0 +1,48 @@
+''' <summary>
+''' Lays out, once per test run, a small KB server folder and the registry values that the
+''' libraries read (under their own prefix Software\KB_Tests\), as an installation would.
+''' </summary>
+Public Module TestKB
+    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "KB_Tests_" & Process.GetCurrentProcess().Id) & Path.DirectorySeparatorChar
+    Public ReadOnly Server As String = Root & "Server" & Path.DirectorySeparatorChar
+    Public Const Prefix As String = "Software\KB_Tests\"
+    Private mReady As Boolean
+
+    Public Sub Ready()
+        If mReady Then Return
+        mReady = True
+        Write("Docs/KB_Selection.xml", "<KB_Selection_List><KBs>" &
+              "<KB><KB_Name AddDate=""1/2/2020"" Rank=""1"">Beta Books</KB_Name><KB_Location>Docs\Beta</KB_Location><KB_Acro>BB</KB_Acro></KB>" &
+              "<KB><KB_Name AddDate=""1/1/2020"" Rank=""2"">Alpha Books</KB_Name><KB_Location>Docs\Alpha</KB_Location><KB_Acro>AB</KB_Acro></KB>" &
+              "</KBs></KB_Selection_List>")
+        Write("Docs/Alpha/KB_TOC.xml", "<KB_Master><KB><KB_Categories><KB_Category>Guides</KB_Category></KB_Categories></KB>" &
+              "<KB_Books><Book><Book_Name>Setup Guide</Book_Name><Book_Key>SG</Book_Key><Book_Acro>SG</Book_Acro>" &
+              "<Book_Folder>SG</Book_Folder><Book_File>SG.xml</Book_File><Book_Rank>1</Book_Rank></Book></KB_Books></KB_Master>")
+        Write("Docs/Alpha/SG/SG.xml", "<Book_Master><Book><Book_Name>Setup Guide</Book_Name><Book_Acro>SG</Book_Acro></Book>" &
+              "<Book_Headings><Heading level=""H1"" type=""htm""><HName FLinkValue=""Install"">Installing</HName><HFile>SG\install.htm</HFile>" &
+              "<Heading level=""H2"" type=""htm""><HName>Checks</HName><HFile>SG\checks.htm</HFile></Heading></Heading></Book_Headings></Book_Master>")
+        Write("Docs/Alpha/SG/install.htm", "<html><body>Install the pump controller.</body></html>")
+        Write("Docs/Beta/KB_TOC.xml", "<KB_Master><KB_Books/></KB_Master>")
+
+        Using locater As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\PST_Locater")
+            locater.SetValue("", Prefix)
+        End Using
+        Using kb As RegistryKey = Registry.LocalMachine.CreateSubKey(Prefix & "PST\Knowledge Builder")
+            kb.SetValue("Client", Root & "Client" & Path.DirectorySeparatorChar)
+            kb.SetValue("UNC", "")
+            kb.SetValue("Server", Server)
+            kb.SetValue("PDF", "")
+            kb.SetValue("Language", "English")
+        End Using
+        Registry.CurrentUser.DeleteSubKeyTree(Prefix, False)
+        Using kb As RegistryKey = Registry.CurrentUser.CreateSubKey(Prefix & "PST\Knowledge Builder")
+            kb.SetValue("User Server", "False")
+        End Using
+    End Sub
+
+    Public Sub Write(ByVal sRelative As String, ByVal sText As String)
+        Dim sFile As String = Path.Combine(Server, sRelative)
+        Directory.CreateDirectory(Path.GetDirectoryName(sFile))
+        File.WriteAllText(sFile, sText)
+    End Sub
+End Module
