@@ -14,7 +14,7 @@ Public Class KBUtilitiesTests
     <Fact>
     Public Sub KBLinkResolvesToItsPageFile()
         Dim sFile As String = New CFavOCXRepository().GetCompleteFilePath("Alpha Books@kb@SG@kb@Install")
-        Assert.Equal(Path.GetFullPath(Server & "Docs\Alpha\SG\SG\install.htm".Replace("\", "/")), Path.GetFullPath(sFile.Replace("\", "/")))
+        Assert.Equal(Path.GetFullPath(Server & "Docs\Alpha Books\SG\SG\install.htm".Replace("\", "/")), Path.GetFullPath(sFile.Replace("\", "/")))
     End Sub
 
     <Fact>

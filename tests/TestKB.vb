@@ -12,23 +12,35 @@ Public Module TestKB
         If mReady Then Return
         mReady = True
         Write("Docs/KB_Selection.xml", "<KB_Selection_List><KBs>" &
-              "<KB><KB_Name AddDate=""1/2/2020"" Rank=""1"">Beta Books</KB_Name><KB_Location>Docs\Beta</KB_Location><KB_Acro>BB</KB_Acro></KB>" &
-              "<KB><KB_Name AddDate=""1/1/2020"" Rank=""2"">Alpha Books</KB_Name><KB_Location>Docs\Alpha</KB_Location><KB_Acro>AB</KB_Acro></KB>" &
+              "<KB><KB_Name AddDate=""1/2/2020"" Rank=""1"">Beta Books</KB_Name><KB_Location>Docs\Beta Books</KB_Location><KB_Acro>BB</KB_Acro></KB>" &
+              "<KB><KB_Name AddDate=""1/1/2020"" Rank=""2"">Alpha Books</KB_Name><KB_Location>Docs\Alpha Books</KB_Location><KB_Acro>AB</KB_Acro></KB>" &
               "</KBs></KB_Selection_List>")
-        Write("Docs/Alpha/KB_TOC.xml", "<KB_Master><KB><KB_Categories><KB_Category>Guides</KB_Category></KB_Categories></KB>" &
+        Write("Docs/Alpha Books/KB_TOC.xml", "<KB_Master><KB><KB_Categories><KB_Category>Guides</KB_Category></KB_Categories></KB>" &
               "<KB_Books><Book><Book_Name>Setup Guide</Book_Name><Book_Key>SG</Book_Key><Book_Acro>SG</Book_Acro>" &
-              "<Book_Folder>SG</Book_Folder><Book_File>SG.xml</Book_File><Book_Rank>1</Book_Rank></Book></KB_Books></KB_Master>")
-        Write("Docs/Alpha/SG/SG.xml", "<Book_Master><Book><Book_Name>Setup Guide</Book_Name><Book_Acro>SG</Book_Acro></Book>" &
+              "<Book_Folder>SG</Book_Folder><Book_File>SG.xml</Book_File><Book_Rank>1</Book_Rank>" &
+              "<Book_Categories><Book_Category>Guides</Book_Category></Book_Categories></Book></KB_Books></KB_Master>")
+        Write("Docs/Alpha Books/SG/SG.xml", "<Book_Master><Book><Book_Name>Setup Guide</Book_Name><Book_Acro>SG</Book_Acro></Book>" &
               "<Book_Headings><Heading level=""H1"" type=""htm""><HName FLinkValue=""Install"">Installing</HName><HFile>SG\install.htm</HFile>" &
               "<Heading level=""H2"" type=""htm""><HName>Checks</HName><HFile>SG\checks.htm</HFile></Heading></Heading></Book_Headings></Book_Master>")
-        Write("Docs/Alpha/SG/install.htm", "<html><body>Install the pump controller.</body></html>")
-        Write("Docs/Beta/KB_TOC.xml", "<KB_Master><KB_Books/></KB_Master>")
+        Write("Docs/Alpha Books/SG/install.htm", "<html><body>Install the pump controller.</body></html>")
+        Write("Docs/Beta Books/KB_TOC.xml", "<KB_Master><KB_Books/></KB_Master>")
+        ' Search index: "pump" in three pages of two booksets, "valve" in one of them.
+        Write("Docs/Alpha Books/Search_Words/P/PU.XML", "<SearchList><SrchItem word=""pump""><ItemNode t_hits=""3"">SG\install.htm</ItemNode>" &
+              "<ItemNode t_hits=""1"">SG\checks.htm</ItemNode></SrchItem></SearchList>")
+        Write("Docs/Alpha Books/Search_Words/V/VA.XML", "<SearchList><SrchItem word=""valve""><ItemNode t_hits=""2"">SG\checks.htm</ItemNode></SrchItem></SearchList>")
+        Write("Docs/Beta Books/Search_Words/P/PU.XML", "<SearchList><SrchItem word=""pump""><ItemNode t_hits=""1"">BG\pump.htm</ItemNode></SrchItem></SearchList>")
+        Write("Docs/Alpha Books/Search_Words/kb_master.xml", "<KeyWords><Keyword word=""pump""/><Keyword word=""valve""/></KeyWords>")
+        Write("Docs/Beta Books/Search_Words/kb_master.xml", "<KeyWords><Keyword word=""pump""/><Keyword word=""pumping""/></KeyWords>")
+        Write("Docs/Alpha Books/Search_Words/kb_titles.xml", "<FileTitlesLink><FT F=""SG\install.htm"" T=""Installing"" L=""AB@kb@SG@kb@Install""/>" &
+              "<FT F=""SG\checks.htm"" T=""Checks"" L=""AB@kb@SG@kb@Checks""/></FileTitlesLink>")
+        Write("Docs/Beta Books/Search_Words/kb_titles.xml", "<FileTitlesLink><FT F=""BG\pump.htm"" T=""Pump basics"" L=""BB@kb@BG""/></FileTitlesLink>")
 
         Using locater As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\PST_Locater")
             locater.SetValue("", Prefix)
         End Using
         Using kb As RegistryKey = Registry.LocalMachine.CreateSubKey(Prefix & "PST\Knowledge Builder")
-            kb.SetValue("Client", Root & "Client" & Path.DirectorySeparatorChar)
+            ' The client folder that the build lays, with its RC\DotNet string files.
+            kb.SetValue("Client", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../client")) & Path.DirectorySeparatorChar)
             kb.SetValue("UNC", "")
             kb.SetValue("Server", Server)
             kb.SetValue("PDF", "")

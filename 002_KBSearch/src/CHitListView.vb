@@ -391,6 +391,16 @@ Public Class CHitListView
     'rank. However, to build the hit list, the order has to be maintained per area.
     'So, as we find a new area, increment the indexes of all other areas coming after it
 
+    ''' <summary>Counts one more hit row under the area.</summary>
+    Private Sub CountAreaHits(ByVal sArea As String)
+        mdictAreaHits(sArea) = AreaHits(sArea) + 1
+    End Sub
+
+    ''' <summary>The hit rows counted under the area so far.</summary>
+    Private Function AreaHits(ByVal sArea As String) As Integer
+        Return If(mdictAreaHits.Exists(sArea), CInt(mdictAreaHits(sArea)), 0)
+    End Function
+
     Private Function lngGetAreaIndex(ByVal sArea As String, ByRef rbRetIsNew As Boolean) As Integer
         ' Reading an unknown key from a VB Collection raises error 5. The handler turns that into
         ' rbRetIsNew = True and resumes on the next line, with lngRetIndex still -1.

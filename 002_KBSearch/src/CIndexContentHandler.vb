@@ -537,6 +537,52 @@ L0:
         End Try
     End Function
 
+    ''' <summary>Every hit of the last FindWords, word after word.</summary>
+    Friend ReadOnly Property resultColl() As Collection
+        Get
+            Return MergedHits(False, False)
+        End Get
+    End Property
+
+    ''' <summary>The hits of the last FindWords with each page once, its hits added up over the words.</summary>
+    Friend ReadOnly Property ResultCollUsingUniqueWords() As Collection
+        Get
+            Return MergedHits(True, False)
+        End Get
+    End Property
+
+    ''' <summary>The pages that every searched word hit, once each, with their hits added up.</summary>
+    Friend ReadOnly Property ResultCollUsingMultipleMatchList() As Collection
+        Get
+            Return MergedHits(True, True)
+        End Get
+    End Property
+
+    Private Function MergedHits(ByVal bUnique As Boolean, ByVal bInEveryWord As Boolean) As Collection
+        Dim colResult As New Collection, dictWordCount As New Dictionary(Of String, Integer)
+        If mcolWords Is Nothing Then Return colResult
+        For Each colWord As Collection In mcolWords
+            For Each objHit As CSearchHitInfo In colWord
+                Dim sKey As String = GNKey(objHit)
+                If Not bUnique Then
+                    colResult.Add(objHit)
+                ElseIf colResult.Contains(sKey) Then
+                    CType(colResult.Item(sKey), CSearchHitInfo).Hits += objHit.Hits
+                    dictWordCount(sKey) += 1
+                Else
+                    colResult.Add(New CSearchHitInfo With {.HitArea = objHit.HitArea, .KBLink = objHit.KBLink, .Hits = objHit.Hits}, sKey)
+                    dictWordCount(sKey) = 1
+                End If
+            Next
+        Next
+        If bInEveryWord Then
+            For Each pair As KeyValuePair(Of String, Integer) In dictWordCount
+                If pair.Value < mcolWords.Count Then colResult.Remove(pair.Key)
+            Next
+        End If
+        Return colResult
+    End Function
+
 
     Friend Property StopSearch() As Boolean
         Get

@@ -4,7 +4,7 @@ Option Explicit On
 Imports KB_Constants.GlobalConstants
 Imports System.BitConverter
 ''' <summary>
-''' Prepares a search by running per-word searches through CSearchFunctions and collecting the kept
+''' Prepares a search by running per-word searches through KB_SearchManager and collecting the kept
 ''' hits in mcolResults.
 ''' </summary>
 Public Class CPreFindHandler
@@ -183,7 +183,7 @@ Public Class CPreFindHandler
     ''' stops at the first word with no hits, so words after it get no entry. A word appearing twice
     ''' would fail on the second Add.
     ''' </summary>
-    Private Sub PopulateSearchCriteriaColl(ByVal sSearchPhrase As String, ByVal objSearchObject As CSearchFunctions, ByVal sSearchWords() As String)
+    Private Sub PopulateSearchCriteriaColl(ByVal sSearchPhrase As String, ByVal objSearchObject As KB_SearchManager, ByVal sSearchWords() As String)
 
         Dim i As Integer
         Dim lPos As Integer
@@ -232,7 +232,7 @@ Public Class CPreFindHandler
         'To use k phrase optimization of w words instead of just first, NumSearchword has been added as a new parameter in the API
 
 
-        Dim objSearchFunctions As CSearchFunctions
+        Dim objSearchFunctions As KB_SearchManager
         Dim sArr() As String
         Dim sNewArray() As String
         Dim lWordPosition As Integer
@@ -280,7 +280,7 @@ Public Class CPreFindHandler
         End If
 
 
-        objSearchFunctions = New CSearchFunctions
+        objSearchFunctions = New KB_SearchManager
 
 
         'Find first search string without noise words

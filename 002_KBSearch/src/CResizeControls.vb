@@ -33,6 +33,7 @@ Friend Class CResizeControls
 		RESIZE_HOR = 16 'To vary the width of the control.
 		RESIZE_VER = 32 'To vary the height the control.
 		RESIZE_BOTH = 48 'To vary the width and height of the control
+		CENTER_HORIZONTAL = ANCHORE_HORCEN
 	End Enum
 	
 	Private mrobjControls As Object
@@ -71,7 +72,7 @@ Friend Class CResizeControls
 	''' Call before bSetControlInfo. It stores the controls to enumerate with For Each and starts a
 	''' new registration list, which drops any earlier registrations.
 	''' </summary>
-	Function bInitObjects(ByRef robjControls As Object) As Boolean
+	Function bInitObjects(Optional ByRef robjControls As Object = Nothing) As Boolean
 		Try
 			
 			bInitObjects = False
@@ -112,12 +113,12 @@ Friend Class CResizeControls
 	''' Looked up by the same key used in AdjustControls: control Name followed by its Tag. Returns
 	''' -1 when nothing is registered under sName.
 	''' </summary>
-	Default Public ReadOnly Property Anchore(ByVal sName As String) As enumResizeConstants
+	Default Public ReadOnly Property Item(ByVal sName As String) As enumResizeConstants
 		Get
 			Try
 				
-				Anchore = -1
-				Anchore = mcolControlInfo.Item(sName)
+				Item = -1
+				If mcolControlInfo.Contains(sName) Then Item = mcolControlInfo.Item(sName)
 				
 			Catch ex As Exception
 				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
@@ -277,7 +278,7 @@ Friend Class CResizeControls
 					'UPGRADE_WARNING: Couldn't resolve default property of object ctlChild.Tag. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
 					sName = CStr(ctlChild.Name & ctlChild.Tag)
 					
-					enOptions = Anchore(sName)
+					enOptions = Item(sName)
 					If (enOptions <> -1) Then
 						X = ctlChild.Left
 						cx = ctlChild.Width

@@ -1491,4 +1491,65 @@ Module KB_General
     End Function
 
 #End Region
+#Region " Pre-find helpers "
+    ''' <summary>Loads the noise words of the KB server (Docs\KB_NoiseWords.xml) once; without the file there are none.</summary>
+    Public Sub GNGetNoiseWordsArray()
+        If Not objNodeList Is Nothing Then Exit Sub
+        Try
+            objDOMDocument = New XmlDocument
+            objDOMDocument.XmlResolver = Nothing
+            objDOMDocument.Load(New CRegistry().GetKBServer() & "Docs\KB_NoiseWords.xml")
+            objNodeList = objDOMDocument.GetElementsByTagName("WORD")
+        Catch eError As System.Exception
+        End Try
+    End Sub
+
+    ''' <summary>True when the word is one of the loaded noise words.</summary>
+    Private Function IsNoiseWord(ByVal sWord As String, ByVal bIgnoreCase As Boolean) As Boolean
+        If objNodeList Is Nothing Then Return False
+        For Each objNode As XmlNode In objNodeList
+            If String.Compare(objNode.InnerText, sWord, bIgnoreCase) = 0 Then Return True
+        Next
+        Return False
+    End Function
+
+    ''' <summary>Fills rarrsNewWords with the words that are not noise words, in their order.</summary>
+    Public Sub GNarrRemoveNoiseWordsBeforeSearch2(ByRef rarrsNewWords() As String, ByVal arrsWords() As String, ByVal bIgnoreCase As Boolean)
+        rarrsNewWords = arrsWords.Where(Function(w) Not IsNoiseWord(w, bIgnoreCase)).ToArray()
+    End Sub
+
+    ''' <summary>The words that are not noise words, in their order.</summary>
+    Public Function GNarrRemoveNoiseWordsBeforeSearch(ByVal arrsWords() As String) As String()
+        Dim arrsNewWords() As String = Nothing
+        GNarrRemoveNoiseWordsBeforeSearch2(arrsNewWords, arrsWords, True)
+        Return arrsNewWords
+    End Function
+
+    ''' <summary>The words of a sentence, split at its spaces.</summary>
+    Public Function strGetNWordsFromSentence(ByVal sSentence As String) As String()
+        Return Split(Trim(sSentence), gsSEARCH_STRING_DELIMITER).Where(Function(w) w <> vbNullString).ToArray()
+    End Function
+
+    ''' <summary>How many leading words the first search of a phrase takes: two, or fewer when the phrase is shorter.</summary>
+    Public Function iLetUserDefinedMaximumAmount(ByVal sSearchWords As String) As Integer
+        Return Math.Min(2, strGetNWordsFromSentence(sSearchWords).Length)
+    End Function
+
+    ''' <summary>
+    ''' The 0-based position of the first word whose search found nothing, in the order the words
+    ''' were searched; the number of words searched when every word was found.
+    ''' </summary>
+    Public Function iGetPositionOfNoResultFromSearchWords(ByVal colSearchWords As Collection, ByVal arrsWords() As String) As Integer
+        For i As Integer = 1 To colSearchWords.Count
+            If CType(colSearchWords.Item(i), Collection).Count = 0 Then Return i - 1
+        Next
+        Return colSearchWords.Count
+    End Function
+
+    ''' <summary>Cuts lLen characters out of rsText at position lPos (1-based; 0 is the start).</summary>
+    Public Sub CopyChars(ByRef rsText As String, ByVal lPos As Integer, ByVal lLen As Integer)
+        Dim lStart As Integer = Math.Max(lPos, 1)
+        rsText = Left(rsText, lStart - 1) & Mid(rsText, lStart + lLen)
+    End Sub
+#End Region
 End Module

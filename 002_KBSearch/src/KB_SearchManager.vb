@@ -579,6 +579,25 @@ ErrorHandler:
     End Sub
 
     ''' <summary>
+    ''' Adds to rcolResults the hits of each listed word that colSearchWords (hit collections keyed
+    ''' by word) holds, each page once with its hits added up.
+    ''' </summary>
+    Friend Sub FindResultsByFindAny(ByRef rcolResults As Collection, ByVal colSearchWords As Collection, ByVal arrsWords() As String)
+        If rcolResults Is Nothing Then rcolResults = New Collection
+        For Each sWord As String In arrsWords
+            If Not colSearchWords.Contains(sWord) Then Continue For
+            For Each objHit As CSearchHitInfo In CType(colSearchWords.Item(sWord), Collection)
+                Dim sKey As String = KB_General.GNKey(objHit)
+                If rcolResults.Contains(sKey) Then
+                    CType(rcolResults.Item(sKey), CSearchHitInfo).Hits += objHit.Hits
+                Else
+                    rcolResults.Add(New CSearchHitInfo With {.HitArea = objHit.HitArea, .KBLink = objHit.KBLink, .Hits = objHit.Hits}, sKey)
+                End If
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Setting the flag also passes it to the current index handler so its own work stops too.
     ''' </summary>
     Friend Property StopSearch() As Boolean

@@ -14,8 +14,18 @@ Public Enum CompareMethod
 End Enum
 
 Public Class FileSystemObject
+    ''' <summary>
+    ''' Whether the file is there. As on Windows a name that differs only in case counts: Mono's
+    ''' MONO_IOMAP maps case when a file is opened but not in File.Exists, so an open decides.
+    ''' </summary>
     Public Function FileExists(ByVal FileSpec As String) As Boolean
-        Return IO.File.Exists(FileSpec)
+        If IO.File.Exists(FileSpec) Then Return True
+        Try
+            IO.File.Open(FileSpec, FileMode.Open, FileAccess.Read, FileShare.ReadWrite).Dispose()
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
     Public Function FolderExists(ByVal FolderSpec As String) As Boolean
