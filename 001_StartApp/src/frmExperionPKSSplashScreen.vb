@@ -239,6 +239,7 @@ SubError:
 				bLoadCheck = True
 				tmrLoadStartApp.Enabled = False
 				tmrLoadStartApp.Stop()
+				Call HideOtherLanguageBookset()
 				Dim frm As New frmStartApp
 				frm.Show()
 			End If
@@ -399,7 +400,7 @@ SubError:
             nodeList = xmlDoc.SelectNodes("KB_Selection_List/KBs/KB/KB_Name")
             If (Not nodeList Is Nothing) Then
                 For i = 0 To nodeList.Count - 1
-                    node = nodeList.Item(i).Attributes.Item(msLANGUAGE)
+                    node = nodeList.Item(i).Attributes(msLANGUAGE)
                     If (Not node Is Nothing) Then
                         If node.InnerText <> strLangID Then
                             arrOtherLangProjects.Add(node.OwnerElement.InnerText)

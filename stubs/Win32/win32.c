@@ -1,0 +1,200 @@
+/* Stand-in for the Windows functions that the program declares from user32, shell32 and
+   advapi32 (this machine has no Windows DLLs). Mono maps those DLL names to this library
+   (dllmap in KB_Utilities.dll.config and StartApp.exe.config). Windows are the X display's
+   top-level windows, found by their titles. */
+#include <X11/Xlib.h>
+#include <X11/Xutil.h>
+#include <X11/Xatom.h>
+#include <pwd.h>
+#include <stdio.h>
+#include <stdlib.h>
+#include <string.h>
+#include <unistd.h>
+
+static Display *display(void)
+{
+    static Display *d;
+    if (!d)
+        d = XOpenDisplay(NULL);
+    return d;
+}
+
+/* The title of a window: _NET_WM_NAME, else WM_NAME. The caller frees it. */
+static char *title_of(Display *d, Window w)
+{
+    Atom type, utf8 = XInternAtom(d, "UTF8_STRING", False);
+    int format;
+    unsigned long n, left;
+    unsigned char *data = NULL;
+    if (XGetWindowProperty(d, w, XInternAtom(d, "_NET_WM_NAME", False), 0, 1024, False, utf8,
+                           &type, &format, &n, &left, &data) == Success && data && n) {
+        char *s = strndup((char *)data, n);
+        XFree(data);
+        return s;
+    }
+    if (data)
+        XFree(data);
+    char *name = NULL;
+    if (XFetchName(d, w, &name) && name) {
+        char *s = strdup(name);
+        XFree(name);
+        return s;
+    }
+    return NULL;
+}
+
+/* The top-level windows, in stacking order. */
+static Window *windows(Display *d, unsigned int *count)
+{
+    Window root, parent, *children = NULL;
+    if (!XQueryTree(d, DefaultRootWindow(d), &root, &parent, &children, count))
+        *count = 0;
+    return children;
+}
+
+int FindWindowA(const char *class_name, const char *title)
+{
+    Display *d = display();
+    unsigned int n, i;
+    int found = 0;
+    if (!d)
+        return 0;
+    Window *w = windows(d, &n);
+    for (i = 0; i < n && !found; i++) {
+        if (!title) {
+            found = (int)w[i];
+            break;
+        }
+        char *t = title_of(d, w[i]);
+        if (t && strcmp(t, title) == 0)
+            found = (int)w[i];
+        free(t);
+    }
+    if (w)
+        XFree(w);
+    return found;
+}
+
+#define GW_HWNDNEXT 2
+int GetWindow(int hwnd, int cmd)
+{
+    Display *d = display();
+    unsigned int n, i;
+    int next = 0;
+    if (!d || cmd != GW_HWNDNEXT)
+        return 0;
+    Window *w = windows(d, &n);
+    for (i = 0; i + 1 < n; i++)
+        if ((int)w[i] == hwnd) {
+            next = (int)w[i + 1];
+            break;
+        }
+    if (w)
+        XFree(w);
+    return next;
+}
+
+int GetParent(int hwnd)
+{
+    return 0; /* only top-level windows are handed out */
+}
+
+int GetWindowTextA(int hwnd, char *text, int size)
+{
+    Display *d = display();
+    char *t = d ? title_of(d, (Window)hwnd) : NULL;
+    int len = 0;
+    if (t && size > 0) {
+        strncpy(text, t, size - 1);
+        text[size - 1] = 0;
+        len = strlen(text);
+    }
+    free(t);
+    return len;
+}
+
+#define SW_MAXIMIZE 3
+int ShowWindow(int hwnd, int cmd)
+{
+    Display *d = display();
+    if (!d || !hwnd)
+        return 0;
+    XMapRaised(d, (Window)hwnd);
+    if (cmd == SW_MAXIMIZE)
+        XMoveResizeWindow(d, (Window)hwnd, 0, 0, DisplayWidth(d, DefaultScreen(d)),
+                          DisplayHeight(d, DefaultScreen(d)));
+    XFlush(d);
+    return 1;
+}
+
+int SetForegroundWindow(int hwnd)
+{
+    Display *d = display();
+    if (!d || !hwnd)
+        return 0;
+    XRaiseWindow(d, (Window)hwnd);
+    XSetInputFocus(d, (Window)hwnd, RevertToParent, CurrentTime);
+    XFlush(d);
+    return 1;
+}
+
+int OpenIcon(int hwnd)
+{
+    return ShowWindow(hwnd, 1);
+}
+
+#define SM_CXSCREEN 0
+#define SM_CYSCREEN 1
+int GetSystemMetrics(int index)
+{
+    Display *d = display();
+    if (!d)
+        return 0;
+    if (index == SM_CXSCREEN)
+        return DisplayWidth(d, DefaultScreen(d));
+    if (index == SM_CYSCREEN)
+        return DisplayHeight(d, DefaultScreen(d));
+    return 0;
+}
+
+int GetUserNameA(char *buffer, int *size)
+{
+    struct passwd *p = getpwuid(geteuid());
+    if (!p || (int)strlen(p->pw_name) + 1 > *size)
+        return 0;
+    strcpy(buffer, p->pw_name);
+    *size = strlen(p->pw_name) + 1;
+    return 1;
+}
+
+/* Starts the file with its parameters in the background; a .exe runs under mono. Above 32
+   when it started, 2 (file not found) otherwise. */
+int ShellExecuteA(int hwnd, const char *operation, const char *file, const char *parameters,
+                  const char *directory, int show)
+{
+    char path[4096], command[8192];
+    const char *found = NULL;
+    if (!file || !*file)
+        return 2;
+    if (strchr(file, '/')) {
+        if (access(file, F_OK) == 0)
+            found = file;
+    } else {
+        char *dirs = strdup(getenv("PATH") ? getenv("PATH") : ""), *dir, *save;
+        for (dir = strtok_r(dirs, ":", &save); dir && !found; dir = strtok_r(NULL, ":", &save)) {
+            snprintf(path, sizeof path, "%s/%s", dir, file);
+            if (access(path, F_OK) == 0)
+                found = path;
+        }
+        free(dirs);
+    }
+    if (!found)
+        return 2;
+    size_t len = strlen(found);
+    int managed = len > 4 && strcasecmp(found + len - 4, ".exe") == 0;
+    int in_dir = directory && *directory;
+    snprintf(command, sizeof command, "%s%s%s%s'%s' %s &", in_dir ? "cd '" : "",
+             in_dir ? directory : "", in_dir ? "' && " : "", managed ? "mono " : "", found,
+             parameters ? parameters : "");
+    return system(command) == 0 ? 42 : 2;
+}
