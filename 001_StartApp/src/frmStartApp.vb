@@ -35,6 +35,8 @@ Friend Class frmStartApp
     Private Sub frmStartApp_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         frmExperionPKSSplashScreen.DefInstance.Hide()
         mSearch.WebBrowserControl = mBrowser
+        ' The page view has no frames, so pages open in it whole.
+        mSearch.TargetFrame = vbNullString
         mSearch.InitialLoad()
         ShowLinkedPage(Command())
     End Sub

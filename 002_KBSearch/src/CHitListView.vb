@@ -229,7 +229,7 @@ Public Class CHitListView
             mnuCopyReferenceLink = New MenuItem(KB_General.objResource.getString("str" & 120.ToString))
             mnuHelp = New MenuItem(KB_General.objResource.getString("str" & 121.ToString))
             mnuSep3 = New MenuItem("-")
-            columns = New ListView.ColumnHeaderCollection(lstResultView)
+            columns = lstResultView.Columns
 
             popupMenu.MenuItems.Add(mnuPrint)
             popupMenu.MenuItems.Add(mnuAddToFavorites)
@@ -309,7 +309,7 @@ Public Class CHitListView
         Dim columns As ListView.ColumnHeaderCollection
         Try
 
-            columns = New ListView.ColumnHeaderCollection(lstResultView)
+            columns = lstResultView.Columns
 
             columns.Add(KB_General.GNGetResString(6510), 10, HorizontalAlignment.Center)
             columns.Add(KB_General.objResource.getString("str" & 122.ToString), 10, HorizontalAlignment.Center)
@@ -586,7 +586,7 @@ Handler:
 
 
                 Next
-                colLVItems = New ListView.ListViewItemCollection(lstResultView)
+                colLVItems = lstResultView.Items
 
                 ' Each hit is inserted at its area's row, so the hits stay grouped by area while
                 ' keeping their rank order.
@@ -927,7 +927,7 @@ Handler:
             ' fails.
             tmrEndTrack.Enabled = False
 
-            columns = New ListView.ColumnHeaderCollection(lstResultView)
+            columns = lstResultView.Columns
 
             mlngHitColWidth = columns.Item(miHL_HIT_COL - 1).Width
             ' The count width is saved with 20 added, the same margin AdjustListColWidth adds when
