@@ -95,8 +95,11 @@ Friend Class frmStartApp
 
     Private Sub mnuSettings_Click(ByVal sender As Object, ByVal e As EventArgs)
         Using dlg As New Form With {.Text = "Search Settings", .ClientSize = New Size(360, 420), .StartPosition = FormStartPosition.CenterParent}
+            Dim btnClose As New Button With {.Text = "Close", .Dock = DockStyle.Bottom, .DialogResult = DialogResult.Cancel}
             mProperties = New KB_Search.KB_SearchProperties With {.Dock = DockStyle.Fill}
             dlg.Controls.Add(mProperties)
+            dlg.Controls.Add(btnClose)
+            dlg.CancelButton = btnClose
             mProperties.InitialLoad()
             dlg.ShowDialog(Me)
         End Using
