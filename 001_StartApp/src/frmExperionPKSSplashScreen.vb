@@ -46,7 +46,7 @@ Friend Class frmExperionPKSSplashScreen
 
 	Private Declare Function OpenIcon Lib "user32"  (ByVal hwnd As Long) As Long
 	Private Declare Function SetForegroundWindow Lib "user32"  (ByVal hwnd As Long) As Long
-	Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As Integer
+	Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpClassName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpWindowName As String) As Integer
 
 	Private Const HWND_TOPMOST As Short = -1
 	Private Const SWP_NOSIZE As Short = 1
