@@ -8,13 +8,13 @@ Public Class KBUtilitiesTests
     <Fact>
     Public Sub BooksetsAreListedByRank()
         Dim products As Collection = New CKBContentRepositories().GetAvailableProducts()
-        Assert.Equal(New String() {"Alpha Books", "Beta Books"}, products.Cast(Of String)().ToArray())
+        Assert.Equal(New String() {"Alpha Books", "Beta Books", "Dynamic Help"}, products.Cast(Of String)().ToArray())
     End Sub
 
     <Fact>
     Public Sub KBLinkResolvesToItsPageFile()
         Dim sFile As String = New CFavOCXRepository().GetCompleteFilePath("Alpha Books@kb@SG@kb@Install")
-        Assert.Equal(Path.GetFullPath(Server & "Docs\Alpha Books\SG\SG\install.htm".Replace("\", "/")), Path.GetFullPath(sFile.Replace("\", "/")))
+        Assert.Equal(Path.GetFullPath(Server & "Docs\Alpha Books\SG\install.htm".Replace("\", "/")), Path.GetFullPath(sFile.Replace("\", "/")))
     End Sub
 
     <Fact>

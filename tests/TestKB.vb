@@ -2,6 +2,8 @@
 ''' Lays out, once per test run, a small KB server folder and the registry values that the
 ''' libraries read (under their own prefix Software\KB_Tests\), as an installation would.
 ''' </summary>
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Module TestKB
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "KB_Tests_" & Process.GetCurrentProcess().Id) & Path.DirectorySeparatorChar
     Public ReadOnly Server As String = Root & "Server" & Path.DirectorySeparatorChar
@@ -14,16 +16,20 @@ Public Module TestKB
         Write("Docs/KB_Selection.xml", "<KB_Selection_List><KBs>" &
               "<KB><KB_Name AddDate=""1/2/2020"" Rank=""1"">Beta Books</KB_Name><KB_Location>Docs\Beta Books</KB_Location><KB_Acro>BB</KB_Acro></KB>" &
               "<KB><KB_Name AddDate=""1/1/2020"" Rank=""2"">Alpha Books</KB_Name><KB_Location>Docs\Alpha Books</KB_Location><KB_Acro>AB</KB_Acro></KB>" &
+              "<KB><KB_Name AddDate=""1/1/2020"" Rank=""0"">Dynamic Help</KB_Name><KB_Location>Docs\Dynamic Help</KB_Location><KB_Acro>DH</KB_Acro></KB>" &
               "</KBs></KB_Selection_List>")
         Write("Docs/Alpha Books/KB_TOC.xml", "<KB_Master><KB><KB_Categories><KB_Category>Guides</KB_Category></KB_Categories></KB>" &
               "<KB_Books><Book><Book_Name>Setup Guide</Book_Name><Book_Key>SG</Book_Key><Book_Acro>SG</Book_Acro>" &
               "<Book_Folder>SG</Book_Folder><Book_File>SG.xml</Book_File><Book_Rank>1</Book_Rank>" &
               "<Book_Categories><Book_Category>Guides</Book_Category></Book_Categories></Book></KB_Books></KB_Master>")
         Write("Docs/Alpha Books/SG/SG.xml", "<Book_Master><Book><Book_Name>Setup Guide</Book_Name><Book_Acro>SG</Book_Acro></Book>" &
-              "<Book_Headings><Heading level=""H1"" type=""htm""><HName FLinkValue=""Install"">Installing</HName><HFile>SG\install.htm</HFile>" &
-              "<Heading level=""H2"" type=""htm""><HName>Checks</HName><HFile>SG\checks.htm</HFile></Heading></Heading></Book_Headings></Book_Master>")
+              "<Book_Headings><Heading level=""H1"" type=""htm""><HName FLinkValue=""Install"">Installing</HName><HFile>install.htm</HFile>" &
+              "<Heading level=""H2"" type=""htm""><HName>Checks</HName><HFile>checks.htm</HFile></Heading></Heading></Book_Headings></Book_Master>")
         Write("Docs/Alpha Books/SG/install.htm", "<html><body>Install the pump controller.</body></html>")
         Write("Docs/Beta Books/KB_TOC.xml", "<KB_Master><KB_Books/></KB_Master>")
+        Write("Docs/Dynamic Help/KB_TOC.xml", "<KB_Master><KB><KB_Categories/></KB><KB_Books/></KB_Master>")
+        Write("Docs/Dynamic Help/Search_Words/kb_master.xml", "<KeyWords/>")
+        Write("Docs/Dynamic Help/Search_Words/kb_titles.xml", "<FileTitlesLink/>")
         ' Search index: "pump" in three pages of two booksets, "valve" in one of them.
         Write("Docs/Alpha Books/Search_Words/P/PU.XML", "<SearchList><SrchItem word=""pump""><ItemNode t_hits=""3"">SG\install.htm</ItemNode>" &
               "<ItemNode t_hits=""1"">SG\checks.htm</ItemNode></SrchItem></SearchList>")
@@ -49,8 +55,32 @@ Public Module TestKB
         Registry.CurrentUser.DeleteSubKeyTree(Prefix, False)
         Using kb As RegistryKey = Registry.CurrentUser.CreateSubKey(Prefix & "PST\Knowledge Builder")
             kb.SetValue("User Server", "False")
+            kb.SetValue("Use_Type", "Full")
         End Using
     End Sub
+
+    ''' <summary>Answers the message boxes that a job shows while it runs, as a user would, by closing them.</summary>
+    Public Function AnsweringDialogs() As IDisposable
+        Dim timer As New Timer With {.Interval = 200}
+        AddHandler timer.Tick, Sub(s, e)
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
+                                       f.Close()
+                                   Next
+                               End Sub
+        timer.Start()
+        Return timer
+    End Function
+
+    ''' <summary>A copy of the sample dynamic-help package, since the import deletes its folder.</summary>
+    Public Function PackageCopy() As String
+        Dim sFrom As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../stubs/DynHelpPackage")
+        Dim sTo As String = Root & "Package" & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(sTo)
+        For Each sFile As String In Directory.GetFiles(sFrom)
+            File.Copy(sFile, sTo & Path.GetFileName(sFile), True)
+        Next
+        Return sTo & "AcmeFlow_master.xml"
+    End Function
 
     Public Sub Write(ByVal sRelative As String, ByVal sText As String)
         Dim sFile As String = Path.Combine(Server, sRelative)

@@ -60,7 +60,8 @@ Friend Class frmStartApp
         sLink = StartApp_General.TrimQuotes(sLink)
         If sLink.StartsWith(msFIVE & msSPACE) Then sLink = StartApp_General.TrimQuotes(Mid(sLink, 3))
         If Len(sLink) = 0 Or sLink = msFIVE Then Exit Sub
-        If InStr(sLink, msNEWFULL_LINK_DELIMETER) = 0 Then sLink = ParseDottedLink(sLink)
+        ' A dotted link the headings don't resolve has its dots taken as @kb@, as the splash does.
+        If InStr(sLink, msNEWFULL_LINK_DELIMETER) = 0 Then sLink = If(ParseDottedLink(sLink), Replace(sLink, msFULL_LINK_DELIMETER, msNEWFULL_LINK_DELIMETER))
         Dim sFile As String = New KB_Utilities.CFavOCXRepository().GetCompleteFilePath(sLink)
         If Len(sFile) <> 0 Then mBrowser.Navigate2(sFile)
     End Sub

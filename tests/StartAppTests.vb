@@ -1,0 +1,18 @@
+''' <summary>The main window of StartApp.</summary>
+Public Class StartAppTests
+    Public Sub New()
+        TestKB.Ready()
+    End Sub
+
+    <Theory>
+    <InlineData("Alpha Books@kb@SG@kb@Install")>
+    <InlineData("AB.SG.Installing")>
+    Public Sub MainWindowShowsThePageOfALink(ByVal sLink As String)
+        Using frm As New StartApp.frmStartApp()
+            Using TestKB.AnsweringDialogs()
+                frm.ShowLinkedPage(sLink)
+            End Using
+            Assert.Equal("Install the pump controller.", frm.Browser.PageText)
+        End Using
+    End Sub
+End Class
