@@ -15,4 +15,15 @@ Public Class StartAppTests
             Assert.Equal("Install the pump controller.", frm.Browser.PageText)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AboutShowsVersionAndCopyright()
+        StartApp.StartApp_General.SetResource()
+        Using frm As New StartApp.frmVersionInfo()
+            frm.Show()
+            Application.DoEvents()
+            Assert.Equal(GetType(StartApp.frmVersionInfo).Assembly.GetName().Version.ToString(), frm.lblVersion.Text)
+            Assert.StartsWith("Copyright", frm.lblCopyright.Text)
+        End Using
+    End Sub
 End Class
