@@ -79,17 +79,12 @@ Public Class SAXXMLReader40
     Implements IVBSAXLocator
     Public contentHandler As IVBSAXContentHandler
     Public errorHandler As IVBSAXErrorHandler
-    Private ReadOnly mFeatures As New Dictionary(Of String, Boolean)
     Private mReader As XmlReader
     Private mSystemId As String
 
+    ''' <summary>Features need no setting: the reader never fetches external entities or DTDs.</summary>
     Public Sub putFeature(ByVal strName As String, ByVal fValue As Boolean)
-        mFeatures(strName) = fValue
     End Sub
-
-    Public Function getFeature(ByVal strName As String) As Boolean
-        Return mFeatures.ContainsKey(strName) AndAlso mFeatures(strName)
-    End Function
 
     ''' <summary>Parses the file at strURL (a path or a file: URL), reporting it to the handlers.</summary>
     Public Sub parseURL(ByVal strURL As String)

@@ -41,8 +41,6 @@ Namespace SHDocVw
             End Get
         End Property
 
-        Public Property LocationURL() As String = ""
-
         ''' <summary>The text the page view shows.</summary>
         Public ReadOnly Property PageText() As String
             Get
@@ -52,8 +50,7 @@ Namespace SHDocVw
 
         ''' <summary>Loads the page's file (a path or a file: URL; a #bookmark is dropped) and shows it.</summary>
         Public Sub Navigate2(ByVal URL As Object, Optional ByVal Flags As Object = Nothing, Optional ByVal TargetFrameName As Object = Nothing, Optional ByVal PostData As Object = Nothing, Optional ByVal Headers As Object = Nothing)
-            LocationURL = CStr(URL)
-            mDocument = Load(LocationURL)
+            mDocument = Load(CStr(URL))
             mView.Text = mDocument.body.innerText
             RaiseEvent DocumentComplete(Me, URL)
         End Sub
@@ -91,8 +88,6 @@ Namespace SHDocVw
     Public Class InternetExplorer
         Implements IWebBrowser2
         Private mDocument As New mshtml.HTMLDocument()
-
-        Public Property Visible() As Boolean
 
         Public ReadOnly Property Document() As Object Implements IWebBrowser2.Document
             Get

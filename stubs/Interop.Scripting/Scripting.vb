@@ -100,12 +100,6 @@ Public Class File
         End Get
     End Property
 
-    Public ReadOnly Property Name() As String
-        Get
-            Return IO.Path.GetFileName(mPath)
-        End Get
-    End Property
-
     ''' <summary>The shell's type name, as Windows shows it: "XML Document" for .xml.</summary>
     Public ReadOnly Property Type() As String
         Get
@@ -121,13 +115,10 @@ Public Class File
     End Property
 
     ''' <summary>The file's attribute bits as the Scripting runtime numbers them (1 read-only, 32 archive).</summary>
-    Public Property Attributes() As Integer
+    Public ReadOnly Property Attributes() As Integer
         Get
             Return CInt(IO.File.GetAttributes(mPath)) And &H27
         End Get
-        Set(ByVal value As Integer)
-            IO.File.SetAttributes(mPath, CType(If(value = 0, FileAttributes.Normal, value And &H27), FileAttributes))
-        End Set
     End Property
 
     Public ReadOnly Property ParentFolder() As Folder
