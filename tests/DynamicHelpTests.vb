@@ -32,4 +32,36 @@ Public Class DynamicHelpTests
             Assert.Equal("Install the pump controller.", frm.Browser.PageText)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub HelpOpensTheBrowserOnceAndHandsItTheTopic()
+        TestKB.Write("Docs/index.htm", "<html><head><title>Knowledge Builder</title></head>" & vbLf & "<frameset cols=""250,*"">" & vbLf &
+                     "<frame src=""kb_master.htm"">" & vbLf & "<frame src=""kb_main.htm"">" & vbLf & "</frameset></html>")
+        Dim help As New CDynHelp()
+        Dim sKB As String = help.GetLatestKB()
+        TestKB.Write("Docs/" & sKB & "/QuickNav/QuickNav_TOC.xml", "<Book_Master><Book_Headings><Heading><HName>Cat</HName><Heading><HName>G</HName>" &
+                     "<Heading><HName>P</HName><Heading><HName>Topic</HName></Heading></Heading></Heading></Heading></Book_Headings></Book_Master>")
+        Const BROWSER As String = "Knowledge Builder - Microsoft Internet Explorer"
+        Try
+            help.Launch("Content", "AB@kb@SG")
+            Dim started As Date = Now
+            While Not help.checkWindowExists(BROWSER) AndAlso Now < started.AddSeconds(30)
+                Threading.Thread.Sleep(200)
+            End While
+            Assert.True(help.checkWindowExists(BROWSER))
+            Assert.Contains("cols=309,*", File.ReadAllText(Root & "AllUsers/KB/index.htm"))
+            Assert.Equal({"Content", "AB@kb@SG"}, {help.DynCall, help.DynCallInfo})
+            help.Help("KB.Training", 3, 1)
+            Assert.Equal(sKB & "@kb@Global@kb@Training", help.DynCallInfo)
+            help.QN("Cat@kb@Topic")
+            Assert.Equal(sKB & "@kb@QuickNav@kb@Cat@kb@G@kb@P@kb@Topic", help.DynCallInfo)
+            Assert.EndsWith("install.htm", help.RtnQN("Alpha Books@kb@SG@kb@Install"))
+            help.Launch("Search")
+            Assert.Equal("Search", help.DynCall)
+            Dim pgrep As Process = Process.Start(New ProcessStartInfo("pgrep", "-fc iexplore.exe") With {.RedirectStandardOutput = True, .UseShellExecute = False})
+            Assert.Equal("1", pgrep.StandardOutput.ReadToEnd().Trim())
+        Finally
+            Process.Start("pkill", "-f iexplore.exe").WaitForExit()
+        End Try
+    End Sub
 End Class

@@ -7,6 +7,7 @@
 Public Module TestKB
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "KB_Tests_" & Process.GetCurrentProcess().Id) & Path.DirectorySeparatorChar
     Public ReadOnly Server As String = Root & "Server" & Path.DirectorySeparatorChar
+    Public ReadOnly MyDocs As String = Root & "MyDocs" & Path.DirectorySeparatorChar
     Public Const Prefix As String = "Software\KB_Tests\"
     Private mReady As Boolean
 
@@ -51,11 +52,18 @@ Public Module TestKB
             kb.SetValue("Server", Server)
             kb.SetValue("PDF", "")
             kb.SetValue("Language", "English")
+            kb.CreateSubKey("KBAU").SetValue("AllUsersPath", Root & "AllUsers/Docs")
         End Using
+        ' Dynamic help starts the browser stand-in by name, found on the PATH as in a user's session.
+        Environment.SetEnvironmentVariable("PATH", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../client/Bin")) & ":" & Environment.GetEnvironmentVariable("PATH"))
         Registry.CurrentUser.DeleteSubKeyTree(Prefix, False)
         Using kb As RegistryKey = Registry.CurrentUser.CreateSubKey(Prefix & "PST\Knowledge Builder")
             kb.SetValue("User Server", "False")
             kb.SetValue("Use_Type", "Full")
+        End Using
+        Directory.CreateDirectory(MyDocs)
+        Using folders As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders")
+            folders.SetValue("Personal", MyDocs.TrimEnd(Path.DirectorySeparatorChar))
         End Using
     End Sub
 
@@ -80,6 +88,13 @@ Public Module TestKB
             File.Copy(sFile, sTo & Path.GetFileName(sFile), True)
         Next
         Return sTo & "AcmeFlow_master.xml"
+    End Function
+
+    ''' <summary>A file of the test server as XML text without layout whitespace.</summary>
+    Public Function XmlText(ByVal sRelative As String) As String
+        Dim document As New Xml.XmlDocument()
+        document.Load(Path.Combine(Server, sRelative))
+        Return document.DocumentElement.OuterXml
     End Function
 
     Public Sub Write(ByVal sRelative As String, ByVal sText As String)

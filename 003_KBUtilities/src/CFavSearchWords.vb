@@ -85,10 +85,10 @@ Public Class cFavSearchWords
             arrFoldername = Split(vstrFilePath, "\")
             lBound = UBound(arrFoldername)
 
-            ' A path with a drive letter starts from its drive root. Otherwise it is treated as
-            ' UNC: "\\server\share\..." splits into "", "", server, share, so the checks start at
-            ' the share.
-            If InStr(vstrFilePath, ":") <> 0 Then
+            ' A path with a drive letter, or one rooted at "/" as on this machine, starts from its
+            ' first part. Otherwise it is treated as UNC: "\\server\share\..." splits into "", "",
+            ' server, share, so the checks start at the share.
+            If InStr(vstrFilePath, ":") <> 0 Or Left(vstrFilePath, 1) = "/" Then
                 vstrFilePath = arrFoldername(0)
                 ldriveindex = 1
             Else

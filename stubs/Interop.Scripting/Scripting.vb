@@ -75,7 +75,8 @@ Public Class FileSystemObject
 
     Public Function CreateTextFile(ByVal FileName As String, Optional ByVal Overwrite As Boolean = True, Optional ByVal Unicode As Boolean = False) As TextStream
         If Not Overwrite And IO.File.Exists(FileName) Then Throw New IOException("File already exists: " & FileName)
-        Dim stream As New FileStream(FileName, FileMode.Create, FileAccess.Write)
+        ' Shared, because a stream the caller drops is not closed at once as a released COM object is.
+        Dim stream As New FileStream(FileName, FileMode.Create, FileAccess.Write, FileShare.ReadWrite)
         Return New TextStream(New StreamWriter(stream, If(Unicode, Text.Encoding.Unicode, Text.Encoding.Default)))
     End Function
 
@@ -83,7 +84,8 @@ Public Class FileSystemObject
         If IOMode = IOMode.ForReading Then Return New TextStream(New StreamReader(FileName, Text.Encoding.Default, True))
         Dim encoding As Text.Encoding = If(Format = -1, Text.Encoding.Unicode, Text.Encoding.Default)
         If Not Create And Not IO.File.Exists(FileName) Then Throw New FileNotFoundException("File not found", FileName)
-        Return New TextStream(New StreamWriter(FileName, IOMode = IOMode.ForAppending, encoding))
+        Dim stream As New FileStream(FileName, If(IOMode = IOMode.ForAppending, FileMode.Append, FileMode.Create), FileAccess.Write, FileShare.ReadWrite)
+        Return New TextStream(New StreamWriter(stream, encoding))
     End Function
 End Class
 

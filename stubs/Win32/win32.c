@@ -193,8 +193,17 @@ int ShellExecuteA(int hwnd, const char *operation, const char *file, const char 
     size_t len = strlen(found);
     int managed = len > 4 && strcasecmp(found + len - 4, ".exe") == 0;
     int in_dir = directory && *directory;
+    /* The parameters go through the shell as written; their backslashes (Windows paths) are
+       doubled so that the shell keeps them, quoted or not. */
+    char params[4096] = "";
+    size_t n = 0;
+    for (const char *p = parameters ? parameters : ""; *p && n < sizeof params - 2; p++) {
+        if (*p == '\\')
+            params[n++] = '\\';
+        params[n++] = *p;
+    }
+    params[n] = 0;
     snprintf(command, sizeof command, "%s%s%s%s'%s' %s &", in_dir ? "cd '" : "",
-             in_dir ? directory : "", in_dir ? "' && " : "", managed ? "mono " : "", found,
-             parameters ? parameters : "");
+             in_dir ? directory : "", in_dir ? "' && " : "", managed ? "mono " : "", found, params);
     return system(command) == 0 ? 42 : 2;
 }
