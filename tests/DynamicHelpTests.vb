@@ -37,6 +37,7 @@ Public Class DynamicHelpTests
     Public Sub HelpOpensTheBrowserOnceAndHandsItTheTopic()
         TestKB.Write("Docs/index.htm", "<html><head><title>Knowledge Builder</title></head>" & vbLf & "<frameset cols=""250,*"">" & vbLf &
                      "<frame src=""kb_master.htm"">" & vbLf & "<frame src=""kb_main.htm"">" & vbLf & "</frameset></html>")
+        Dim options As New COptions With {.FrameSize = 250}
         Dim help As New CDynHelp()
         Dim sKB As String = help.GetLatestKB()
         TestKB.Write("Docs/" & sKB & "/QuickNav/QuickNav_TOC.xml", "<Book_Master><Book_Headings><Heading><HName>Cat</HName><Heading><HName>G</HName>" &

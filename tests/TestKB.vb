@@ -52,7 +52,11 @@ Public Module TestKB
             kb.SetValue("Server", Server)
             kb.SetValue("PDF", "")
             kb.SetValue("Language", "English")
-            kb.CreateSubKey("KBAU").SetValue("AllUsersPath", Root & "AllUsers/Docs")
+            Dim kbau As RegistryKey = kb.CreateSubKey("KBAU")
+            kbau.SetValue("AllUsersPath", Root & "AllUsers/Docs/")
+            For Each sName As String In {"DefaultClientKey", "DefaultClientPassword", "DefaultAdminKey", "DefaultAdminPassword"}
+                kbau.SetValue(sName, sName.Substring(7))
+            Next
         End Using
         ' Dynamic help starts the browser stand-in by name, found on the PATH as in a user's session.
         Environment.SetEnvironmentVariable("PATH", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../client/Bin")) & ":" & Environment.GetEnvironmentVariable("PATH"))
@@ -62,8 +66,10 @@ Public Module TestKB
             kb.SetValue("Use_Type", "Full")
         End Using
         Directory.CreateDirectory(MyDocs)
+        Directory.CreateDirectory(Root & "AllUsers/Docs")
         Using folders As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders")
             folders.SetValue("Personal", MyDocs.TrimEnd(Path.DirectorySeparatorChar))
+            folders.SetValue("Local AppData", Root & "LocalAppData")
         End Using
     End Sub
 

@@ -23,7 +23,7 @@ Module Setup
                 Call New KB_WordRetriever.clsWordRetriever().mGet_Words(4, 0, sTOC, sFolder, "Book_Master/Book_Headings")
             Next
         End If
-        For Each sFolder As String In {"MyDocuments", "LocalAppData", "AllUsers/Documents"}
+        For Each sFolder As String In {"MyDocuments", "LocalAppData", "AllUsers/Docs"}
             Directory.CreateDirectory(sClient & sFolder)
         Next
 
@@ -36,7 +36,7 @@ Module Setup
         For Each sName As String In {"DefaultClientKey", "DefaultClientPassword", "DefaultAdminKey", "DefaultAdminPassword"}
             kbau.SetValue(sName, "")
         Next
-        kbau.SetValue("AllUsersPath", sClient & "AllUsers/Documents")
+        kbau.SetValue("AllUsersPath", sClient & "AllUsers/Docs/")
         Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows NT\CurrentVersion\FontDPI").SetValue("LogPixels", 96)
         Dim hkcu As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Honeywell\PST\Knowledge Builder")
         hkcu.SetValue("Use_Type", "Full")

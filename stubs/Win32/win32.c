@@ -1,11 +1,16 @@
-/* Stand-in for the Windows functions that the program declares from user32, shell32 and
-   advapi32 (this machine has no Windows DLLs). Mono maps those DLL names to this library
+/* Stand-in for the Windows functions that the program declares from user32, shell32, advapi32
+   and kernel32 (this machine has no Windows DLLs). Mono maps those DLL names to this library
    (dllmap in KB_Utilities.dll.config and StartApp.exe.config). Windows are the X display's
    top-level windows, found by their titles. */
 #include <X11/Xlib.h>
 #include <X11/Xutil.h>
 #include <X11/Xatom.h>
+#include <ctype.h>
+#include <langinfo.h>
+#include <locale.h>
 #include <pwd.h>
+#include <strings.h>
+#include <sys/vfs.h>
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
@@ -206,4 +211,83 @@ int ShellExecuteA(int hwnd, const char *operation, const char *file, const char 
     snprintf(command, sizeof command, "%s%s%s%s'%s' %s &", in_dir ? "cd '" : "",
              in_dir ? directory : "", in_dir ? "' && " : "", managed ? "mono " : "", found, params);
     return system(command) == 0 ? 42 : 2;
+}
+
+/* A Windows path with "/" for "\\", in the caller's buffer. */
+static char *unix_path(const char *path, char *out, size_t size)
+{
+    snprintf(out, size, "%s", path ? path : "");
+    for (char *c = out; *c; c++)
+        if (*c == '\\')
+            *c = '/';
+    return out;
+}
+
+/* The kind of disk a path lies on, from the file system of its nearest existing folder. */
+int GetDriveTypeA(const char *root)
+{
+    char path[4096];
+    struct statfs fs;
+    unix_path(root && *root ? root : ".", path, sizeof path);
+    while (statfs(path, &fs) != 0) {
+        char *slash = strrchr(path, '/');
+        if (!slash)
+            return 1; /* DRIVE_NO_ROOT_DIR */
+        slash[slash == path] = 0;
+    }
+    switch ((unsigned long)fs.f_type) {
+    case 0x6969: case 0x517B: case 0xFF534D42: case 0xFE534D42:
+        return 4; /* DRIVE_REMOTE: NFS, SMB, CIFS */
+    case 0x9660: case 0x15013346:
+        return 5; /* DRIVE_CDROM: ISO 9660, UDF */
+    case 0x01021994: case 0x858458F6:
+        return 6; /* DRIVE_RAMDISK: tmpfs, ramfs */
+    }
+    return 3; /* DRIVE_FIXED */
+}
+
+/* The language's English name (LOCALE_SENGLANGUAGE) of the user's locale; C counts as English. */
+int GetLocaleInfoA(int locale, int type, char *data, int size)
+{
+    const char *name = "English";
+    locale_t l = newlocale(LC_ALL_MASK, "", (locale_t)0);
+    if (l && *nl_langinfo_l(_NL_IDENTIFICATION_LANGUAGE, l))
+        name = nl_langinfo_l(_NL_IDENTIFICATION_LANGUAGE, l);
+    int n = snprintf(data, size, "%s", name) + 1;
+    if (l)
+        freelocale(l);
+    return type == 0x1001 && n <= size ? n : 0;
+}
+
+/* A key's value from an ini file's section (names ignore case), or the default. */
+int GetPrivateProfileStringA(const char *section, const char *key, const char *def, char *out,
+                             int size, const char *file)
+{
+    char line[4096], *value = NULL;
+    int in_section = 0;
+    FILE *f = fopen(unix_path(file, line, sizeof line), "r");
+    while (f && !value && fgets(line, sizeof line, f)) {
+        char *s = line, *end = line + strcspn(line, "\r\n");
+        *end = 0;
+        while (isspace((unsigned char)*s))
+            s++;
+        if (*s == '[') {
+            char *close = strchr(s, ']');
+            in_section = close && (size_t)(close - s - 1) == strlen(section) && strncasecmp(s + 1, section, strlen(section)) == 0;
+        } else if (in_section && strchr(s, '=')) {
+            char *eq = strchr(s, '='), *k_end = eq;
+            while (k_end > s && isspace((unsigned char)k_end[-1]))
+                k_end--;
+            if ((size_t)(k_end - s) == strlen(key) && strncasecmp(s, key, strlen(key)) == 0) {
+                for (value = eq + 1; isspace((unsigned char)*value); value++)
+                    ;
+                while (end > value && isspace((unsigned char)end[-1]))
+                    *--end = 0;
+            }
+        }
+    }
+    snprintf(out, size, "%s", value ? value : def ? def : "");
+    if (f)
+        fclose(f);
+    return (int)strlen(out);
 }
