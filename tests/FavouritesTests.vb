@@ -41,7 +41,9 @@ Public Class FavouritesTests
     <Fact>
     Public Sub StoreTakesAKBLinkAndFilesThatAreRenamedAndDeleted()
         AddLinkAndFiles()
-        Assert.Equal({"Fav1 Setup Guide", "H1 Notes", "H1 Checks"}, Contents())
+        Assert.True(mStore.AddBookFileToFav("", Server & "Docs/Alpha Books/SG/install.htm", "Loose page", 3))
+        Assert.Equal({"Fav1 Setup Guide", "H1 Notes", "H1 Checks", "Fav2 Loose page"}, Contents())
+        Assert.True(mStore.DeleteNode("Fav2"))
         Assert.True(mStore.RenameNode("Fav1@kb@Checks", "Daily checks"))
         Assert.True(mStore.RenameNode("Fav1", "My guide"))
         Assert.True(mStore.DeleteNode("Fav1@kb@Notes"))
