@@ -44,7 +44,9 @@ Public Class DynamicHelpTests
                      "<Heading><HName>P</HName><Heading><HName>Topic</HName></Heading></Heading></Heading></Heading></Book_Headings></Book_Master>")
         Const BROWSER As String = "Knowledge Builder - Microsoft Internet Explorer"
         Try
-            help.Launch("Content", "AB@kb@SG")
+            Using TestKB.AnsweringDialogs()
+                help.Launch("Content", "AB@kb@SG")
+            End Using
             Dim started As Date = Now
             While Not help.checkWindowExists(BROWSER) AndAlso Now < started.AddSeconds(30)
                 Threading.Thread.Sleep(200)
