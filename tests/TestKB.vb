@@ -7,6 +7,8 @@
 Public Module TestKB
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "KB_Tests_" & Process.GetCurrentProcess().Id) & Path.DirectorySeparatorChar
     Public ReadOnly Server As String = Root & "Server" & Path.DirectorySeparatorChar
+    ''' <summary>The client folder that the build lays, with its Bin and RC\DotNet folders.</summary>
+    Public ReadOnly Client As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../client")) & Path.DirectorySeparatorChar
     Public ReadOnly MyDocs As String = Root & "MyDocs" & Path.DirectorySeparatorChar
     Public Const Prefix As String = "Software\KB_Tests\"
     Private mReady As Boolean
@@ -46,8 +48,7 @@ Public Module TestKB
             locater.SetValue("", Prefix)
         End Using
         Using kb As RegistryKey = Registry.LocalMachine.CreateSubKey(Prefix & "PST\Knowledge Builder")
-            ' The client folder that the build lays, with its RC\DotNet string files.
-            kb.SetValue("Client", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../client")) & Path.DirectorySeparatorChar)
+            kb.SetValue("Client", Client)
             kb.SetValue("UNC", "")
             kb.SetValue("Server", Server)
             kb.SetValue("PDF", "")
@@ -59,7 +60,7 @@ Public Module TestKB
             Next
         End Using
         ' Dynamic help starts the browser stand-in by name, found on the PATH as in a user's session.
-        Environment.SetEnvironmentVariable("PATH", Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../client/Bin")) & ":" & Environment.GetEnvironmentVariable("PATH"))
+        Environment.SetEnvironmentVariable("PATH", Client & "Bin:" & Environment.GetEnvironmentVariable("PATH"))
         Registry.CurrentUser.DeleteSubKeyTree(Prefix, False)
         Using kb As RegistryKey = Registry.CurrentUser.CreateSubKey(Prefix & "PST\Knowledge Builder")
             kb.SetValue("User Server", "False")
