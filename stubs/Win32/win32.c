@@ -249,11 +249,9 @@ int GetDriveTypeA(const char *root)
 /* The language's English name (LOCALE_SENGLANGUAGE) of the user's locale; C counts as English. */
 int GetLocaleInfoA(int locale, int type, char *data, int size)
 {
-    const char *name = "English";
     locale_t l = newlocale(LC_ALL_MASK, "", (locale_t)0);
-    if (l && *nl_langinfo_l(_NL_IDENTIFICATION_LANGUAGE, l))
-        name = nl_langinfo_l(_NL_IDENTIFICATION_LANGUAGE, l);
-    int n = snprintf(data, size, "%s", name) + 1;
+    const char *name = l ? nl_langinfo_l(_NL_IDENTIFICATION_LANGUAGE, l) : "";
+    int n = snprintf(data, size, "%s", *name ? name : "English") + 1;
     if (l)
         freelocale(l);
     return type == 0x1001 && n <= size ? n : 0;
