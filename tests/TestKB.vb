@@ -47,6 +47,9 @@ Public Module TestKB
         Using locater As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\PST_Locater")
             locater.SetValue("", Prefix)
         End Using
+        Using dpi As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows NT\CurrentVersion\FontDPI")
+            dpi.SetValue("LogPixels", 96)
+        End Using
         Using kb As RegistryKey = Registry.LocalMachine.CreateSubKey(Prefix & "PST\Knowledge Builder")
             kb.SetValue("Client", Client)
             kb.SetValue("UNC", "")
