@@ -12,6 +12,7 @@ Public Class StartAppTests
             Using TestKB.AnsweringDialogs()
                 frm.ShowLinkedPage(sLink)
             End Using
+            Assert.Empty(TestKB.ClosedDialogs)
             Assert.Equal("Install the pump controller.", frm.Browser.PageText)
         End Using
     End Sub

@@ -77,11 +77,16 @@ Public Module TestKB
         End Using
     End Sub
 
+    ''' <summary>The titles of the message boxes that AnsweringDialogs closed, for a test that expects none.</summary>
+    Public ReadOnly ClosedDialogs As New List(Of String)
+
     ''' <summary>Answers the message boxes that a job shows while it runs, as a user would, by closing them.</summary>
     Public Function AnsweringDialogs() As IDisposable
         Dim timer As New Timer With {.Interval = 200}
+        ClosedDialogs.Clear()
         AddHandler timer.Tick, Sub(s, e)
                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
+                                       ClosedDialogs.Add(f.Text)
                                        f.Close()
                                    Next
                                End Sub

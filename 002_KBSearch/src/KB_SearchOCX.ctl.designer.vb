@@ -229,7 +229,7 @@ Partial Class KB_SearchOCX
         Me.lblAdvancedSearch.Location = New System.Drawing.Point(179, 45)
         Me.lblAdvancedSearch.Name = "lblAdvancedSearch"
         Me.lblAdvancedSearch.RightToLeft = System.Windows.Forms.RightToLeft.No
-        Me.lblAdvancedSearch.Size = New System.Drawing.Size(92, 12)
+        Me.lblAdvancedSearch.Size = New System.Drawing.Size(92, 17)
         Me.lblAdvancedSearch.TabIndex = 24
         Me.lblAdvancedSearch.Text = "Advanced Search"
         Me.lblAdvancedSearch.TextAlign = System.Drawing.ContentAlignment.TopRight

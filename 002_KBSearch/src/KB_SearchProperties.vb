@@ -1083,8 +1083,8 @@ ErrHandler:
             .FixedCols = 0
             .FixedRows = 1
 
-            .set_TextMatrix(0, 0, objResource.getString("str" + 141.ToString)) ' Book Set Searhing 
-            .set_TextMatrix(0, 1, objResource.getString("str" + 142.ToString)) ' Content Viewing 
+            .set_TextMatrix(0, 0, objResource.getString("str" + 142.ToString)) ' Content Viewing 
+            .set_TextMatrix(0, 1, objResource.getString("str" + 141.ToString)) ' Book Set Searhing 
             .set_TextMatrix(0, 2, objResource.getString("str" + 143.ToString)) ' Library Name 
             For lLoop = 1 To mlUBound
 
