@@ -15,6 +15,7 @@ Public Class DynamicHelpTests
         Assert.Contains("<HFile>Acme\FM100\calibrate.htm</HFile>", sBook)
         Assert.True(File.Exists(Server & "Docs/Dynamic Help/Devices/Acme/FM100/calibrate.htm"))
         Assert.False(Directory.Exists(Root & "Package"))
+        Assert.Contains(" L=""Devices@kb@Acme@kb@", File.ReadAllText(Server & "Docs/Dynamic Help/Search_Words/kb_titles.xml"))
         Dim manager As New KB_Search.KB_SearchManager With {.SearchString = "flowmeter", .SearchFlag = KB_Search.KB_SearchManager.enumSearchOptions.soMWSFindAny}
         manager.ExecuteSearch()
         Assert.Equal({"Dynamic Help:Devices\Acme\FM100\calibrate.htm"}, manager.SearchHitsColl.Cast(Of Object)().Select(Function(h) CStr(h.HitArea & ":" & h.KBLink)))

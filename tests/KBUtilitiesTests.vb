@@ -8,7 +8,7 @@ Public Class KBUtilitiesTests
     <Fact>
     Public Sub BooksetsAreListedByRank()
         Dim products As Collection = New CKBContentRepositories().GetAvailableProducts()
-        Assert.Equal(New String() {"Alpha Books", "Beta Books", "Dynamic Help"}, products.Cast(Of String)().ToArray())
+        Assert.Equal(New String() {"Knowledge Builder Tools", "Alpha Books", "Beta Books", "Dynamic Help"}, products.Cast(Of String)().ToArray())
     End Sub
 
     <Fact>
@@ -40,17 +40,17 @@ Public Class KBUtilitiesTests
             Assert.Equal("500", repositories.GetProjectRank("Gamma Books"))
             repositories.UpdateProjectRank("Gamma Books", "7")
             Assert.Equal("7", repositories.GetProjectRank("Gamma Books"))
-            Assert.Equal({"Gamma Books", "Alpha Books", "Beta Books", "Dynamic Help"}, repositories.GetRankSortedProducts().Cast(Of String)())
+            Assert.Equal({"Gamma Books", "Knowledge Builder Tools", "Alpha Books", "Beta Books", "Dynamic Help"}, repositories.GetRankSortedProducts().Cast(Of String)())
         Finally
             repositories.RemoveKBData("Gamma Books")
         End Try
-        Assert.Equal({"Alpha Books", "Beta Books", "Dynamic Help"}, repositories.GetAvailableProducts().Cast(Of String)())
+        Assert.Equal({"Knowledge Builder Tools", "Alpha Books", "Beta Books", "Dynamic Help"}, repositories.GetAvailableProducts().Cast(Of String)())
     End Sub
 
     <Fact>
     Public Sub BooksetNamesAndAcronymsAreExchanged()
         Dim repositories As New CKBContentRepositories()
-        Assert.Equal({"BB", "AB", "DH"}, repositories.GetAllKBAcros().Cast(Of String)())
+        Assert.Equal({"BB", "AB", "DH", "KBT"}, repositories.GetAllKBAcros().Cast(Of String)())
         Assert.Equal("AB", repositories.GetAcroNameForBookSet("Alpha Books"))
         Assert.Equal("Beta Books", repositories.GetBookSetNameForAcro("BB"))
         Assert.Equal("AB@kb@SG@kb@Install", repositories.replaceWithAcro("Alpha Books@kb@SG@kb@Install"))

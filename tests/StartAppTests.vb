@@ -28,3 +28,83 @@ Public Class StartAppTests
         End Using
     End Sub
 End Class
+
+''' <summary>The hit list's menu in the main window, on the hit "Installing" of a search for "pump".</summary>
+Public Class HitListMenuTests
+    Implements IDisposable
+    Private ReadOnly mWindow As StartApp.frmStartApp
+    Private ReadOnly mHits As KB_Search.CHitListView
+    Private ReadOnly mDialogs As IDisposable
+
+    <DllImport("libc")>
+    Private Shared Function dup(ByVal fd As Integer) As Integer
+    End Function
+
+    <DllImport("libc")>
+    Private Shared Function dup2(ByVal fd As Integer, ByVal fd2 As Integer) As Integer
+    End Function
+
+    Public Sub New()
+        TestKB.Ready()
+        If Directory.Exists(TestKB.MyDocs & "KB_Favorites") Then Directory.Delete(TestKB.MyDocs & "KB_Favorites", True)
+        mWindow = New StartApp.frmStartApp()
+        ' The start takes the test host's command line for a link and answers with messages.
+        Using TestKB.AnsweringDialogs()
+            mWindow.Show()
+        End Using
+        mDialogs = TestKB.AnsweringDialogs()
+        Dim search As KB_Search.KB_SearchOCX = Descendants(mWindow).OfType(Of KB_Search.KB_SearchOCX)().Single()
+        search.SearchString("pump")
+        mHits = Descendants(search).OfType(Of KB_Search.CHitListView)().Single()
+        mHits.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = "Installing").Selected = True
+    End Sub
+
+    Private Shared Function Descendants(ByVal parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Descendants(c)))
+    End Function
+
+    <Fact>
+    Public Sub CopyReferenceLinkCopiesTheHitsLink()
+        mHits.mnuCopyReferenceLink_Click(Nothing, EventArgs.Empty)
+        Assert.Empty(TestKB.ClosedDialogs)
+        Assert.Equal("AB@kb@SG@kb@Install", Clipboard.GetText())
+    End Sub
+
+    <Fact>
+    Public Sub AddToFavoritesAddsTheHitToTheStoreOnce()
+        mHits.mnuAddToFavorites_Click(Nothing, EventArgs.Empty)
+        Assert.Empty(TestKB.ClosedDialogs)
+        Assert.Contains(">AB@kb@SG@kb@Install</Book_File>", File.ReadAllText(TestKB.MyDocs & "KB_Favorites/KB_TOC.xml"))
+        mHits.mnuAddToFavorites_Click(Nothing, EventArgs.Empty)
+        Assert.Single(TestKB.ClosedDialogs)
+    End Sub
+
+    <Fact>
+    Public Sub PrintHandsThePageToThePrintProgram()
+        Dim sPrinted As String = TestKB.Root & "printed.txt"
+        Using printed As New FileStream(sPrinted, FileMode.Create)
+            Dim iOut As Integer = dup(1)
+            dup2(CInt(printed.SafeFileHandle.DangerousGetHandle()), 1)
+            mHits.mnuPrint_Click(Nothing, EventArgs.Empty)
+            dup2(iOut, 1)
+        End Using
+        Dim started As Date = Now
+        While Not File.ReadAllText(sPrinted).Contains("Install the pump controller.") AndAlso Now < started.AddSeconds(30)
+            Threading.Thread.Sleep(200)
+        End While
+        Assert.Empty(TestKB.ClosedDialogs)
+        Assert.Contains("Install the pump controller.", File.ReadAllText(sPrinted))
+    End Sub
+
+    <Fact>
+    Public Sub HelpShowsTheSearchTabHelpPage()
+        mHits.mnuHelp_Click(Nothing, EventArgs.Empty)
+        Assert.Empty(TestKB.ClosedDialogs)
+        Assert.Equal("Type the words to find.", mWindow.Browser.PageText)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        mDialogs.Dispose()
+        mWindow.Dispose()
+    End Sub
+End Class

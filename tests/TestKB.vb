@@ -20,6 +20,7 @@ Public Module TestKB
               "<KB><KB_Name AddDate=""1/2/2020"" Rank=""1"">Beta Books</KB_Name><KB_Location>Docs\Beta Books</KB_Location><KB_Acro>BB</KB_Acro></KB>" &
               "<KB><KB_Name AddDate=""1/1/2020"" Rank=""2"">Alpha Books</KB_Name><KB_Location>Docs\Alpha Books</KB_Location><KB_Acro>AB</KB_Acro></KB>" &
               "<KB><KB_Name AddDate=""1/1/2020"" Rank=""0"">Dynamic Help</KB_Name><KB_Location>Docs\Dynamic Help</KB_Location><KB_Acro>DH</KB_Acro></KB>" &
+              "<KB><KB_Name AddDate=""1/1/2019"" Rank=""3"">Knowledge Builder Tools</KB_Name><KB_Location>Docs\Knowledge Builder Tools</KB_Location><KB_Acro>KBT</KB_Acro></KB>" &
               "</KBs></KB_Selection_List>")
         Write("Docs/Alpha Books/KB_TOC.xml", "<KB_Master><KB><KB_Categories><KB_Category>Guides</KB_Category></KB_Categories></KB>" &
               "<KB_Books><Book><Book_Name>Setup Guide</Book_Name><Book_Key>SG</Book_Key><Book_Acro>SG</Book_Acro>" &
@@ -29,6 +30,12 @@ Public Module TestKB
               "<Book_Headings><Heading level=""H1"" type=""htm""><HName FLinkValue=""Install"">Installing</HName><HFile>install.htm</HFile>" &
               "<Heading level=""H2"" type=""htm""><HName>Checks</HName><HFile>checks.htm</HFile></Heading></Heading></Book_Headings></Book_Master>")
         Write("Docs/Alpha Books/SG/install.htm", "<html><body>Install the pump controller.</body></html>")
+        Write("Docs/Knowledge Builder Tools/KB_TOC.xml", "<KB_Master><KB_Books><Book><Book_Name>Help</Book_Name><Book_Key>KB_Help</Book_Key><Book_Acro>KB_Help</Book_Acro>" &
+              "<Book_Folder>KB_Help</Book_Folder><Book_File>KB_Help.xml</Book_File></Book></KB_Books></KB_Master>")
+        Write("Docs/Knowledge Builder Tools/KB_Help/KB_Help.xml", "<Book_Master><Book_Headings><Heading level=""H1""><HName>Using Search Tab</HName><HFile>search.htm</HFile></Heading></Book_Headings></Book_Master>")
+        Write("Docs/Knowledge Builder Tools/KB_Help/search.htm", "<html><body>Type the words to find.</body></html>")
+        Write("Docs/Knowledge Builder Tools/Search_Words/kb_master.xml", "<KeyWords/>")
+        Write("Docs/Knowledge Builder Tools/Search_Words/kb_titles.xml", "<FileTitlesLink/>")
         Write("Docs/Beta Books/KB_TOC.xml", "<KB_Master><KB_Books/></KB_Master>")
         Write("Docs/Dynamic Help/KB_TOC.xml", "<KB_Master><KB><KB_Categories/></KB><KB_Books/></KB_Master>")
         Write("Docs/Dynamic Help/Search_Words/kb_master.xml", "<KeyWords/>")
@@ -40,9 +47,9 @@ Public Module TestKB
         Write("Docs/Beta Books/Search_Words/P/PU.XML", "<SearchList><SrchItem word=""pump""><ItemNode t_hits=""1"">BG\pump.htm</ItemNode></SrchItem></SearchList>")
         Write("Docs/Alpha Books/Search_Words/kb_master.xml", "<KeyWords><Keyword word=""pump""/><Keyword word=""valve""/></KeyWords>")
         Write("Docs/Beta Books/Search_Words/kb_master.xml", "<KeyWords><Keyword word=""pump""/><Keyword word=""pumping""/></KeyWords>")
-        Write("Docs/Alpha Books/Search_Words/kb_titles.xml", "<FileTitlesLink><FT F=""SG\install.htm"" T=""Installing"" L=""AB@kb@SG@kb@Install""/>" &
-              "<FT F=""SG\checks.htm"" T=""Checks"" L=""AB@kb@SG@kb@Checks""/></FileTitlesLink>")
-        Write("Docs/Beta Books/Search_Words/kb_titles.xml", "<FileTitlesLink><FT F=""BG\pump.htm"" T=""Pump basics"" L=""BB@kb@BG""/></FileTitlesLink>")
+        Write("Docs/Alpha Books/Search_Words/kb_titles.xml", "<FileTitlesLink><FT F=""SG\install.htm"" T=""Installing"" L=""SG@kb@Install""/>" &
+              "<FT F=""SG\checks.htm"" T=""Checks"" L=""SG@kb@Checks""/></FileTitlesLink>")
+        Write("Docs/Beta Books/Search_Words/kb_titles.xml", "<FileTitlesLink><FT F=""BG\pump.htm"" T=""Pump basics"" L=""BG""/></FileTitlesLink>")
 
         Using locater As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\PST_Locater")
             locater.SetValue("", Prefix)

@@ -38,6 +38,8 @@ Friend Class frmStartApp
         ' The page view has no frames, so pages open in it whole.
         mSearch.TargetFrame = vbNullString
         mSearch.InitialLoad()
+        ' The favourites store that Add to Favorites fills (the larger program's favourites pane creates it there).
+        Call New KB_Utilities.CFavOCXRepository().AddNewUser()
         ShowLinkedPage(Command())
     End Sub
 
@@ -78,7 +80,11 @@ Friend Class frmStartApp
         Dim objReader As New Interop.MSXML2.SAXXMLReader40Class
         objReader.contentHandler = New clsCHandlerBookImpl
         gstrParseText = sLink
-        objReader.parseURL(sBookFile)
+        Try
+            objReader.parseURL(sBookFile)
+        Catch ex As Exception
+            Return Nothing ' no book file under the link's first two parts
+        End Try
         Return gstrParseText
     End Function
 

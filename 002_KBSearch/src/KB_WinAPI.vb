@@ -71,10 +71,10 @@ Module KB_WinAPI
         Return 1
     End Function
 
-    ''' <summary>Starts the file with its parameters; above 32 when it started, 2 when it could not be found.</summary>
+    ''' <summary>Starts the file (a Windows path: "\" stands for the folder separator) with its parameters; above 32 when it started, 2 when it could not be found.</summary>
     Public Function ShellExecute(ByVal hwnd As Integer, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Integer) As Integer
         Try
-            Process.Start(New ProcessStartInfo(lpFile.Trim(), lpParameters) With {.UseShellExecute = True, .WorkingDirectory = lpDirectory})
+            Process.Start(New ProcessStartInfo(lpFile.Trim().Replace("\"c, IO.Path.DirectorySeparatorChar), lpParameters) With {.UseShellExecute = True, .WorkingDirectory = lpDirectory})
             Return 42
         Catch ex As Exception
             Return 2

@@ -24,7 +24,6 @@ Public Class clsWordRetriever
     ''' </summary>
     Public Sub mGet_Words(ByVal iSourceType As Integer, ByVal iStartLevel As Integer, ByVal sTOCPath As String, ByVal sKBFolder As String, ByVal sXPath As String)
         Dim sIndex As String = sKBFolder & "Search_Words\"
-        Dim sKB As String = IO.Path.GetFileName(sKBFolder.TrimEnd("\"c, "/"c))
         Dim objTOC As New XmlDocument
         objTOC.Load(sTOCPath)
         For Each objBook As XmlNode In objTOC.SelectNodes("KB_Master/KB_Books/Book")
@@ -36,7 +35,7 @@ Public Class clsWordRetriever
             For Each objTop As XmlNode In objBookDoc.SelectNodes(sXPath)
                 For Each objPage As XmlNode In objTop.SelectNodes(".//Heading[HFile]")
                     Dim sLink As String = sFolder & "\" & objPage.SelectSingleNode("HFile").InnerText
-                    Dim sAcroLink As String = sKB & "@kb@" & objBook.SelectSingleNode("Book_Acro").InnerText
+                    Dim sAcroLink As String = objBook.SelectSingleNode("Book_Acro").InnerText
                     For Each objName As XmlNode In objPage.SelectNodes("ancestor-or-self::Heading/HName")
                         sAcroLink &= "@kb@" & objName.InnerText
                     Next
