@@ -32,8 +32,9 @@ Friend Class clsCHandlerBookImpl
             If mbLinkFound = True Then
                 If rstrQName = "HFile" Then
                     mbHFile = True
-                    If vobjAttributes.length >= 1 Then mstrAttValue = vobjAttributes.getValue(0)
-                    If vobjAttributes.length = 0 Then
+                    If vobjAttributes.length >= 1 Then
+                        mstrAttValue = vobjAttributes.getValue(0)
+                    Else
                         mstrAttValue = Nothing
                     End If
                     ' Only the first HFile after a match is flagged.
