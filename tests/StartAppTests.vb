@@ -48,12 +48,15 @@ Public Class HitListMenuTests
         TestKB.Ready()
         If Directory.Exists(TestKB.MyDocs & "KB_Favorites") Then Directory.Delete(TestKB.MyDocs & "KB_Favorites", True)
         mWindow = New StartApp.frmStartApp()
-        ' The start takes the test host's command line for a link and answers with messages.
-        Using TestKB.AnsweringDialogs()
+        Dim search As KB_Search.KB_SearchOCX = Descendants(mWindow).OfType(Of KB_Search.KB_SearchOCX)().Single()
+        Dim keywords As ListView = Descendants(search).OfType(Of KB_Search.CKeywordsView)().Single().Controls.OfType(Of ListView)().Single()
+        ' The start takes the test host's command line for a link and answers with messages. They are
+        ' answered once the keyword list has loaded on its own thread, so that, as on a user's start,
+        ' nothing else reads the registry meanwhile.
+        Using TestKB.AnsweringDialogs(Function() keywords.Items.Count > 0)
             mWindow.Show()
         End Using
         mDialogs = TestKB.AnsweringDialogs()
-        Dim search As KB_Search.KB_SearchOCX = Descendants(mWindow).OfType(Of KB_Search.KB_SearchOCX)().Single()
         search.SearchString("pump")
         mHits = Descendants(search).OfType(Of KB_Search.CHitListView)().Single()
         mHits.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = "Installing").Selected = True

@@ -411,7 +411,8 @@ Partial Public Class CKeywordsView
     Public Sub AddKeyWords()
         Try
             Call LoadKeywords()
-            Call addtoListView()
+            ' The list is filled on the thread that owns the control, as Windows Forms requires.
+            BeginInvoke(New MethodInvoker(AddressOf addtoListView))
         Catch exError As Exception
             MsgBox(exError.Message, , "KB_Search :: CKeywordsView " & System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try
