@@ -49,14 +49,22 @@ Public Class HitListMenuTests
         If Directory.Exists(TestKB.MyDocs & "KB_Favorites") Then Directory.Delete(TestKB.MyDocs & "KB_Favorites", True)
         mWindow = New StartApp.frmStartApp()
         Dim search As KB_Search.KB_SearchOCX = Descendants(mWindow).OfType(Of KB_Search.KB_SearchOCX)().Single()
-        Dim keywords As ListView = Descendants(search).OfType(Of KB_Search.CKeywordsView)().Single().Controls.OfType(Of ListView)().Single()
-        ' The start takes the test host's command line for a link and answers with messages. They are
-        ' answered once the keyword list has loaded on its own thread, so that, as on a user's start,
-        ' nothing else reads the registry meanwhile.
-        Using TestKB.AnsweringDialogs(Function() keywords.Items.Count > 0)
+        Dim keywordsView As KB_Search.CKeywordsView = Descendants(search).OfType(Of KB_Search.CKeywordsView)().Single()
+        Dim keywords As ListView = keywordsView.Controls.OfType(Of ListView)().Single()
+        ' The start takes the test host's command line for a link and answers with messages. The
+        ' keyword list, which loads on its own thread once shown, is held back until the start and the
+        ' window's activation are over, and then loads while the window waits, as on a user's start.
+        keywordsView.Visible = False
+        Using TestKB.AnsweringDialogs()
             mWindow.Show()
         End Using
         mDialogs = TestKB.AnsweringDialogs()
+        Dim started As Date = Now
+        While keywords.Items.Count = 0 AndAlso Now < started.AddSeconds(30)
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+            keywordsView.Visible = Now > started.AddSeconds(0.5)
+        End While
         search.SearchString("pump")
         mHits = Descendants(search).OfType(Of KB_Search.CHitListView)().Single()
         mHits.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = "Installing").Selected = True

@@ -87,16 +87,11 @@ Public Module TestKB
     ''' <summary>The titles of the message boxes that AnsweringDialogs closed, for a test that expects none.</summary>
     Public ReadOnly ClosedDialogs As New List(Of String)
 
-    ''' <summary>
-    ''' Answers the message boxes that a job shows while it runs, as a user would, by closing them;
-    ''' once <paramref name="ready"/> holds when one is given, or after 30 seconds.
-    ''' </summary>
-    Public Function AnsweringDialogs(Optional ByVal ready As Func(Of Boolean) = Nothing) As IDisposable
+    ''' <summary>Answers the message boxes that a job shows while it runs, as a user would, by closing them.</summary>
+    Public Function AnsweringDialogs() As IDisposable
         Dim timer As New Timer With {.Interval = 200}
-        Dim started As Date = Now
         ClosedDialogs.Clear()
         AddHandler timer.Tick, Sub(s, e)
-                                   If ready IsNot Nothing AndAlso Not ready() AndAlso Now < started.AddSeconds(30) Then Return
                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
                                        ClosedDialogs.Add(f.Text)
                                        f.Close()
