@@ -5,15 +5,17 @@ Public Class StartAppTests
     End Sub
 
     <Theory>
-    <InlineData("Alpha Books@kb@SG@kb@Install")>
-    <InlineData("AB.SG.Installing")>
-    Public Sub MainWindowShowsThePageOfALink(ByVal sLink As String)
+    <InlineData("Alpha Books@kb@SG@kb@Install", "Install the pump controller.")>
+    <InlineData("AB.SG.Installing", "Install the pump controller.")>
+    <InlineData("AB.SG.Wiring [2.1]", "Wire the pump controller.")>
+    <InlineData("AB.SG. .Installing", "Install the pump controller.")>
+    Public Sub MainWindowShowsThePageOfALink(ByVal sLink As String, ByVal sText As String)
         Using frm As New StartApp.frmStartApp()
             Using TestKB.AnsweringDialogs()
                 frm.ShowLinkedPage(sLink)
             End Using
             Assert.Empty(TestKB.ClosedDialogs)
-            Assert.Equal("Install the pump controller.", frm.Browser.PageText)
+            Assert.Equal(sText, frm.Browser.PageText)
         End Using
     End Sub
 

@@ -24,6 +24,8 @@ Friend Class clsCHandlerBookImpl
                 If vobjAttributes.length >= 1 Then
                     ' The first attribute of HName is kept as a second place to look for a piece.
                     mstrFlinkValue = vobjAttributes.getValue(0)
+                Else
+                    mstrFlinkValue = Nothing
                 End If
             Else
                 mbstrParse = False
@@ -99,10 +101,11 @@ Friend Class clsCHandlerBookImpl
                                     mbLinkFound = True
                                     Exit While
                                 Else
-                                    ' This is the last piece. The index is not advanced past
-                                    ' mintCount.
+                                    ' This is the last piece. The index moves past mintCount,
+                                    ' which marks the link as complete.
                                     If mintarrsArrLinkCount = mintCount Then
                                         mbLinkFound = True
+                                        mintarrsArrLinkCount = mintarrsArrLinkCount + 1
                                         If Left(strTempFullName, 1) = "." Then
                                             mstrLinkParsed = mstrLinkParsed + strTempFullName
                                         Else
@@ -127,6 +130,9 @@ Friend Class clsCHandlerBookImpl
                                 Exit While
                             End If
                             
+                        Else
+                            ' A blank piece is skipped, as the split drops empty ones.
+                            mintarrsArrLinkCount = mintarrsArrLinkCount + 1
                         End If
                     Else
                         Exit While
@@ -263,6 +269,8 @@ Friend Class clsCHandlerBookImpl
                                     End If
 
                                     Do While arrsTemp(lintCount1 + 1) = "$##$"
+                                        ' A marked last slot has nothing after it to shift in.
+                                        If lintCount1 + 1 = lintUbound Then arrsTemp(lintUbound) = vbNullString
                                         For lintCount3 = lintCount1 + 1 To lintUbound - 1
                                             arrsTemp(lintCount3) = arrsTemp(lintCount3 + 1)
                                             arrsTemp(lintCount3 + 1) = vbNullString

@@ -44,8 +44,8 @@ Friend Class frmExperionPKSSplashScreen
 	Private Shared m_InitializingDefInstance As Boolean
 #End Region
 
-	Private Declare Function OpenIcon Lib "user32"  (ByVal hwnd As Long) As Long
-	Private Declare Function SetForegroundWindow Lib "user32"  (ByVal hwnd As Long) As Long
+	Private Declare Function OpenIcon Lib "user32"  (ByVal hwnd As Integer) As Integer
+	Private Declare Function SetForegroundWindow Lib "user32"  (ByVal hwnd As Integer) As Integer
 	Private Declare Function FindWindow Lib "user32" Alias "FindWindowA" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpClassName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpWindowName As String) As Integer
 
 	Private Const HWND_TOPMOST As Short = -1
