@@ -17,8 +17,30 @@ Public Class KBSearchTests
     <InlineData("pump valve", KB_SearchManager.enumSearchOptions.soMWSFindAny, "Alpha Books:SG\install.htm:3|Alpha Books:SG\checks.htm:3|Beta Books:BG\pump.htm:1")>
     <InlineData("Pump", KB_SearchManager.enumSearchOptions.soMWSFindAny Or KB_SearchManager.enumSearchOptions.soMatchCase, "")>
     <InlineData("PUMP", KB_SearchManager.enumSearchOptions.soMWSFindAny, "Alpha Books:SG\install.htm:3|Alpha Books:SG\checks.htm:1|Beta Books:BG\pump.htm:1")>
+    <InlineData("""pump valve""", KB_SearchManager.enumSearchOptions.soMWSFindAny, "Alpha Books:SG\checks.htm:1")>
     Public Sub ExecuteSearchFindsTheHitsOfTheWords(ByVal sWords As String, ByVal eFlags As KB_SearchManager.enumSearchOptions, ByVal sExpected As String)
         Assert.Equal(sExpected.Split({"|"c}, StringSplitOptions.RemoveEmptyEntries).OrderBy(Function(s) s), Search(sWords, eFlags).OrderBy(Function(s) s))
+    End Sub
+
+    <Theory>
+    <InlineData("a valve")>
+    <InlineData("valve a")>
+    Public Sub NoiseWordsAreLeftOutOfTheSearch(ByVal sWords As String)
+        KB_General.GNGetNoiseWordsArray()
+        KB_General.gbRemoveNoiseWord = True
+        Try
+            Assert.Equal({"Alpha Books:SG\checks.htm:2"}, Search(sWords, KB_SearchManager.enumSearchOptions.soMWSFindAll))
+        Finally
+            KB_General.gbRemoveNoiseWord = False
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub IndexHandlerKeepsTheLinksOfEachWord()
+        Dim handler As New CIndexContentHandler()
+        Assert.Equal(4, handler.FindWords({"pump", "valve"}, New String() {}))
+        Assert.Equal(3, handler("pump").Count)
+        Assert.Equal(1, handler("valve").Count)
     End Sub
 
     <Fact>
@@ -35,6 +57,9 @@ Public Class KBSearchTests
         view.addtoListView()
         Dim list As ListView = view.Controls.OfType(Of ListView)().Single()
         Assert.Equal({"pump", "pumping"}, list.Items.Cast(Of ListViewItem)().Take(2).Select(Function(i) i.Text))
+        ' A word before every keyword starts the list at the first.
+        Assert.False(view.SetSearchString("aaa", False))
+        Assert.Equal(0, KB_General.giTopIndex)
     End Sub
 
     <Fact>

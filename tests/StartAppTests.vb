@@ -35,6 +35,7 @@ End Class
 Public Class HitListMenuTests
     Implements IDisposable
     Private ReadOnly mWindow As StartApp.frmStartApp
+    Private ReadOnly mSearch As KB_Search.KB_SearchOCX
     Private ReadOnly mHits As KB_Search.CHitListView
     Private ReadOnly mDialogs As IDisposable
 
@@ -50,7 +51,8 @@ Public Class HitListMenuTests
         TestKB.Ready()
         If Directory.Exists(TestKB.MyDocs & "KB_Favorites") Then Directory.Delete(TestKB.MyDocs & "KB_Favorites", True)
         mWindow = New StartApp.frmStartApp()
-        Dim search As KB_Search.KB_SearchOCX = Descendants(mWindow).OfType(Of KB_Search.KB_SearchOCX)().Single()
+        mSearch = Descendants(mWindow).OfType(Of KB_Search.KB_SearchOCX)().Single()
+        Dim search As KB_Search.KB_SearchOCX = mSearch
         Dim keywordsView As KB_Search.CKeywordsView = Descendants(search).OfType(Of KB_Search.CKeywordsView)().Single()
         Dim keywords As ListView = keywordsView.Controls.OfType(Of ListView)().Single()
         ' The start takes the test host's command line for a link and answers with messages. The
@@ -75,6 +77,49 @@ Public Class HitListMenuTests
     Private Shared Function Descendants(ByVal parent As Control) As IEnumerable(Of Control)
         Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Descendants(c)))
     End Function
+
+    Private Function Row(ByVal sTitle As String) As ListViewItem
+        Return mHits.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().Single(Function(i) i.Text = sTitle)
+    End Function
+
+    <Fact>
+    Public Sub OpeningAHitShowsItOnceWithTheWordsHighlighted()
+        Dim iLoads As Integer
+        AddHandler mWindow.Browser.DocumentComplete, Sub() iLoads += 1
+        ' The selected row is opened by a click on the list.
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(mHits.Controls.OfType(Of ListView)().Single(), {EventArgs.Empty})
+        Assert.Empty(TestKB.ClosedDialogs)
+        Assert.Equal(1, iLoads)
+        Assert.Equal("Install the pump controller.", mWindow.Browser.PageText)
+        Dim document As mshtml.HTMLDocument = mWindow.Browser.Document
+        Assert.Equal({"12:4"}, document.Highlights.Select(Function(s) s(0) & ":" & s(1)))
+    End Sub
+
+    <Fact>
+    Public Sub TooltipNamesTheBookOfTheHitUnderThePointer()
+        Dim list As ListView = mHits.Controls.OfType(Of ListView)().Single()
+        Dim bounds As Rectangle = Row("Checks").Bounds
+        Cursor.Position = list.PointToScreen(New Point(bounds.Left + 5, bounds.Top + bounds.Height \ 2))
+        Dim started As Date = Now
+        While Row("Checks").ToolTipText = "" AndAlso Now < started.AddSeconds(5)
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        End While
+        Assert.Empty(TestKB.ClosedDialogs)
+        Assert.Equal("Setup Guide", Row("Checks").ToolTipText)
+    End Sub
+
+    <Fact>
+    Public Sub RefusedPartialSearchKeepsTheTypedText()
+        mSearch.MultiWordSearch = KB_Search.KB_SearchOCX.enumMultiWordSearchOption.mwsPartial
+        Try
+            mSearch.SearchString("pu")
+            Assert.Single(TestKB.ClosedDialogs)
+            Assert.Equal("pu", Descendants(mSearch).OfType(Of ComboBox)().Single(Function(c) c.Name = "ComboSearch").Text)
+        Finally
+            mSearch.MultiWordSearch = KB_Search.KB_SearchOCX.enumMultiWordSearchOption.mwsFindAll
+        End Try
+    End Sub
 
     <Fact>
     Public Sub CopyReferenceLinkCopiesTheHitsLink()

@@ -32,6 +32,8 @@ Public Module TestKB
               "<Heading level=""H1"" type=""htm""><HName>Wiring [2.1]</HName><HFile>wiring.htm</HFile></Heading></Book_Headings></Book_Master>")
         Write("Docs/Alpha Books/SG/install.htm", "<html><body>Install the pump controller.</body></html>")
         Write("Docs/Alpha Books/SG/wiring.htm", "<html><body>Wire the pump controller.</body></html>")
+        Write("Docs/Alpha Books/SG/checks.htm", "<html><body>Check the pump valve.</body></html>")
+        Write("Docs/KB_NoiseWords.xml", "<WORDS><WORD>a</WORD></WORDS>")
         Write("Docs/Knowledge Builder Tools/KB_TOC.xml", "<KB_Master><KB_Books><Book><Book_Name>Help</Book_Name><Book_Key>KB_Help</Book_Key><Book_Acro>KB_Help</Book_Acro>" &
               "<Book_Folder>KB_Help</Book_Folder><Book_File>KB_Help.xml</Book_File></Book></KB_Books></KB_Master>")
         Write("Docs/Knowledge Builder Tools/KB_Help/KB_Help.xml", "<Book_Master><Book_Headings><Heading level=""H1""><HName>Using Search Tab</HName><HFile>search.htm</HFile></Heading></Book_Headings></Book_Master>")

@@ -246,7 +246,7 @@ Public Class CHitHighlight
 				' The ForeColor command below goes to the document and colors whatever is
 				' selected, so the hit must be selected first and the two calls must stay in this
 				' order.
-				objRange.execCommand(msEXEC_CMD_SELECTALL, True)
+				objRange.select()
 				objDocument.execCommand(msEXEC_CMD_FORECOLOR, True, miColor)
 				' Moving the range to its end makes the next findText start after this hit;
 				' without it the same hit would be found again and the loop would never end.

@@ -110,7 +110,7 @@ Public Class CHitListView
         Dim robjHitInfo As CSearchHitInfo
         Dim objRepository As KB_Utilities.CRepositoryStructure
         Dim clsGeneral As New KB_GeneralTasks.CTasks
-        Dim litemSel As MSComctlLib.ListItem
+        Dim litemSel As ListViewItem
         Dim mptCursorPos As KB_WinAPI.POINTAPI
         Dim bRetValue As Boolean
         Try
@@ -127,7 +127,7 @@ Public Class CHitListView
 
             If KB_WinAPI.ScreenToClient(lstResultView.Handle.ToInt64, mptCursorPos) <> 1 Then Exit Sub
 
-            litemSel = lstResultView.GetChildAtPoint(New Point(PixelsToTwipsX(mptCursorPos.X), PixelsToTwipsY(mptCursorPos.Y)))
+            litemSel = lstResultView.GetItemAt(mptCursorPos.X, mptCursorPos.Y)
 
             If litemSel Is Nothing Then Exit Sub
 
@@ -196,10 +196,10 @@ Public Class CHitListView
                     Cursor.Current = Cursors.Default
                 End If
 
-                ' iRetValue stays 0 when no client path is set, so message 2060 is also shown in
-                ' that case.
-                If iRetValue = 0 Then
-                    MsgBox(2060, MsgBoxStyle.Information)
+                ' ShellExecute returns 32 or less when it fails. iRetValue stays 0 when no client
+                ' path is set, so message 2060 is also shown in that case.
+                If iRetValue <= 32 Then
+                    MsgBox(KB_General.GNGetResString(2060), MsgBoxStyle.Information)
                 End If
             End If
         Catch exp As Exception
@@ -210,16 +210,12 @@ Public Class CHitListView
 
 #Region "User Control Events"
     ''' <summary>
-    ''' Builds the context menu in code and hooks up its handlers, then sets the default column
+    ''' Builds the context menu in code from the control's menu items, then sets the default column
     ''' widths and flags.
     ''' </summary>
     Private Sub UserControl_Initialize()
         Try
             Dim popupMenu As ContextMenu
-            Dim mnuPrint As MenuItem
-            Dim mnuAddToFavorites As MenuItem
-            Dim mnuCopyReferenceLink As MenuItem
-            Dim mnuHelp As MenuItem
             Dim mnuSep3 As MenuItem
             Dim columns As ListView.ColumnHeaderCollection
 
@@ -236,11 +232,8 @@ Public Class CHitListView
             popupMenu.MenuItems.Add(mnuCopyReferenceLink)
             popupMenu.MenuItems.Add(mnuHelp)
 
-            AddHandler mnuPrint.Click, AddressOf mnuPrint_Click
-            AddHandler mnuAddToFavorites.Click, AddressOf mnuAddToFavorites_Click
-            AddHandler mnuCopyReferenceLink.Click, AddressOf mnuCopyReferenceLink_Click
-            AddHandler mnuHelp.Click, AddressOf mnuHelp_Click
-
+            ' The items are the control's own, so their Handles clauses answer the clicks and
+            ' UpdateMenus turns them on and off.
             Me.ContextMenu = popupMenu
 
             mbGroupByRelease = False
@@ -964,7 +957,9 @@ Handler:
         Try
             If e.Button = MouseButtons.Right Then
                 ' e.X and e.Y are relative to the list. Resize places the list at 0,0, so they
-                ' also hold for the control, and the menu opens 20 pixels below the click.
+                ' also hold for the control, and the menu opens 20 pixels below the click. Its
+                ' items follow the row under the click.
+                UpdateMenus()
                 Me.ContextMenu.Show(Me, New Point(e.X, e.Y + 20))
             End If
         Catch exp As Exception
@@ -1061,8 +1056,8 @@ Handler:
         Set(ByVal bNewValue As Boolean)
             Try
 
-                If Not lstResultView.GridLines Then
-                    lstResultView.GridLines = True
+                If lstResultView.GridLines <> bNewValue Then
+                    lstResultView.GridLines = bNewValue
                     lstResultView.Refresh()
                 End If
             Catch exp As Exception

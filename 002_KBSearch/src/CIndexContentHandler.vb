@@ -55,6 +55,7 @@ Public Class CIndexContentHandler
     Private mlngWordsToSearch As Integer
 
     Private mstrPartialWord As String
+    Private msItemNodeLink As String
 
     Private Sub Class_Initialize_Renamed()
         Try
@@ -201,8 +202,10 @@ Public Class CIndexContentHandler
             sKey = GNKey(objHitInfo)
 
             ' A link already stored for this word and area gets the new hits added, e.g. 3 stored
-            ' plus 2 now gives 5.
+            ' plus 2 now gives 5. The stored entry leaves first, so the sum is inserted at its
+            ' place in the order.
             iHits = GetCombinedHitCount(sKey, iHits)
+            If mcolWordResult.Contains(sKey) Then mcolWordResult.Remove(sKey)
             objHitInfo.Hits = iHits
             iInsertPos = FindInsertPosition(iHits)
             If mcolWordResult.Count = 0 Then
@@ -488,10 +491,11 @@ L0:
             Next
             For iArr1 = 1 To iArrSortedWordsInd
                 If mcolWords.Count = 0 Then
-                    mcolWords.Add(colHitCount(iArr1), WordKey(arrsSortedWords(iArr1 - 1)))
+                    mcolWords.Add(colHitCount(iArr1), WordKey(arrsSortedWords(iArrSortedWordsInd - iArr1)))
                 Else
-                    ' Adding after item iArr1 - 1 keeps the order of colHitCount.
-                    mcolWords.Add(colHitCount(iArr1), WordKey(arrsSortedWords(iArr1 - 1)), , iArr1 - 1)
+                    ' Adding after item iArr1 - 1 keeps the order of colHitCount, which holds the
+                    ' words in the reverse order of arrsSortedWords.
+                    mcolWords.Add(colHitCount(iArr1), WordKey(arrsSortedWords(iArrSortedWordsInd - iArr1)), , iArr1 - 1)
                 End If
             Next
 
@@ -702,6 +706,7 @@ L0:
                 If IsNumeric(sTempHits) Then
                     miHits = CType(sTempHits, Integer)
                     mbReadItemNodeChar = True
+                    msItemNodeLink = Nothing
                 End If
             End If
         Catch objException As Exception
@@ -760,6 +765,7 @@ L0:
                     msCurSearchWord = marrsSortedWords(mlngSearchIndex + mlngSearchWordsRead)
                 End If
             ElseIf StrComp(strLocalName, msTAG_ITEMNODE) = 0 Then
+                If mbReadItemNodeChar Then AddToResultColl(msItemNodeLink, miHits)
                 mbReadItemNodeChar = False
             End If
         Catch objException As Exception
@@ -774,11 +780,10 @@ L0:
         'under the mcolSearchWordResult object
         'against its search word
         Try
-            ' The element text is the link. miHits is cleared after use, so a second characters
-            ' call within the same node adds its text with 0 hits.
+            ' The element text is the link. It may come in several calls, so it is gathered here
+            ' and added at the end of the node.
             If mbWordFound And mbReadItemNodeChar Then
-                AddToResultColl(strChars, miHits)
-                miHits = 0
+                msItemNodeLink = msItemNodeLink & strChars
             End If
         Catch objException As Exception
             MessageBox.Show(objException.Message, System.Reflection.MethodBase.GetCurrentMethod().Name)
@@ -931,7 +936,7 @@ L0:
                 End If
             Next
             'Now evaluate the new lngPerDone.
-            lngTotalKBs = lngTotalKBs + mlngSearchCount
+            lngTotalKBs = lngTotalKBs + mlngSearchCount * colItem.Count
             ' Progress reaches 65 percent at most here. Example: one product and 10 words, after a
             ' group of 4: 4 * 65 \ 10 = 26. The divisor is never zero, because the loop needs
             ' words and the product list was checked non-empty.

@@ -123,14 +123,20 @@ Public Class CKeywordsContentHandler
                     End If
                 Next
 
-                ' Only the picked list advances; the other lists keep their current word for the
-                ' next pass.
+                ' Every list holding the picked word advances; the other lists keep their current
+                ' word for the next pass.
                 If Not (blnEquivalent) Then
                     'This sibling, although marked as equivalent, is not equivalent to all. Hence move it ahead one step
-                    objTempNode = marrobjKeywordNode(lMinCountIndex)
-                    If Not (objTempNode Is Nothing) Then
-                        marrobjKeywordNode(lMinCountIndex) = objTempNode.NextSibling
-                    End If
+                    iIndex = 0
+                    For Each objTemp In marrobjKeywordNode
+                        objTempNode = CType(objTemp, XmlNode)
+                        If Not (objTempNode Is Nothing) Then
+                            If vb.LCase(KB_General.GNCheckSpecialCharecters(objTempNode.Attributes.GetNamedItem(msATT_KEYWORD_WORD).Value)) = sMinCountKeyword Then
+                                marrobjKeywordNode(iIndex) = objTempNode.NextSibling
+                            End If
+                        End If
+                        iIndex = iIndex + 1
+                    Next
                 Else
                     'Every Node has the same word. Select this one and increment all nodes to next sibling
                     iIndex = 0
@@ -248,6 +254,11 @@ Public Class CKeywordsContentHandler
                     iIndex = iIndex + 1
                 End If
 
+                ' A web KB has one slot, which the dynamic-help file may already hold.
+                If (iIndex > iTotalDocuments) Then
+                    Exit For
+                End If
+
                 arrobjKWDocument(iIndex) = New XmlDocument()
 
                 'Handle core files - sKB_REL_MASTER
@@ -266,7 +277,7 @@ Public Class CKeywordsContentHandler
                         mcolErrors.Add(vb.Err.Description)
                     End If
                 Else
-                    ' A core file that fails to load is left out with no message.
+                    ' A core file that fails to load is left out, and its message goes to Errors.
                     Try
                         arrobjKWDocument(iIndex).Load(sFilePath)
 
@@ -276,6 +287,9 @@ Public Class CKeywordsContentHandler
                             iNodeIndex = iNodeIndex + 1
                         End If
                     Catch excep As System.Exception
+                        If Not (mcolErrors Is Nothing) Then
+                            mcolErrors.Add(excep.Message)
+                        End If
                     End Try
 
                     iIndex = iIndex + 1

@@ -73,8 +73,9 @@ Partial Public Class CKeywordsView
     ''' <summary>
     ''' Binary search over marrvKeywords, so it relies on the keywords arriving in ascending text
     ''' order. The first search word found returns its index. Otherwise each word's insertion point
-    ''' overwrites the result, so the last unmatched word wins. Example: keywords {apple, cat, dog}
-    ''' and word "bird" give mid 1, then 0, then the loop ends and 0 + 1 = 1 is returned.
+    ''' overwrites the result, so the last unmatched word wins; empty slots at the end of the array
+    ''' are not words. Example: keywords {apple, cat, dog} and word "bird" give mid 1, then 0, then
+    ''' the loop ends with the lowest index 1, which is returned; "ant" gives 0.
     ''' </summary>
     Private Function FindKeywordLocation(ByRef arrsWord() As String) As Integer
         Dim isKeywordFound As Boolean
@@ -90,6 +91,7 @@ Partial Public Class CKeywordsView
             If mobjDict Is Nothing Then Exit Function
 
             For Each Value In arrsWord
+                If Len(Value) = 0 Then Exit For
                 iLowestIndex = 0
                 iHighIndex = CInt(mobjDict.Count - 1)
                 iMidPoint = (iLowestIndex + iHighIndex) \ 2
@@ -112,7 +114,7 @@ Partial Public Class CKeywordsView
                     FindKeywordLocation = iMidPoint
                     Exit Function
                 End If
-                FindKeywordLocation = iMidPoint + 1
+                FindKeywordLocation = iLowestIndex
             Next
         Catch exError As Exception
             FindKeywordLocation = 0
@@ -348,10 +350,9 @@ Partial Public Class CKeywordsView
         Try
             ' Stopped first so the keywords load only once per Load.
             tmrLoadKeywords.Stop()
-            ' AddKeyWords runs on a separate thread, so loading keywords does not block the Tick
-            ' handler.
-            Dim t As New System.Threading.Thread(New System.Threading.ThreadStart(AddressOf AddKeyWords))
-            t.Start()
+            ' AddKeyWords runs on the control's own thread, since loading uses the list, the
+            ' cursor and the message loop, and the search reads the same keywords.
+            AddKeyWords()
         Catch exError As Exception
             MessageBox.Show(exError.Message, System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try

@@ -134,7 +134,7 @@ Public Class CPreFindHandler
         Dim objSearchHit As CSearchHitInfo
         Dim j As Integer
 
-        lMemberCount = mcolResults.Count
+        lMemberCount = mcolSearchWords.Count
         i = 1
         Do Until i > lMemberCount
             colResults = CType(mcolSearchWords.Item(i), Object)
@@ -260,13 +260,13 @@ Public Class CPreFindHandler
 
         'Execute only if all words between one 2 K words array contains only noise words
 
-        iNumSearchWords = iLetUserDefinedMaximumAmount(msSearchWords) 'get the number of optimzed words #find 98834
+        iNumSearchWords = Math.Min(iLetUserDefinedMaximumAmount(msSearchWords), sNewArray.GetLength(0)) 'get the number of optimzed words #find 98834
 
         '#find 98834
         While i <> iNumSearchWords
             ' Joins the first iNumSearchWords noise-free words with single spaces. Example:
-            ' printer, driver, error with a count of 2 gives "printer driver". The count must not
-            ' exceed the number of words in sNewArray.
+            ' printer, driver, error with a count of 2 gives "printer driver". The count is at
+            ' most the number of words in sNewArray.
             strSearchWord += sNewArray(i) & IIf(i = (iNumSearchWords - 1), "", " ")
             i += 1
         End While
@@ -298,7 +298,7 @@ Public Class CPreFindHandler
             If lWordPosition >= iNumSearchWords Then  '#find 98834
                 'every word found; execute normal find
                 InternalLookup(enumSearchWordArray.swaArrWordLoc, 0)
-                meSearchFlags = meSearchFlags And KB_SearchManager.enumSearchOptions.soMWSFindAny
+                meSearchFlags = meSearchFlags Or KB_SearchManager.enumSearchOptions.soMWSFindAny
                 'Create ArraySearchWord for partial search.
                 .FindResultsByFindAny(mcolResults, mcolSearchWords, GNarrRemoveNoiseWordsBeforeSearch(sArr))
             End If

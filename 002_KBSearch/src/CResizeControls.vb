@@ -303,6 +303,11 @@ Friend Class CResizeControls
 								X = ((ctlChild.FindForm.Width - cx) \ 2)
 							End If
 						End If
+						If (enOptions And enumResizeConstants.ANCHORE_VERCEN) Then
+							If (Not ctlChild.FindForm Is Nothing) Then
+								Y = ((ctlChild.FindForm.Height - cy) \ 2)
+							End If
+						End If
 						ctlChild.Left = X
 						ctlChild.Width = cx
 						ctlChild.Top = Y

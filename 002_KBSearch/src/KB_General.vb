@@ -1402,13 +1402,14 @@ Module KB_General
             sPieces = Split(strSearchText, gsSEARCH_STRING_DELIMITER)
 
             'Checks the length of the search string
-            For lCount = 0 To UBound(sPieces) - 1
+            For lCount = 0 To UBound(sPieces)
                 'checks each word in the search string
                 For lVarCount = 0 To (objNodeList.Count - 1)
                     'It matches the noise word
                     If UCase(sPieces(lCount)) = UCase(objNodeList.Item(lVarCount).InnerText) Then
-                        'It replace the noise word with blank character
-                        strSearchText = Replace(strSearchText, objNodeList.Item(lVarCount).InnerText, "")
+                        'It replace the noise word with blank character, as a whole word
+                        sPieces(lCount) = ""
+                        strSearchText = Join(sPieces, gsSEARCH_STRING_DELIMITER)
                         'toggles the flag
                         gbNoiseWordFound = True
                     End If

@@ -467,6 +467,10 @@ ErrorHandler:
         ' Internet Explorer supplies an HTML document object. Each text file's contents are loaded
         ' into its body so findText can run on them.
         objInternetExplorer.Navigate(mstrInternetExplorerHome)
+        ' The page loads on its own; its document is taken once the browser is no longer busy.
+        Do While objInternetExplorer.Busy
+            System.Windows.Forms.Application.DoEvents()
+        Loop
         objHTMLDoc = objInternetExplorer.Document
         objFSO = New FileSystemObject
         objInfo = New KB_Utilities.cWebInfo
@@ -523,8 +527,12 @@ ErrorHandler:
                         End If
                     ElseIf StrComp(VB.Right(strFormCompletePath, 3), "pdf", VB.CompareMethod.Text) <> 0 Then
                         'HTML and other files
+                        ' The body is emptied first, so a file that can't be read finds nothing
+                        ' rather than the previous file's text.
+                        objHTMLDoc.body.innerHTML = vbNullString
                         objTextStream = objFSO.OpenTextFile(strFormCompletePath, IOMode.ForReading)
                         objHTMLDoc.body.innerHTML = objTextStream.ReadAll
+                        objTextStream.Close()
                         objTextRange = objHTMLDoc.body.createTextRange
                         If Not objTextRange Is Nothing Then
                             iMaxHitCount = 0
@@ -807,20 +815,19 @@ ErrorHandler:
 
                 'Search routine
                 If Not Me.StopSearch Then
-                    ' FindAll takes precedence over FindAny and partial, which take precedence
-                    ' over a bare literal flag. Only the first set bit in that order picks the
-                    ' routine.
-                    If (SearchFlag And KB_SearchManager.enumSearchOptions.soMWSFindAll) Then
-                        Call FindAll()
-                    ElseIf ((SearchFlag And KB_SearchManager.enumSearchOptions.soMWSFindAny) Or (SearchFlag And KB_SearchManager.enumSearchOptions.soMWSPartial)) Then
-                        Call FindAny()
-                    ElseIf (SearchFlag And KB_SearchManager.enumSearchOptions.soLiteralSearch) Then
+                    ' The literal flag takes precedence over FindAll, which takes precedence over
+                    ' FindAny and partial. Only the first set bit in that order picks the routine.
+                    If (SearchFlag And KB_SearchManager.enumSearchOptions.soLiteralSearch) Then
                         'Literal search
                         Call FindAll()
                         'To avoid unnecesary search for literal string because all words are noise words
                         If lWordCount > 1 Or KB_General.gbNoiseWordFound Then
                             Call FindLiteral()
                         End If
+                    ElseIf (SearchFlag And KB_SearchManager.enumSearchOptions.soMWSFindAll) Then
+                        Call FindAll()
+                    ElseIf ((SearchFlag And KB_SearchManager.enumSearchOptions.soMWSFindAny) Or (SearchFlag And KB_SearchManager.enumSearchOptions.soMWSPartial)) Then
+                        Call FindAny()
                     End If
                 End If
 

@@ -176,7 +176,7 @@ Partial Public Class KB_SearchOCX
                 iQuoteCount = iQuoteCount + 1
                 If iQuoteCount = 2 Then
                     iResult = MsgBox(KB_General.objResource.getString("str" & 103), vbOKCancel, KB_General.objResource.getString("str" & 101))
-                    mbForceExact = True
+                    If iResult = MsgBoxResult.Ok Then mbForceExact = True
                     iQuoteCount = 0
                 End If
             End If
@@ -589,6 +589,8 @@ Err_Handler:
 
                         MsgBox(objResource.getString("str" & 105), vbInformation)
 
+                    ElseIf (LCase$(Microsoft.VisualBasic.Right(sPath, 4)) = ".doc") And Not objWordRetriever.bCheckifwordInstalled() Then
+                        MsgBox(objResource.getString("str" & 130), vbInformation)
                     ElseIf cWebInfo.miParent = 1 Then
                         If msTargetFrame = vbNullString Then
                             mobjWebBrowser.Navigate2(sPath)
@@ -596,11 +598,6 @@ Err_Handler:
                             mobjWebBrowser.Navigate2(sPath, sBookMark, msTargetFrame)
                         End If
 
-                    End If
-                    If (LCase$(Microsoft.VisualBasic.Right(sPath, 4)) = ".doc") And Not objWordRetriever.bCheckifwordInstalled() Then
-                        MsgBox(objResource.getString("str" & 130), vbInformation)
-                    ElseIf cWebInfo.miParent = 1 Then
-                        mobjWebBrowser.Navigate2(sPath)
                     End If
 
                 End If
@@ -669,10 +666,12 @@ Err_Handler:
                 ' A partial-word search takes exactly one word of three or more characters.
                 ' For example, "ab" is refused and "abc" is accepted.
                 If InStr(1, sSearchCriteria, " ") > 0 Then
+                    ComboSearch.Text = sSearchCriteria
                     MsgBox(objResource.getString("str" & 106), vbInformation)
                     ComboSearch.Focus()
                     Exit Sub
                 ElseIf Len(sSearchCriteria) <= 2 Then
+                    ComboSearch.Text = sSearchCriteria
                     MsgBox(objResource.getString("str" & 107), vbInformation)
                     ComboSearch.Focus()
                     Exit Sub
@@ -1494,13 +1493,12 @@ Err_Handler:
             curCheckbox = Me.chkMatchCase
             curSize = (CurrentGrp.MeasureString(Me.chkMatchCase.Text, Me.chkMatchCase.Font)).Width
 
-            ' Both branches add the difference between the widths, so the checkbox widens
-            ' whether the caption grew or shrank. For example, 60 to 75 pixels adds 15, and 60
-            ' to 50 adds 10.
+            ' The checkbox widens or narrows by the change in the caption's width. For example,
+            ' 60 to 75 pixels adds 15, and 60 to 50 takes off 10.
             If (curSize > HoldSize1) Then
                 curCheckbox.Width = curCheckbox.Width + (curSize - HoldSize1)
             Else
-                curCheckbox.Width = curCheckbox.Width + (HoldSize1 - curSize)
+                curCheckbox.Width = curCheckbox.Width - (HoldSize1 - curSize)
             End If
 
             curCheckbox = Nothing
@@ -1585,11 +1583,12 @@ Err_Handler:
             Dim nCurSize As Integer
 
             nCurSize = (CurrentGrp.MeasureString(curFrame.Text, curFrame.Font)).Width
+            CurrentGrp.Dispose()
 
             If (nCurSize > HoldSize2) Then
                 curFrame.Width = curFrame.Width + (nCurSize - HoldSize2)
             Else
-                curFrame.Width = curFrame.Width + (HoldSize2 - nCurSize)
+                curFrame.Width = curFrame.Width - (HoldSize2 - nCurSize)
             End If
 
             curFrame = Nothing

@@ -99,6 +99,13 @@ Namespace SHDocVw
             mDocument = WebBrowser.Load(URL)
         End Sub
 
+        ''' <summary>The page loads within Navigate, so the browser is never busy after it.</summary>
+        Public ReadOnly Property Busy() As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+
         Public Sub Quit()
         End Sub
     End Class

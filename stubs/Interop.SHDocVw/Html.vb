@@ -129,12 +129,10 @@ Namespace mshtml
             If bStart Then mEnd = mStart Else mStart = mEnd
         End Sub
 
-        ''' <summary>"SelectAll" makes this range the page's selection.</summary>
-        Public Function execCommand(ByVal cmdID As String, Optional ByVal showUI As Boolean = False, Optional ByVal value As Object = Nothing) As Boolean
-            If Not String.Equals(cmdID, "SelectAll", StringComparison.OrdinalIgnoreCase) Then Return False
+        ''' <summary>Makes this range the page's selection.</summary>
+        Public Sub [select]()
             mDocument.SelectionStart = mStart
             mDocument.SelectionLength = mEnd - mStart
-            Return True
-        End Function
+        End Sub
     End Class
 End Namespace
