@@ -8,13 +8,15 @@ Public Class DynamicHelpTests
 
     <Fact>
     Public Sub ImportAddsThePackagePagesToTheBooksetAndTheSearch()
+        Dim sPackage As String = TestKB.PackageCopy()
+        File.WriteAllText(Root & "Package/notes.txt", "the user's own file")
         Using TestKB.AnsweringDialogs()
-            Call New CDynAddHelp().AddHelp(TestKB.PackageCopy())
+            Call New CDynAddHelp().AddHelp(sPackage)
         End Using
         Dim sBook As String = File.ReadAllText(Server & "Docs/Dynamic Help/Devices/Book_Devices.xml")
         Assert.Contains("<HFile>Acme\FM100\calibrate.htm</HFile>", sBook)
         Assert.True(File.Exists(Server & "Docs/Dynamic Help/Devices/Acme/FM100/calibrate.htm"))
-        Assert.False(Directory.Exists(Root & "Package"))
+        Assert.Equal({"notes.txt"}, Directory.GetFiles(Root & "Package").Select(AddressOf Path.GetFileName))
         Assert.Contains(" L=""Devices@kb@Acme@kb@", File.ReadAllText(Server & "Docs/Dynamic Help/Search_Words/kb_titles.xml"))
         Dim manager As New KB_Search.KB_SearchManager With {.SearchString = "flowmeter", .SearchFlag = KB_Search.KB_SearchManager.enumSearchOptions.soMWSFindAny}
         manager.ExecuteSearch()

@@ -42,6 +42,9 @@ Public Class FavouritesTests
     Public Sub StoreTakesAKBLinkAndFilesThatAreRenamedAndDeleted()
         AddLinkAndFiles()
         Assert.True(mStore.AddBookFileToFav("", Server & "Docs/Alpha Books/SG/install.htm", "Loose page", 3))
+        Using TestKB.AnsweringDialogs()
+            Assert.False(mStore.AddBookFileToFav("Fav1@kb@Missing", Server & "Docs/Alpha Books/SG/install.htm", "Orphan", 1))
+        End Using
         Assert.Equal({"Fav1 Setup Guide", "H1 Notes", "H1 Checks", "Fav2 Loose page"}, Contents())
         Assert.True(mStore.DeleteNode("Fav2"))
         Assert.True(mStore.RenameNode("Fav1@kb@Checks", "Daily checks"))
@@ -61,8 +64,11 @@ Public Class FavouritesTests
             Assert.True(mStore.AddBookFileToFav("Fav1", Server & "Docs/Alpha Books/SG/install.htm", "Notes", 1))
             Assert.True(mStore.AddBookFileToFav("Fav1", Server & "Docs/Alpha Books/SG/install.htm", "Checks", 1))
             Assert.False(mStore.RenameNode("Fav1@kb@Checks", "Notes"))
+            Assert.True(mStore.AddBookFileToFav("", Server & "Docs/Alpha Books/SG/install.htm", "Loose page", 3))
+            Assert.False(mStore.RenameNode("Fav1", "Loose page"))
         End Using
-        Assert.Equal({"Fav1 Setup Guide", "H1 Notes", "H1 Checks"}, Contents())
+        Assert.Equal({"Fav1 Setup Guide", "H1 Notes", "H1 Checks", "Fav2 Loose page"}, Contents())
+        Assert.Contains("<Book_Name>Setup Guide</Book_Name>", File.ReadAllText(mFolder & "Book_Fav1.xml"))
     End Sub
 
     <Fact>
@@ -77,6 +83,39 @@ Public Class FavouritesTests
         Using TestKB.AnsweringDialogs()
             Assert.False(New CFavOCXPromoteNode().PromoteKBNode("Fav2"))
         End Using
+    End Sub
+
+    Private Shared Function Heading(ByVal sLevel As String, ByVal sName As String, ByVal sChildren As String) As String
+        Return "<Heading level=""" & sLevel & """ type=""htm""><HName>" & sName & "</HName><HFile>x.htm</HFile>" & sChildren & "</Heading>"
+    End Function
+
+    <Fact>
+    Public Sub DemotedHeadingsKeepTheirSubHeadingsWithinThreeLevels()
+        AddLinkAndFiles()
+        Dim book As New XmlDocument()
+        book.Load(mFolder & "Book_Fav1.xml")
+        book.SelectSingleNode("//Book_Headings").InnerXml = Heading("H1", "Operator's notes", Heading("H2", "First", "")) &
+            Heading("H1", "Checks", Heading("H2", "Daily", Heading("H3", "Pump", "") & Heading("H3", "Valve", "")))
+        book.Save(mFolder & "Book_Fav1.xml")
+        Using TestKB.AnsweringDialogs()
+            Assert.False(New CFavOCXDemoteNode().DemoteKBNode("Fav1@kb@Operator's notes"))
+            Assert.Equal({"KB Utilities - CFavOCXDemoteNode::DemoteNode()"}, TestKB.ClosedDialogs)
+            Assert.True(New CFavOCXDemoteNode().DemoteKBNode("Fav1@kb@Checks"))
+            Assert.Equal({"Fav1 Setup Guide", "H1 Operator's notes", "H2 First", "H2 Checks", "H3 Daily", "H3 Pump", "H3 Valve"}, Contents())
+            Assert.True(New CFavOCXDemoteNode().DemoteKBNode("Fav1@kb@Operator's notes@kb@Checks"))
+            Assert.Equal({"Fav1 Setup Guide", "H1 Operator's notes", "H2 First", "H3 Checks", "H3 Daily", "H3 Pump", "H3 Valve"}, Contents())
+        End Using
+        Assert.Single(TestKB.ClosedDialogs)
+    End Sub
+
+    <Fact>
+    Public Sub BookFileThatDoesNotLoadIsKeptWhenAnEntryIsDeleted()
+        AddLinkAndFiles()
+        File.WriteAllText(mFolder & "Book_Fav1.xml", "<Book_Master><Book_Headings>")
+        Using TestKB.AnsweringDialogs()
+            Assert.False(mStore.DeleteNode("Fav1@kb@Notes"))
+        End Using
+        Assert.True(File.Exists(mFolder & "Book_Fav1.xml"))
     End Sub
 
     <Fact>
@@ -96,6 +135,7 @@ Public Class FavouritesTests
         words.AddFavSearchWords({"pump", "Valve"}, "{A1}\notes.htm")
         words.AddFavSearchWords({"pump"}, "{A2}\checks.htm")
         Assert.True(words.AddTitle("{A1}\notes.htm", "Notes", "Fav1@kb@Notes"))
+        Assert.True(words.AddTitle("{A1}\notes.htm", "Notes again", "Fav1@kb@Notes again"))
         Dim index As New XmlDocument()
         index.Load(mFolder & "Search_Words/P/PU.xml")
         Assert.Equal({"{A1}\notes.htm", "{A2}\checks.htm"}, index.SelectNodes("//SrchItem[@word='pump']/ItemNode").Cast(Of XmlNode)().Select(Function(n) n.InnerText))
@@ -110,5 +150,23 @@ Public Class FavouritesTests
         master.Load(mFolder & "Search_Words/KB_Master.xml")
         Assert.Equal({"pump"}, master.SelectNodes("KeyWords/Keyword/@word").Cast(Of XmlNode)().Select(Function(n) n.Value))
         Assert.DoesNotContain("<FT ", File.ReadAllText(mFolder & "Search_Words/KB_titles.xml"))
+    End Sub
+
+    <Fact>
+    Public Sub SearchWordKeepsItsLettersAndLeavesInAnyCase()
+        Dim words As New cFavSearchWords()
+        Dim master As New XmlDocument()
+        Using TestKB.AnsweringDialogs()
+            words.AddFavSearchWords({"---ab"}, "{A1}\notes.htm")
+            words.AddFavSearchWords({"Valve"}, "{A1}\notes.htm")
+            words.AddFavSearchWords({"valve"}, "{A2}\checks.htm")
+            master.Load(mFolder & "Search_Words/KB_Master.xml")
+            Assert.Equal({"ab", "Valve"}, master.SelectNodes("KeyWords/Keyword/@word").Cast(Of XmlNode)().Select(Function(n) n.Value.Trim()))
+            words.DeleteSearchWords("{A1}\notes.htm")
+            words.DeleteSearchWords("{A2}\checks.htm")
+        End Using
+        Assert.Empty(TestKB.ClosedDialogs)
+        master.Load(mFolder & "Search_Words/KB_Master.xml")
+        Assert.Empty(master.SelectNodes("KeyWords/Keyword"))
     End Sub
 End Class

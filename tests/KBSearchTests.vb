@@ -58,7 +58,7 @@ Public Class KBSearchTests
         Dim list As ListView = view.Controls.OfType(Of ListView)().Single()
         Assert.Equal({"pump", "pumping"}, list.Items.Cast(Of ListViewItem)().Take(2).Select(Function(i) i.Text))
         ' A word before every keyword starts the list at the first.
-        Assert.False(view.SetSearchString("aaa", False))
+        Assert.False(view.SetSearchString("0", False))
         Assert.Equal(0, KB_General.giTopIndex)
     End Sub
 

@@ -72,6 +72,7 @@ Public Class KBUtilitiesTests
         Assert.Equal({"Setup Guide"}, toc.GetAllBookNames("Alpha Books").Cast(Of String)())
         Assert.Equal({"SG"}, toc.GetAllBookAcros("Alpha Books"))
         Assert.Equal("1", toc.GetBookRank("Alpha Books", "Setup Guide"))
+        Assert.Equal(Path.Combine("SG", "SG.xml"), toc.GetAbsFilepath("Alpha Books", "SG.xml"))
         toc.AddBookUnderCategory("SG", "Wiring", "Alpha Books")
         Assert.Equal({"Guides", "Wiring"}, toc.GetBookCategories("SG", "Alpha Books").Cast(Of String)())
         Assert.Equal("GuidesWiring", toc.GetKBTOCData("KB_Master/KB/KB_Categories", "Alpha Books", Nothing))

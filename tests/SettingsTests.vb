@@ -54,6 +54,34 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub WebServerLocationIsAWebInstall()
+        Using kb As RegistryKey = Registry.LocalMachine.OpenSubKey(TestKB.Prefix & "PST\Knowledge Builder", True)
+            kb.SetValue("Server", "https://kbserver.example/kb/")
+            Try
+                Assert.Equal("www", New CHKLMKBuilder().GetInstallType())
+            Finally
+                kb.SetValue("Server", TestKB.Server)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MissingMachineValuesReadAsTheirDefaults()
+        Using TestKB.AnsweringDialogs()
+            Assert.Equal(0, New CRegistry().getDeveloperInstallType())
+            Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Microsoft\Windows NT\CurrentVersion\FontDPI")
+            Try
+                Assert.Equal(96, New CRegistry().GetCurrentDPIValue())
+            Finally
+                Using dpi As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows NT\CurrentVersion\FontDPI")
+                    dpi.SetValue("LogPixels", 96)
+                End Using
+            End Try
+        End Using
+        Assert.Empty(TestKB.ClosedDialogs)
+    End Sub
+
+    <Fact>
     Public Sub SystemInformationComesFromThisMachine()
         Dim info As New CSystemInfo()
         Assert.Equal(Environment.UserName, info.UserName)
@@ -73,11 +101,15 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub WebServerNameComesFromTheDownloadedPartsSettings()
-        Dim sFolder As String = Root & "LocalAppData/assembly/dl2/A1/B2/"
+        ' The cache's folders may carry flags besides Directory; a dot name makes this one Hidden.
+        Dim sFolder As String = Root & "LocalAppData/assembly/dl2/.A1/B2/"
         Directory.CreateDirectory(sFolder)
         File.WriteAllText(sFolder & "KB_Master.dll", "")
         File.WriteAllText(sFolder & "__AssemblyInfo__.ini", "[AssemblyInfo]" & vbCrLf & "URL = http://kbserver.example/kb/bin/KB_Master.dll" & vbCrLf)
-        Assert.Equal("http://kbserver.example", New cWebInfo().GetWebServerName())
+        Using TestKB.AnsweringDialogs()
+            Assert.Equal("http://kbserver.example", New cWebInfo().GetWebServerName())
+        End Using
+        Assert.Empty(TestKB.ClosedDialogs)
     End Sub
 
     <Fact>

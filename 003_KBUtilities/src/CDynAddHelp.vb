@@ -253,14 +253,14 @@ Public Class CDynAddHelp
 
             frmDynHelp.DefInstance.pbStatus.Value = 6
             frmDynHelp.DefInstance.lblStatus.Text = "Removing Input Files..."
-            'Clean up all the intermediary xml files
+            'Clean up all the intermediary xml files: those that now stand in the model folder
             lstrMasterPath = lFileSys.GetFile(vstrCompletePath).ParentFolder.Path
             For Each lFile In lFileSys.GetFile(vstrCompletePath).ParentFolder.Files
-                lFile.Delete(True)
+                If lFileSys.FileExists(lstrDirectory & lFileSys.GetFileName(lFile.Path)) Then lFile.Delete(True)
             Next lFile
-            'And the directory
+            'And the directory, once nothing else is left in it
             On Error Resume Next
-            lFileSys.DeleteFolder(lstrMasterPath, True)
+            Directory.Delete(lstrMasterPath)
 
             On Error GoTo ErrorHandler
             frmDynHelp.DefInstance.Close()
@@ -333,8 +333,8 @@ ErrorHandler:
     End Function
     ''' <summary>
     ''' Adds a Book entry to the product KB_TOC.xml and writes that book's TOC file, unless a Book
-    ''' with this Book_Name already has a Book_File. Errors inside the inner Try are dropped without
-    ''' a message, leaving the file unchanged.
+    ''' with this Book_Name already has a Book_File. Errors inside the inner Try are shown by the
+    ''' outer one.
     ''' </summary>
     Private Sub CreateBook(ByVal vstrProductPath As String, ByVal vstrProductName As String, ByVal vstrTechnologyName As String)
         Dim lXMLMain As MSXML2.MXXMLWriter
@@ -358,7 +358,7 @@ ErrorHandler:
                 lXMLDoc.Load(vstrProductPath)
                 lstrBookPath = lFSO.GetFile(vstrProductPath).ParentFolder.Path & "\"
 
-                lNode = lXMLDoc.SelectSingleNode("KB_Master/KB_Books/Book[Book_Name='" & vstrTechnologyName & "']/Book_File")
+                lNode = lXMLDoc.SelectSingleNode("KB_Master/KB_Books/Book[Book_Name=" & XPathLiteral(vstrTechnologyName) & "]/Book_File")
                 If lNode Is Nothing Then
                     lstrBookAcro = TrimSpaces(vstrTechnologyName)
                     lNode = lXMLDoc.SelectSingleNode("KB_Master/KB_Books")
@@ -417,7 +417,7 @@ ErrorHandler:
 
                 End If
             Catch excep As Exception
-
+                Throw
             End Try
         Catch excep As Exception
             'Display an friendly msg

@@ -210,7 +210,7 @@ Public Class CDynHelp
 					If InStr(1, xmlNode.InnerText, "Knowledge Builder Tools", CompareMethod.Text) = 0 Then
 
 						' The date is taken from the first attribute, whatever its name.
-						xmlAttribute = xmlNode.Attributes(0)
+						xmlAttribute = If(xmlNode.Attributes.Count > 0, xmlNode.Attributes(0), Nothing)
 						If Not xmlAttribute Is Nothing Then
 							If Len(xmlAttribute.InnerText) > 0 Then
 								'Node has an attribute
@@ -399,7 +399,7 @@ Public Class CDynHelp
 			' general content.
 			If ubSplit = 1 Then
 				'Create the xpath to build the master chain
-				strQNTOC = "Book_Master/Book_Headings/Heading[HName='" & strCategoryTopic(0) & "']/Heading/Heading/Heading[HName='" & strCategoryTopic(1) & "']"
+				strQNTOC = "Book_Master/Book_Headings/Heading[HName=" & XPathLiteral(strCategoryTopic(0)) & "]/Heading/Heading/Heading[HName=" & XPathLiteral(strCategoryTopic(1)) & "]"
 				' The XPath matches a heading named after the category and, three levels below it,
 				' a heading named after the topic. The first child text of that node's parent and
 				' grandparent fill the middle of the link.
@@ -668,7 +668,7 @@ Public Class CDynHelp
 			ubSplit = UBound(strCategoryTopic)
 			If ubSplit = 1 Then
 				'Create the xpath to build the master chain
-				strQNTOC = "Book_Master/Book_Headings/Heading[HName='" & strCategoryTopic(0) & "']/Heading/Heading/Heading[HName='" & strCategoryTopic(1) & "']"
+				strQNTOC = "Book_Master/Book_Headings/Heading[HName=" & XPathLiteral(strCategoryTopic(0)) & "]/Heading/Heading/Heading[HName=" & XPathLiteral(strCategoryTopic(1)) & "]"
 				strKB = GetLatestKB()
 				objReg = New CRegistry
 				strServerPath = objReg.GetKBServer()
@@ -723,6 +723,7 @@ Public Class CDynHelp
 		Try
 			Dim f As New frmSimpleKB
 			f.ShowDialog()
+			f.Dispose()
 			f = Nothing
 		Catch ex As Exception
 			MsgBox(ex.Message, MsgBoxStyle.OkOnly, "KB_Utilities :: cDynHelp :: " & System.Reflection.MethodBase.GetCurrentMethod().Name)

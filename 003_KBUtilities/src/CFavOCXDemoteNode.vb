@@ -158,10 +158,10 @@ Public Class CFavOCXDemoteNode
             ' Only depths 1 and 2 build a path. For "BOOK@kb@A@kb@B" the query is
             ' Book_Master/Book_Headings/Heading[HName='A']/Heading[HName='B'].
             If lintNumBooks = 1 Then
-                lstrXMLSourceHeadingsNodePath = "Book_Master/Book_Headings/Heading[HName='" & larrTargetFileLocation(1) & "']"
+                lstrXMLSourceHeadingsNodePath = "Book_Master/Book_Headings/Heading[HName=" & XPathLiteral(larrTargetFileLocation(1)) & "]"
             ElseIf lintNumBooks = 2 Then
-                lstrXMLSourceHeadingsNodePath = "Book_Master/Book_Headings/Heading[HName='" & larrTargetFileLocation(1) _
-                    & "']/Heading[HName='" & larrTargetFileLocation(2) & "']"
+                lstrXMLSourceHeadingsNodePath = "Book_Master/Book_Headings/Heading[HName=" & XPathLiteral(larrTargetFileLocation(1)) _
+                    & "]/Heading[HName=" & XPathLiteral(larrTargetFileLocation(2)) & "]"
             End If
 
             lobjSourceNode = lobjXMLDOMDoc.SelectSingleNode(lstrXMLSourceHeadingsNodePath)
@@ -173,7 +173,9 @@ Public Class CFavOCXDemoteNode
 
                 ' Ensure that the Heading hierarchy inside the KB ACRO file does not contain
                 ' Headings with same name at the same level
-                If lintNumBooks = 1 Then
+                ' The first heading has no previous sibling to check against; it is refused below.
+                If lobjXMLPrevSiblingNode Is Nothing Then
+                ElseIf lintNumBooks = 1 Then
                     CheckH1Uniqueness(lobjSourceNode, lobjXMLPrevSiblingNode)
                 ElseIf lintNumBooks = 2 Then
                     CheckH2Uniqueness(lobjSourceNode, lobjXMLPrevSiblingNode)
@@ -188,7 +190,7 @@ Public Class CFavOCXDemoteNode
                 ' parent node. If parent heading has a heading to move down another
                 ' heading with that same name in its hierarchy. So just remove that dublicate
                 ' heading from parent heading node
-                If Not lobjXMLPrevSiblingNode Is Nothing And lobjXMLPrevSiblingNode.Name = "Heading" Then
+                If Not lobjXMLPrevSiblingNode Is Nothing AndAlso lobjXMLPrevSiblingNode.Name = "Heading" Then
                     ' The source node is itself a Heading child of this parent and shares its own
                     ' first-child text, so in the usual case the first match is the source node,
                     ' and removing it detaches it from its old place. Only the first match is
@@ -225,7 +227,7 @@ Public Class CFavOCXDemoteNode
                         DemoteNodeLevel(lobjImportedNewDemotedNode)
                     ElseIf lobjImportedNewDemotedNode.Attributes.Item(0).InnerText = "H2" Then
                         lobjImportedNewDemotedNode.Attributes.Item(0).InnerText = "H3"
-                        For Each lobjNode In lobjSourceNode.ChildNodes
+                        For Each lobjNode In lobjImportedNewDemotedNode.ChildNodes.Cast(Of XmlNode)().ToList()
                             If lobjNode.Name = "Heading" Then
                                 lobjFermionNode = lobjNode
                                 lobjImportedNewDemotedNode.RemoveChild(lobjNode)
@@ -607,7 +609,7 @@ Public Class CFavOCXDemoteNode
                 If lobjFermionNode.Name = "Heading" Then
                     ' The first attribute is assumed to be the level.
                     lobjFermionNode.Attributes(0).InnerText = "H3"
-                    For Each lobjNode In lobjFermionNode.ChildNodes
+                    For Each lobjNode In lobjFermionNode.ChildNodes.Cast(Of XmlNode)().ToList()
                         'Search for a heading node
                         If lobjNode.Name = "Heading" Then
                             lobjImportedNode = lobjNode

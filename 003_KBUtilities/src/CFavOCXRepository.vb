@@ -145,7 +145,10 @@ Public Class CFavOCXRepository
             If Len(sFavTOCLocation) <> 0 And Len(sBookAcro) <> 0 Then
                 Try
                     If Len(sFavTOCLocation) <> 0 Then
-                        oXMLDOMDel.load(sFavTOCLocation)
+                        ' A book file that doesn't load must not look like one with no headings
+                        ' left, which would delete it whole.
+                        oXMLDOMDel.async = False
+                        If Not oXMLDOMDel.load(sFavTOCLocation) Then Throw New System.IO.IOException(sFavTOCLocation)
                     End If
                 Catch ex As Exception
                     Err.Raise(-2147219854, "CFavOCXRepository::DeleteNode()", GetResString(1650) & ": " & sFavTOCLocation)
@@ -276,15 +279,12 @@ Public Class CFavOCXRepository
                     ' whose files are kept.
                     ofSWDel.DeleteSearchWords(sLocation)
                     ofSWDel.UpdateTitles(Nothing, Nothing, sLocation, Nothing)
-                    ' Only relative paths (no drive colon) containing a brace count as stored
-                    ' copies. For those, the first folder of the path under KB_Favorites is
+                    ' Only relative paths (no drive colon) containing a brace and a folder count as
+                    ' stored copies. For those, the first folder of the path under KB_Favorites is
                     ' removed with all its contents, e.g. "{A1}\page.htm" removes
                     ' "KB_Favorites\{A1}". Absolute paths only lose their search words and titles.
-                    If InStr(sLocation, ":") <= 0 And InStr(sLocation, "{") > 0 Then
+                    If InStr(sLocation, ":") <= 0 And InStr(sLocation, "{") > 0 And InStr(sLocation, "\") > 0 Then
                         Dim sForder As String
-                        ' For a brace path without a backslash, InStr gives 0 and Left gets a
-                        ' length of -1 and raises. The empty Catch then ends the loop, so later
-                        ' entries in the list keep their files.
                         sForder = Left(sLocation, InStr(sLocation, "\") - 1)
                         sForder = sFolderLocation & sForder
                         If oWI.CheckFolderExists(sForder) Then
@@ -599,10 +599,12 @@ Public Class CFavOCXRepository
                 Dim Node_createElement As System.Xml.XmlElement
                 Node_createElement = DataReposityConstants.GenerateElement(XMLDoc, sElementType, sDocumentName, sCompleteFilePath, Nothing)
 
-                ' If the target heading is not found, nothing is appended, yet the file is saved
-                ' and True is returned.
+                ' If the target heading is not found, nothing is appended or saved, and False is
+                ' returned.
                 If Not (strNodeName Is Nothing) Then
                     strNodeName.AppendChild(Node_createElement)
+                Else
+                    Return False
                 End If
                 XMLDoc.Save(sFavTOCFilePath)
             Else
@@ -883,8 +885,8 @@ Public Class CFavOCXRepository
                         MsgBox(GetResString(3385), 48, "KB_Utilities - CFavOCXRepository::RenameNode()")
                     End If
                 End If
-                'The functinality should change the KBName and all the bookname 
-                If Len(sBookLocation) <> 0 Then
+                'The functinality should change the KBName and all the bookname, once the KB_TOC entry is renamed
+                If Len(sBookLocation) <> 0 And RenameNode Then
                     Dim XMLDoc1 As New System.Xml.XmlDocument
                     Try
                         XMLDoc1.Load(sBookLocation)
@@ -1073,10 +1075,13 @@ Public Class CFavOCXRepository
                         For Each element In nodes
                             If StrComp(element.InnerText, arrLocation(2), CompareMethod.Text) = 0 Then
                                 sAnySubHeading = "[HName='" & element.InnerText & "']"
+                                bMatchFound = True
                                 Exit For
                             End If
                         Next
                     End If
+                    ' A heading segment that names no heading has no page.
+                    If Not bMatchFound Then Exit Function
                     ''bug# 496 - Search for file name fails  6/27/2009
                     ' In between levels of heading
                     ' The fifth level of heading has to be appended to a fourth level heading
@@ -1097,10 +1102,12 @@ Public Class CFavOCXRepository
                             For Each element In nodes
                                 If StrComp(element.InnerText, arrLocation(intCount), CompareMethod.Text) = 0 Then
                                     sAnySubHeading = sAnySubHeading & "/Heading[HName='" & element.InnerText & "']"
+                                    bMatchFound = True
                                     Exit For
                                 End If
                             Next
                         End If
+                        If Not bMatchFound Then Exit Function
                     Next
                 End If
                 Select Case intLoop

@@ -335,14 +335,18 @@ Public Class cFavSearchWords
                                 objxmlSWdoc.documentElement.removeChild(objParent)
 
                                 If nUnReferredWords <= 1 Then
-                                    xpath = "/KeyWords/Keyword[@word='" & arrswords(lcount) & "']"
+                                    ' The Keyword may carry another letter case of the word, as the
+                                    ' count above allows.
+                                    xpath = "/KeyWords/Keyword[translate(@word, 'ABCDEFGHIJKLMNOPQRSTUVWXYZ', 'abcdefghijklmnopqrstuvwxyz')='" & LCase(arrswords(lcount)) & "']"
                                     objElement = objknXmlDoc.selectSingleNode(xpath)
                                     objknXmlDoc.documentElement.removeChild(objElement)
                                     objAttr = objknXmlDoc.documentElement.getAttributeNode("t_words")
                                     objAttr.text = CStr(CDbl(objAttr.text) - 1)
                                 End If
                             Else
-                                For Each objWord In objParent.childNodes
+                                ' From the last link back, so a removal doesn't skip the next one.
+                                For lIdx As Integer = objParent.childNodes.length - 1 To 0 Step -1
+                                    objWord = objParent.childNodes.item(lIdx)
                                     If objWord.text = sFavLocation Then
                                         objAttr = objParent.getAttributeNode("t_hits")
                                         objAttr.text = CStr(CDbl(objAttr.text) - 1)
@@ -469,7 +473,7 @@ Public Class cFavSearchWords
             '*********Start Left Side
             Dim sword, sTmp, sFirstChar As String
             Dim lIndex As Short
-            Dim lcount As Integer
+            Dim lcount, lLength As Integer
 
             If Len(vstrCurWord) > 1 Then
                 sTmp = UCase(Mid(vstrCurWord, 1, 1))
@@ -478,7 +482,10 @@ Public Class cFavSearchWords
 
                 'Check for the Ascii 
                 If Not (lIndex = 36 Or lIndex = 38 Or (lIndex >= 48 And lIndex <= 57) Or (lIndex >= 65 And lIndex <= 90) Or (lIndex >= 97 And lIndex <= 122)) Then
-                    For lcount = 2 To Len(vstrCurWord)
+                    ' The word's length before the cut ends the loop, so the check below tells
+                    ' a word of symbols only from one that was shortened.
+                    lLength = Len(vstrCurWord)
+                    For lcount = 2 To lLength
                         sFirstChar = UCase(Mid(vstrCurWord, lcount, 1))
                         lIndex = CShort(Asc(sFirstChar))
                         If (lIndex >= 48 And lIndex <= 57) Or (lIndex >= 65 And lIndex <= 90) Or (lIndex >= 97 And lIndex <= 122) Then
@@ -490,7 +497,7 @@ Public Class cFavSearchWords
                             lIndex = CShort(Asc(sTmp))
                         End If
                     Next
-                    If lcount > Len(vstrCurWord) Then
+                    If lcount > lLength Then
                         vstrCurWord = " "
                     End If
                 End If
@@ -869,7 +876,7 @@ Public Class cFavSearchWords
             End If
 
             If Not objobject Is Nothing Then
-                For Each objelement In objobject.ChildNodes
+                For Each objelement In objobject.ChildNodes.Cast(Of System.Xml.XmlElement)().ToList()
                     ' A non-blank old link selects rename mode. Comparing a String with Nothing in
                     ' VB treats Nothing as "", so a blank or missing link falls through to the
                     ' removal mode below.

@@ -318,8 +318,8 @@ Public Class CHKLMKBuilder
 			Dim sTemp As String = Trim(xReg.GetKBServer())
 			Dim sTemp2 As String = Left(sTemp, 2) ' Check for a network drive..
 
-			' "http:" anywhere in the path, in any case, counts as a web install.
-			If InStr(LCase(sTemp), "http:") <> 0 Then
+			' "http:" or "https:" anywhere in the path, in any case, counts as a web install.
+			If InStr(LCase(sTemp), "http:") <> 0 Or InStr(LCase(sTemp), "https:") <> 0 Then
 				GetInstallType = "www"
 			ElseIf sTemp2 = "\\" Then
 				GetInstallType = "Client"

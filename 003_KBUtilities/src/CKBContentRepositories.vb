@@ -841,6 +841,7 @@ Public Class CKBContentRepositories
         Catch ex As Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
+            gstrMsg = ResourceIds.GetResString(1953) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CKBContentRepositories::UpdateProjectRank()")
 
@@ -901,6 +902,7 @@ Public Class CKBContentRepositories
         Catch ex As System.Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
+            gstrMsg = ResourceIds.GetResString(1952) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CKBContentRepositories::GetProjectRank()")
 

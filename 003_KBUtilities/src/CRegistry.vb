@@ -130,6 +130,7 @@ Public Class CRegistry
             bDeleteValueName = False
             Exit Function
         Finally
+            If Not vSubKey Is Nothing Then vSubKey.Close()
             vSubKey = Nothing
         End Try
     End Function
@@ -165,15 +166,16 @@ Public Class CRegistry
                 ' An empty value name reads the key's default (unnamed) value.
                 vValue = vSubKey.GetValue(vsValueName)
                 If vValue Is Nothing Then
-                    ' A missing value is seeded with its default and written back, so the first
-                    ' read also stores it. For example, the first read of "Size" under the font
-                    ' key stores and returns 8.
+                    ' A missing value is seeded with its default and, in the current-user branch,
+                    ' written back, so the first read also stores it. For example, the first read
+                    ' of "Size" under the font key stores and returns 8. The machine branch is
+                    ' opened read-only and keeps what it has.
                     vValue = GetDefaultData(vsKeyPath, vsValueName)
                     ' An empty or missing default becomes a single space, so SetValue never
                     ' receives Nothing and later reads find a stored value instead of seeding it
                     ' again. Callers must trim to treat the space as empty.
                     If Len(vValue) = 0 Then vValue = " "
-                    vSubKey.SetValue(vsValueName, vValue)
+                    If vlngKey = -2147483647 Then vSubKey.SetValue(vsValueName, vValue)
                 End If
                 vSubKey.Close()
                 Return vValue
@@ -334,6 +336,7 @@ Public Class CRegistry
                     SubKey = Registry.LocalMachine.CreateSubKey(vsKeyPath)
                 End If
                 SubKey.SetValue(vsKeyName, vvarValueData)
+                SubKey.Close()
             End If
         Catch
             ResourceIds.glngErrorNumber = Err.Number
@@ -548,6 +551,7 @@ Public Class CRegistry
             ' The key is opened read-only and only tested for existence. A root value other than
             ' the two listed returns False.
             If Not vSubKey Is Nothing Then
+                vSubKey.Close()
                 Return True
             Else
                 Return False
@@ -695,6 +699,8 @@ Public Class CRegistry
             ' vGetValueName catches its own errors. An exception here comes only from converting
             ' the result to Integer, and that case falls back to 96.
             pixels = vGetValueName(-2147483646, "SOFTWARE\Microsoft\Windows NT\CurrentVersion\FontDPI", "LogPixels")
+            ' A missing FontDPI key reads as Nothing, which is 0 here.
+            If pixels = 0 Then pixels = 96
             Return pixels
         Catch ex As Exception
             pixels = 96 ' Default DPI value

@@ -293,6 +293,8 @@ Public Class CRepositoryStructure
                 ' 20 - 5 + 1 = 11 characters, giving "Book_Folder", which is then looked up under
                 ' the matching Book.
                 sNode = Right(sXPath, Len(sXPath) - nPos2 - Len("Book/") + 1)
+                ' An acronym with no Book gives Nothing.
+                If objNode Is Nothing Then Exit Try
                 objSubNode = objNode.SelectSingleNode(sNode)
                 If Not objSubNode Is Nothing Then
                     GetKBTOCData = objSubNode.InnerText
@@ -717,7 +719,10 @@ Public Class CRepositoryStructure
 
         Try
             Dim strFolder As String
-            strFolder = GetFolderName(sProductName, sBookFile)
+            ' The folder is that of the book whose Book_File is the given file.
+            For Each sBookAcro As String In GetAllBookAcros(sProductName)
+                If StrComp(GetKBTOCData("KB_Master/KB_Books/Book/Book_File", sProductName, sBookAcro), sBookFile, CompareMethod.Text) = 0 Then strFolder = GetFolderName(sProductName, sBookAcro)
+            Next
             ' StrComp treats Nothing as an empty string, so both a missing folder and an empty one
             ' return Nothing.
             If StrComp(strFolder, Nothing) <> 0 Then

@@ -5,6 +5,7 @@ Friend Class CContentHandlerImpl
     Implements Interop.MSXML2.IVBSAXContentHandler
     Dim strCurrentLocation As String
     Dim boolOK As Boolean
+    Dim strCurrentText As String
 
     Private Sub IVBSAXContentHandler_startElement(ByRef strNamespaceURI As String, ByRef strLocalName As String, ByRef strQName As String, ByVal attributes As Interop.MSXML2.IVBSAXAttributes) Implements Interop.MSXML2.IVBSAXContentHandler.startElement
         ' Any failure in this handler, such as a row beyond the bounds of gstrFiles, skips that
@@ -12,6 +13,7 @@ Friend Class CContentHandlerImpl
         On Error Resume Next
 
         boolOK = True
+        strCurrentText = Nothing
 
         If strLocalName = "DeviceDefFile" Or strLocalName = "BlockDefFile" Or strLocalName = "IncludeFile" Or strLocalName = "OtherFile" Then
             ' Rows of gstrFiles are indexed by this counter, so the first listed file fills row 1.
@@ -32,6 +34,7 @@ Friend Class CContentHandlerImpl
     End Sub
 
     Private Sub IVBSAXContentHandler_endElement(ByRef strNamespaceURI As String, ByRef strLocalName As String, ByRef strQName As String) Implements Interop.MSXML2.IVBSAXContentHandler.endElement
+        boolOK = False
     End Sub
 
     Private Sub IVBSAXContentHandler_characters(ByRef strText As String) Implements Interop.MSXML2.IVBSAXContentHandler.characters
@@ -39,10 +42,11 @@ Friend Class CContentHandlerImpl
         ' Line feeds in element text are stored as CR+LF pairs.
         strText = Replace(strText, vbLf, vbCrLf)
 
-        ' boolOK is set in startElement and cleared after one characters call. So only the first
-        ' text chunk after a start tag is kept. Later chunks, and text that follows a child's end
-        ' tag, are ignored.
+        ' boolOK is set in startElement and cleared at the end tag. So the chunks of an element's
+        ' text are gathered, and text that follows a child's end tag is ignored.
         If boolOK Then
+            strCurrentText = strCurrentText & strText
+            strText = strCurrentText
             If strCurrentLocation = "MasterVendor" Then
                 gstrMasterVendor = strText
             End If
@@ -69,7 +73,6 @@ Friend Class CContentHandlerImpl
                 gstrFiles(gintNumberOfFiles, 3) = strText
             End If
         End If
-        boolOK = False
     End Sub
 
     Private WriteOnly Property IVBSAXContentHandler_documentLocator() As Interop.MSXML2.IVBSAXLocator Implements Interop.MSXML2.IVBSAXContentHandler.documentLocator
@@ -369,8 +372,10 @@ Public Class CContent
             regkey = Registry.CurrentUser.OpenSubKey("Control Panel\International", False)
 
             strRegKey = regkey.GetValue("sDate")
+            regkey.Close()
 
-            d = System.DateTime.Now
+            ' The first of this month, so adding a month changes no day field.
+            d = System.DateTime.Today.AddDays(1 - System.DateTime.Today.Day)
             di = d.AddYears(1)
 
             strNY = d.ToShortDateString()

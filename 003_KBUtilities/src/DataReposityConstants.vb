@@ -141,7 +141,7 @@ Module DataReposityConstants
     Public Const gGN_ASC_INT_START As Short = 47    ' / forward slash
     Public Const gGN_ASC_INT_END As Short = 58      ': colon
     ''' <summary>
-    ''' Exclusive bounds. ReplaceSpecCharToXMLChar keeps characters with Asc 30 to 126 and turns
+    ''' Exclusive bounds. ReplaceSpecCharToXMLChar keeps characters with codes 30 to 126 and turns
     ''' the rest into numeric references.
     ''' </summary>
     Public Const gGN_ASCVALIDCHAR_START As Short = 29     'VRS 6.0
@@ -257,6 +257,16 @@ Module DataReposityConstants
     End Function
 
 
+    ''' <summary>
+    ''' A name as an XPath string literal: in apostrophes, in double quotes when it holds an
+    ''' apostrophe, or joined with concat() when it holds both.
+    ''' </summary>
+    Public Function XPathLiteral(ByVal sText As String) As String
+        If InStr(sText, "'") = 0 Then Return "'" & sText & "'"
+        If InStr(sText, DQUOTE) = 0 Then Return DQUOTE & sText & DQUOTE
+        Return "concat('" & Replace(sText, "'", "', " & DQUOTE & "'" & DQUOTE & ", '") & "')"
+    End Function
+
     '********************************************************************************
     'Description: Constructs the query name and hname from the given node location
     'Parameters: strNodelocation - This varible holds the node location
@@ -288,10 +298,10 @@ Module DataReposityConstants
                     strQuery = "Book_Master/Book_Headings/Heading"
                     strHName = strArray(iUBound)
                 Case 2
-                    strQuery = "Book_Master/Book_Headings/Heading[HName='" & strArray(1) & "']/Heading"
+                    strQuery = "Book_Master/Book_Headings/Heading[HName=" & XPathLiteral(strArray(1)) & "]/Heading"
                     strHName = strArray(iUBound)
                 Case 3
-                    strQuery = "Book_Master/Book_Headings/Heading[HName='" & strArray(1) & "']/Heading[HName='" & strArray(2) & "']/Heading"
+                    strQuery = "Book_Master/Book_Headings/Heading[HName=" & XPathLiteral(strArray(1)) & "]/Heading[HName=" & XPathLiteral(strArray(2)) & "]/Heading"
                     strHName = strArray(iUBound)
             End Select
 
@@ -597,13 +607,19 @@ Module DataReposityConstants
 
         Try
 
+            ' Ampersands are escaped first, so the numeric references added next keep theirs.
+            If InStr(vstrCurWord, gsAMP) <> 0 Then
+                vstrCurWord = Replace(vstrCurWord, gsAMP, gsXML_AMP)
+
+            End If
+
             intCount = 1
             Do
                 If Len(vstrCurWord) <> 0 Then
                     Dim strCurChar As String = Mid(vstrCurWord, intCount, 1)
-                    'VRS 6.0
-                    If Not (Asc(strCurChar) > gGN_ASCVALIDCHAR_START And Asc(strCurChar) < gGN_ASCVALIDCHAR_END) Then
-                        vstrCurWord = Replace(vstrCurWord, strCurChar, gGN_HTMSPECIALCHAR_START & CStr(Asc(strCurChar)) & gGN_HTMSPECIALCHAR_END)
+                    'VRS 6.0 - references give the character's Unicode code point
+                    If Not (AscW(strCurChar) > gGN_ASCVALIDCHAR_START And AscW(strCurChar) < gGN_ASCVALIDCHAR_END) Then
+                        vstrCurWord = Replace(vstrCurWord, strCurChar, gGN_HTMSPECIALCHAR_START & CStr(AscW(strCurChar)) & gGN_HTMSPECIALCHAR_END)
                     End If
                     ' The length is read again on each pass because the text grows as
                     ' references are inserted. An empty input leaves the loop at once and is
@@ -617,13 +633,8 @@ Module DataReposityConstants
                 End If
             Loop
 
-            '.. replace the amp, lt, gt, quote and apos
-            If InStr(vstrCurWord, gsAMP) <> 0 Then
-                ' Ampersands are escaped before the other four, so the & in the &lt;, &gt;,
-                ' &quot; and &apos; added next is not escaped a second time.
-                vstrCurWord = Replace(vstrCurWord, gsAMP, gsXML_AMP)
-
-            End If
+            '.. replace the lt, gt, quote and apos; the amp is done above, so the & in the &lt;,
+            ' &gt;, &quot; and &apos; added here is not escaped a second time.
             If InStr(vstrCurWord, gsLT) <> 0 Then
                 vstrCurWord = Replace(vstrCurWord, gsLT, gsXML_LT)
 

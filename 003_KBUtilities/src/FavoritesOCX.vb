@@ -109,7 +109,7 @@ Public Class CFavOCXPromoteNode
 
 			'Check if node has child
 			'Set the xpath
-			sParentNode = "Book_Master/Book_Headings/Heading[HName='" & sHName & "']/Heading"
+			sParentNode = "Book_Master/Book_Headings/Heading[HName=" & XPathLiteral(sHName) & "]/Heading"
 
 			'Instantiate the xml document
 			objBookDocument = New XmlDocument
@@ -253,6 +253,9 @@ Public Class CFavOCXPromoteNode
 					End If
 
 				Next
+
+				' No listed heading carries the selected name, so nothing is promoted.
+				If objNode.FirstChild Is Nothing OrElse objNode.FirstChild.InnerText <> sHName Then Exit Try
 
 				' The first attribute holds the level. An H2 becomes H1 and its direct Heading
 				' children become H2; an H3 only changes its own level.

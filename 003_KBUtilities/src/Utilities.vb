@@ -386,9 +386,8 @@ Module Utilities
 
 
             If iInitCount = 0 Then
-                ' The counter is raised before any registry read, so if the read throws, later
-                ' calls skip this block and every key path stays Nothing for the life of the
-                ' process.
+                ' The counter is raised before any registry read; if the read throws, the Catch
+                ' lowers it again, so a later call tries once more.
                 iInitCount += 1
                 ' Only a parent value of 1, the same as mintWinParentValue, reads the prefix from
                 ' HKLM. The web value (-1), the default (0) or any other value uses the fixed
@@ -428,7 +427,9 @@ Module Utilities
             gstrMsg = Err.Number
             gstrMsg = gstrMsg & ": " & Err.Description
             MsgBox(gstrMsg, MsgBoxStyle.Critical + MsgBoxStyle.OKOnly, "KB Utilities - Utilities.bas::Main()")
+            iInitCount = 0
         Finally
+            If Not regkey Is Nothing Then regkey.Close()
             regkey = Nothing
         End Try
     End Sub

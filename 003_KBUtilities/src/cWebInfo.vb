@@ -36,10 +36,9 @@ Public Class cWebInfo
                 ' cleared, so later calls on this instance search nothing and keep the first
                 ' result.
                 If m_bFileFound = False Then
-                    ' Only entries whose attributes are exactly Directory are searched; a
-                    ' folder that also carries Hidden, ReadOnly or similar flags is skipped.
+                    ' Every folder is searched, whatever other flags it carries besides Directory.
                     ' The recursion runs before the name test, so the search is depth-first.
-                    If (System.IO.File.GetAttributes(File) = FileAttributes.Directory) Then GetFileFromDirectories(File)
+                    If (System.IO.File.GetAttributes(File) And FileAttributes.Directory) = FileAttributes.Directory Then GetFileFromDirectories(File)
                     If (File.EndsWith("KB_Master.dll")) Then
 
                         Dim intIndex As Integer = File.Length
@@ -194,10 +193,14 @@ Public Class cWebInfo
                             objProcess.Kill()
 
                         End If
+                        objProcess.Dispose()
 
                     Next
 
                 End If
+                For Each objProcess In objProcessArray
+                    objProcess.Dispose()
+                Next
             End If
 
         Catch ex As System.Exception

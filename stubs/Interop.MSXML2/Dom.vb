@@ -193,6 +193,9 @@ Public Class DOMDocument40
         End Get
     End Property
 
+    ''' <summary>Loads here always finish within load, whichever way it is set.</summary>
+    Public Property async As Boolean = True
+
     ''' <summary>As MSXML does, a file that can't be read or parsed gives False and an empty document.</summary>
     Public Function load(ByVal xmlSource As Object) As Boolean
         Try
