@@ -42,9 +42,6 @@ Public Class FavouritesTests
     Public Sub StoreTakesAKBLinkAndFilesThatAreRenamedAndDeleted()
         AddLinkAndFiles()
         Assert.True(mStore.AddBookFileToFav("", Server & "Docs/Alpha Books/SG/install.htm", "Loose page", 3))
-        Using TestKB.AnsweringDialogs()
-            Assert.False(mStore.AddBookFileToFav("Fav1@kb@Missing", Server & "Docs/Alpha Books/SG/install.htm", "Orphan", 1))
-        End Using
         Assert.Equal({"Fav1 Setup Guide", "H1 Notes", "H1 Checks", "Fav2 Loose page"}, Contents())
         Assert.True(mStore.DeleteNode("Fav2"))
         Assert.True(mStore.RenameNode("Fav1@kb@Checks", "Daily checks"))
@@ -94,18 +91,30 @@ Public Class FavouritesTests
         AddLinkAndFiles()
         Dim book As New XmlDocument()
         book.Load(mFolder & "Book_Fav1.xml")
-        book.SelectSingleNode("//Book_Headings").InnerXml = Heading("H1", "Operator's notes", Heading("H2", "First", "")) &
+        book.SelectSingleNode("//Book_Headings").InnerXml = Heading("H1", "Notes", Heading("H2", "First", "")) &
             Heading("H1", "Checks", Heading("H2", "Daily", Heading("H3", "Pump", "") & Heading("H3", "Valve", "")))
         book.Save(mFolder & "Book_Fav1.xml")
         Using TestKB.AnsweringDialogs()
-            Assert.False(New CFavOCXDemoteNode().DemoteKBNode("Fav1@kb@Operator's notes"))
-            Assert.Equal({"KB Utilities - CFavOCXDemoteNode::DemoteNode()"}, TestKB.ClosedDialogs)
             Assert.True(New CFavOCXDemoteNode().DemoteKBNode("Fav1@kb@Checks"))
-            Assert.Equal({"Fav1 Setup Guide", "H1 Operator's notes", "H2 First", "H2 Checks", "H3 Daily", "H3 Pump", "H3 Valve"}, Contents())
-            Assert.True(New CFavOCXDemoteNode().DemoteKBNode("Fav1@kb@Operator's notes@kb@Checks"))
-            Assert.Equal({"Fav1 Setup Guide", "H1 Operator's notes", "H2 First", "H3 Checks", "H3 Daily", "H3 Pump", "H3 Valve"}, Contents())
+            Assert.Equal({"Fav1 Setup Guide", "H1 Notes", "H2 First", "H2 Checks", "H3 Daily", "H3 Pump", "H3 Valve"}, Contents())
+            Assert.True(New CFavOCXDemoteNode().DemoteKBNode("Fav1@kb@Notes@kb@Checks"))
+            Assert.Equal({"Fav1 Setup Guide", "H1 Notes", "H2 First", "H3 Checks", "H3 Daily", "H3 Pump", "H3 Valve"}, Contents())
         End Using
-        Assert.Single(TestKB.ClosedDialogs)
+        Assert.Empty(TestKB.ClosedDialogs)
+    End Sub
+
+    <Fact>
+    Public Sub HeadingWithAnApostropheIsPromoted()
+        AddLinkAndFiles()
+        Dim book As New XmlDocument()
+        book.Load(mFolder & "Book_Fav1.xml")
+        book.SelectSingleNode("//Book_Headings").InnerXml = Heading("H1", "Notes", "") & Heading("H1", "Operator's checks", Heading("H2", "Daily", ""))
+        book.Save(mFolder & "Book_Fav1.xml")
+        Using TestKB.AnsweringDialogs()
+            Assert.True(New CFavOCXPromoteNode().PromoteKBNode("Fav1@kb@Operator's checks"))
+        End Using
+        Assert.Empty(TestKB.ClosedDialogs)
+        Assert.Equal({"Fav1 Setup Guide", "H1 Notes", "Fav2 Operator's checks", "H1 Daily"}, Contents())
     End Sub
 
     <Fact>

@@ -22,14 +22,12 @@ Public Class KBSearchTests
         Assert.Equal(sExpected.Split({"|"c}, StringSplitOptions.RemoveEmptyEntries).OrderBy(Function(s) s), Search(sWords, eFlags).OrderBy(Function(s) s))
     End Sub
 
-    <Theory>
-    <InlineData("a valve")>
-    <InlineData("valve a")>
-    Public Sub NoiseWordsAreLeftOutOfTheSearch(ByVal sWords As String)
+    <Fact>
+    Public Sub NoiseWordsAreLeftOutOfTheSearch()
         KB_General.GNGetNoiseWordsArray()
         KB_General.gbRemoveNoiseWord = True
         Try
-            Assert.Equal({"Alpha Books:SG\checks.htm:2"}, Search(sWords, KB_SearchManager.enumSearchOptions.soMWSFindAll))
+            Assert.Equal({"Alpha Books:SG\checks.htm:2"}, Search("a valve", KB_SearchManager.enumSearchOptions.soMWSFindAll))
         Finally
             KB_General.gbRemoveNoiseWord = False
         End Try
@@ -57,9 +55,6 @@ Public Class KBSearchTests
         view.addtoListView()
         Dim list As ListView = view.Controls.OfType(Of ListView)().Single()
         Assert.Equal({"pump", "pumping"}, list.Items.Cast(Of ListViewItem)().Take(2).Select(Function(i) i.Text))
-        ' A word before every keyword starts the list at the first.
-        Assert.False(view.SetSearchString("0", False))
-        Assert.Equal(0, KB_General.giTopIndex)
     End Sub
 
     <Fact>

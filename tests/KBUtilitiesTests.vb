@@ -15,6 +15,7 @@ Public Class KBUtilitiesTests
     Public Sub KBLinkResolvesToItsPageFile()
         Dim sFile As String = New CFavOCXRepository().GetCompleteFilePath("Alpha Books@kb@SG@kb@Install")
         Assert.Equal(Path.GetFullPath(Server & "Docs\Alpha Books\SG\install.htm".Replace("\", "/")), Path.GetFullPath(sFile.Replace("\", "/")))
+        Assert.Null(New CFavOCXRepository().GetCompleteFilePath("Alpha Books@kb@SG@kb@Missing"))
     End Sub
 
     <Fact>

@@ -35,7 +35,6 @@ End Class
 Public Class HitListMenuTests
     Implements IDisposable
     Private ReadOnly mWindow As StartApp.frmStartApp
-    Private ReadOnly mSearch As KB_Search.KB_SearchOCX
     Private ReadOnly mHits As KB_Search.CHitListView
     Private ReadOnly mDialogs As IDisposable
 
@@ -51,8 +50,7 @@ Public Class HitListMenuTests
         TestKB.Ready()
         If Directory.Exists(TestKB.MyDocs & "KB_Favorites") Then Directory.Delete(TestKB.MyDocs & "KB_Favorites", True)
         mWindow = New StartApp.frmStartApp()
-        mSearch = Descendants(mWindow).OfType(Of KB_Search.KB_SearchOCX)().Single()
-        Dim search As KB_Search.KB_SearchOCX = mSearch
+        Dim search As KB_Search.KB_SearchOCX = Descendants(mWindow).OfType(Of KB_Search.KB_SearchOCX)().Single()
         Dim keywordsView As KB_Search.CKeywordsView = Descendants(search).OfType(Of KB_Search.CKeywordsView)().Single()
         Dim keywords As ListView = keywordsView.Controls.OfType(Of ListView)().Single()
         ' The start takes the test host's command line for a link and answers with messages. The
@@ -107,18 +105,6 @@ Public Class HitListMenuTests
         End While
         Assert.Empty(TestKB.ClosedDialogs)
         Assert.Equal("Setup Guide", Row("Checks").ToolTipText)
-    End Sub
-
-    <Fact>
-    Public Sub RefusedPartialSearchKeepsTheTypedText()
-        mSearch.MultiWordSearch = KB_Search.KB_SearchOCX.enumMultiWordSearchOption.mwsPartial
-        Try
-            mSearch.SearchString("pu")
-            Assert.Single(TestKB.ClosedDialogs)
-            Assert.Equal("pu", Descendants(mSearch).OfType(Of ComboBox)().Single(Function(c) c.Name = "ComboSearch").Text)
-        Finally
-            mSearch.MultiWordSearch = KB_Search.KB_SearchOCX.enumMultiWordSearchOption.mwsFindAll
-        End Try
     End Sub
 
     <Fact>

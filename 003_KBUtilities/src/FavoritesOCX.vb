@@ -370,7 +370,7 @@ Public Class CFavOCXPromoteNode
 
 			End Try
 
-			sTemp = "Book_Master/Book_Headings/Heading[HName='" & sHName & "']"
+			sTemp = "Book_Master/Book_Headings/Heading[HName=" & XPathLiteral(sHName) & "]"
 			objHNode = objDOMDocument.SelectSingleNode(sTemp)
 
 			If Not objHNode Is Nothing Then
