@@ -104,13 +104,14 @@ Public Class FavouritesTests
     End Sub
 
     <Fact>
-    Public Sub HeadingWithAnApostropheIsPromoted()
+    Public Sub HeadingWithAnApostropheIsEditedAndPromoted()
         AddLinkAndFiles()
         Dim book As New XmlDocument()
         book.Load(mFolder & "Book_Fav1.xml")
-        book.SelectSingleNode("//Book_Headings").InnerXml = Heading("H1", "Notes", "") & Heading("H1", "Operator's checks", Heading("H2", "Daily", ""))
+        book.SelectSingleNode("//Book_Headings").InnerXml = Heading("H1", "Notes", "") & Heading("H1", "Operator's checks", Heading("H2", "Daily", "") & Heading("H2", "Weekly", ""))
         book.Save(mFolder & "Book_Fav1.xml")
         Using TestKB.AnsweringDialogs()
+            Assert.True(mStore.DeleteNode("Fav1@kb@Operator's checks@kb@Weekly"))
             Assert.True(New CFavOCXPromoteNode().PromoteKBNode("Fav1@kb@Operator's checks"))
         End Using
         Assert.Empty(TestKB.ClosedDialogs)
