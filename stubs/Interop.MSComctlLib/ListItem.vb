@@ -1,7 +1,3 @@
-' Stand-in for the common controls' list item (this machine has no ActiveX): the members the
-' hit list reads from the item under the cursor.
-Public Interface ListItem
-    Property ToolTipText() As String
-    ReadOnly Property Index() As Integer
-    Property Tag() As Object
-End Interface
+' Stand-in for the common controls' type library (this machine has no ActiveX). The start checks
+' that Interop.MSComctlLib.dll stands beside StartApp.exe; the hit list reads its rows as the
+' list view's own items, so nothing in it is called.
