@@ -412,8 +412,7 @@ Partial Public Class CKeywordsView
     Public Sub AddKeyWords()
         Try
             Call LoadKeywords()
-            ' The list is filled on the thread that owns the control, as Windows Forms requires.
-            BeginInvoke(New MethodInvoker(AddressOf addtoListView))
+            Call addtoListView()
         Catch exError As Exception
             MsgBox(exError.Message, , "KB_Search :: CKeywordsView " & System.Reflection.MethodBase.GetCurrentMethod().Name)
         End Try

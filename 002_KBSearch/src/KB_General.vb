@@ -1409,13 +1409,12 @@ Module KB_General
                     If UCase(sPieces(lCount)) = UCase(objNodeList.Item(lVarCount).InnerText) Then
                         'It replace the noise word with blank character, as a whole word
                         sPieces(lCount) = ""
-                        strSearchText = Join(sPieces, gsSEARCH_STRING_DELIMITER)
                         'toggles the flag
                         gbNoiseWordFound = True
                     End If
                 Next
             Next
-            Return strSearchText
+            Return Join(sPieces, gsSEARCH_STRING_DELIMITER)
 
         Catch eError As System.Exception
             Return strSearchWord
