@@ -1,12 +1,12 @@
 Friend Class clsCHandlerBookImpl
 	Implements Interop.MSXML2.IVBSAXContentHandler
-    Private mintCount As Short
+    Private mintLastIndex As Short
     Private mbLinkFound As Boolean
     Private mbHFile As Boolean
     Private mstrAttValue As String
     Private marrsArrLink() As String
-    Private mintarrsArrLinkCount As Short
-    Private mbstrParse As Boolean
+    Private mintArrLinkIndex As Short
+    Private mbInHName As Boolean
     Private mstrFlinkValue As String
     Private mstrFullName As String
     Private mstrLinkParsed As String
@@ -20,7 +20,7 @@ Friend Class clsCHandlerBookImpl
             mstrFullName = Nothing
             
             If rstrQName = "HName" Then
-                mbstrParse = True
+                mbInHName = True
                 If vobjAttributes.length >= 1 Then
                     ' The first attribute of HName is kept as a second place to look for a piece.
                     mstrFlinkValue = vobjAttributes.getValue(0)
@@ -28,7 +28,7 @@ Friend Class clsCHandlerBookImpl
                     mstrFlinkValue = Nothing
                 End If
             Else
-                mbstrParse = False
+                mbInHName = False
             End If
             
             If mbLinkFound = True Then
@@ -53,77 +53,75 @@ Friend Class clsCHandlerBookImpl
     ' Member is fired when the parser encounters the end tag of an element.
     Private Sub ContentHandlerImpl_IVBSAXContentHandler_endElement(ByRef rstrNamespaceURI As String, ByRef rstrLocalName As String, ByRef rstrQName As String) Implements Interop.MSXML2.IVBSAXContentHandler.endElement
         Dim blnRightLink As Boolean
-        Dim strFullNameStrPos As String
-        Dim strFlinkValueStrPos As String
-        Dim intarrsArrLinkCountSt As Short
+        Dim intFullNamePos As Integer
+        Dim intFlinkValuePos As Integer
         Dim strTempFullName As String
         Try
             strTempFullName = Nothing
             ' Matching runs only on the close of an HName that had no child element, because any
-            ' start tag clears mbstrParse.
-            If mbstrParse = True Then
-                intarrsArrLinkCountSt = mintarrsArrLinkCount
-                mbstrParse = False
+            ' start tag clears mbInHName.
+            If mbInHName = True Then
+                mbInHName = False
                 
-                While (1 = 1)
+                While True
                     blnRightLink = False
-                    If mintarrsArrLinkCount <= mintCount Then
-                        If Len(Trim(marrsArrLink(mintarrsArrLinkCount))) Then
+                    If mintArrLinkIndex <= mintLastIndex Then
+                        If Len(Trim(marrsArrLink(mintArrLinkIndex))) Then
                             ' A piece matches if it appears anywhere, ignoring case, in the entry
                             ' text or in the entry's first attribute. Consecutive pieces keep
                             ' matching within one entry.
-                            strFullNameStrPos = InStr(1, UCase(mstrFullName), UCase(marrsArrLink(mintarrsArrLinkCount)))
-                            strFlinkValueStrPos = InStr(UCase(mstrFlinkValue), UCase(marrsArrLink(mintarrsArrLinkCount)))    'DB Defect 210
+                            intFullNamePos = InStr(1, UCase(mstrFullName), UCase(marrsArrLink(mintArrLinkIndex)))
+                            intFlinkValuePos = InStr(UCase(mstrFlinkValue), UCase(marrsArrLink(mintArrLinkIndex)))    'DB Defect 210
                             
-                            If strFullNameStrPos Or strFlinkValueStrPos Then                'DB Defect 210
+                            If intFullNamePos Or intFlinkValuePos Then                'DB Defect 210
                                 blnRightLink = True
                                 If strTempFullName = Nothing Then
                                     ' A piece found at position 1 starts a new "@kb@" segment.
                                     ' Otherwise a leading "." makes it extend the previous
                                     ' segment.
-                                    If strFullNameStrPos = 1 Or strFlinkValueStrPos = 1 Then
-                                        strTempFullName = marrsArrLink(mintarrsArrLinkCount)
+                                    If intFullNamePos = 1 Or intFlinkValuePos = 1 Then
+                                        strTempFullName = marrsArrLink(mintArrLinkIndex)
                                     Else
-                                        strTempFullName = "." & marrsArrLink(mintarrsArrLinkCount)
+                                        strTempFullName = msFULL_LINK_DELIMETER & marrsArrLink(mintArrLinkIndex)
                                     End If
                                 Else
-                                    strTempFullName = strTempFullName & "." & marrsArrLink(mintarrsArrLinkCount)
+                                    strTempFullName = strTempFullName & msFULL_LINK_DELIMETER & marrsArrLink(mintArrLinkIndex)
                                 End If
                                 ' If the next piece repeats this one, both are written as separate
                                 ' "@kb@" segments. The index advances only one place, so the
                                 ' repeated piece is still the next one looked for.
-                                If UCase(marrsArrLink(mintarrsArrLinkCount)) = UCase(marrsArrLink(mintarrsArrLinkCount + 1)) Then
-                                    mstrLinkParsed = mstrLinkParsed & "@kb@" & strTempFullName & "@kb@" & _
-                                    marrsArrLink(mintarrsArrLinkCount + 1)
-                                    mintarrsArrLinkCount = mintarrsArrLinkCount + 1
+                                If UCase(marrsArrLink(mintArrLinkIndex)) = UCase(marrsArrLink(mintArrLinkIndex + 1)) Then
+                                    mstrLinkParsed = mstrLinkParsed & msNEWFULL_LINK_DELIMETER & strTempFullName & msNEWFULL_LINK_DELIMETER & _
+                                    marrsArrLink(mintArrLinkIndex + 1)
+                                    mintArrLinkIndex = mintArrLinkIndex + 1
                                     ' This arms the next HFile start tag to publish the rebuilt
                                     ' link.
                                     mbLinkFound = True
                                     Exit While
                                 Else
-                                    ' This is the last piece. The index moves past mintCount,
+                                    ' This is the last piece. The index moves past mintLastIndex,
                                     ' which marks the link as complete.
-                                    If mintarrsArrLinkCount = mintCount Then
+                                    If mintArrLinkIndex = mintLastIndex Then
                                         mbLinkFound = True
-                                        mintarrsArrLinkCount = mintarrsArrLinkCount + 1
-                                        If Left(strTempFullName, 1) = "." Then
+                                        mintArrLinkIndex = mintArrLinkIndex + 1
+                                        If Left(strTempFullName, 1) = msFULL_LINK_DELIMETER Then
                                             mstrLinkParsed = mstrLinkParsed + strTempFullName
                                         Else
-                                            mstrLinkParsed = mstrLinkParsed & "@kb@" & strTempFullName
+                                            mstrLinkParsed = mstrLinkParsed & msNEWFULL_LINK_DELIMETER & strTempFullName
                                         End If
                                         Exit While
                                     Else
-                                        mintarrsArrLinkCount = mintarrsArrLinkCount + 1
+                                        mintArrLinkIndex = mintArrLinkIndex + 1
                                     End If
                                 End If
                             Else
                                 ' A partial match is kept, and the index stays on the unmatched
                                 ' piece for the next HName.
                                 If strTempFullName <> Nothing Then
-                                    If Left(strTempFullName, 1) = "." Then
+                                    If Left(strTempFullName, 1) = msFULL_LINK_DELIMETER Then
                                         mstrLinkParsed = mstrLinkParsed + strTempFullName
                                     Else
-                                        mstrLinkParsed = mstrLinkParsed & "@kb@" & strTempFullName
+                                        mstrLinkParsed = mstrLinkParsed & msNEWFULL_LINK_DELIMETER & strTempFullName
                                         
                                     End If
                                 End If
@@ -132,7 +130,7 @@ Friend Class clsCHandlerBookImpl
                             
                         Else
                             ' A blank piece is skipped, as the split drops empty ones.
-                            mintarrsArrLinkCount = mintarrsArrLinkCount + 1
+                            mintArrLinkIndex = mintArrLinkIndex + 1
                         End If
                     Else
                         Exit While
@@ -161,7 +159,7 @@ Friend Class clsCHandlerBookImpl
                     mbHFile = False
                 End If
             End If
-            If mbstrParse = True Then
+            If mbInHName = True Then
                 mstrFullName = mstrFullName & rstrText
             End If
         Catch ex As Exception
@@ -181,7 +179,7 @@ Friend Class clsCHandlerBookImpl
         Try
             ' The link is cleared unless the match index has passed the last piece. Because the
             ' index starts at 2, a link of two pieces or fewer is left unchanged here.
-            If mintarrsArrLinkCount <= mintCount Then gstrParseText = Nothing
+            If mintArrLinkIndex <= mintLastIndex Then gstrParseText = Nothing
         Catch ex As Exception
             gstrMsg = Err.Number & ": " & Err.Description
             MsgBox(gstrMsg, MsgBoxStyle.OkOnly + MsgBoxStyle.Information, "KB_QuickNav::clsCHandlerBookImpl-" & _
@@ -209,15 +207,15 @@ Friend Class clsCHandlerBookImpl
 
         Try
             
-            ' The link in gstrParseText is split into dot-separated pieces. mintCount becomes the
+            ' The link in gstrParseText is split into dot-separated pieces. mintLastIndex becomes the
             ' index of the last non-empty piece.
-            msplitDBFullLink(marrsArrLink, gstrParseText, mintCount)
+            msplitDBFullLink(marrsArrLink, gstrParseText, mintLastIndex)
             ' The first two pieces are copied as they are and matching starts at piece 2. For
             ' example, "A.B.C.D" starts as "A@kb@B", and C and D are then matched against HName
             ' entries.
-            mintarrsArrLinkCount = 2
+            mintArrLinkIndex = 2
             mstrLinkParsed = marrsArrLink(0)
-            mstrLinkParsed = mstrLinkParsed & "@kb@" & marrsArrLink(1)
+            mstrLinkParsed = mstrLinkParsed & msNEWFULL_LINK_DELIMETER & marrsArrLink(1)
         Catch ex As Exception
             MsgBox("Error  No:" & Err.Number & vbCr & "Error Description:" & Err.Description, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly)
         End Try
@@ -233,13 +231,13 @@ Friend Class clsCHandlerBookImpl
         Dim lintUbound, lintPplace, lintTplace As Short
 
         Try
-            arrsTemp = Split(vstrFullLink, ".")
+            arrsTemp = Split(vstrFullLink, msFULL_LINK_DELIMETER)
             lintUbound = UBound(arrsTemp)
 
             ' A link ending in "." gives an empty last piece. The dot is kept on the previous
             ' piece and the empty piece is dropped when counting, so "A.B." becomes A and "B.".
             If arrsTemp(lintUbound) = "" Then
-                arrsTemp(lintUbound - 1) = arrsTemp(lintUbound - 1) & "."
+                arrsTemp(lintUbound - 1) = arrsTemp(lintUbound - 1) & msFULL_LINK_DELIMETER
             End If
             lintCount1 = 0
             Do
@@ -257,7 +255,7 @@ Friend Class clsCHandlerBookImpl
                             For lintCount2 = lintCount1 + 1 To lintUbound
                                 lintTplace = InStr(arrsTemp(lintCount2), "]")
                                 lintLength = Len(arrsTemp(lintCount1)) + lintTplace
-                                arrsTemp(lintCount1) = arrsTemp(lintCount1) & "." & arrsTemp(lintCount2)
+                                arrsTemp(lintCount1) = arrsTemp(lintCount1) & msFULL_LINK_DELIMETER & arrsTemp(lintCount2)
                                 ' Each absorbed piece is marked and then shifted out, so the
                                 ' pieces that follow close the gap.
                                 arrsTemp(lintCount2) = "$##$"
@@ -300,7 +298,7 @@ Friend Class clsCHandlerBookImpl
 
             lintCount3 = rintCountFileLink + 1
             ' The array gets one spare slot past the last piece, so the lookahead at index + 1 in
-            ' endElement stays in range when the index equals mintCount.
+            ' endElement stays in range when the index equals mintLastIndex.
             ReDim rarrsReturnFileLink(lintCount3)
             lintCount3 = 0
 
