@@ -209,7 +209,7 @@ Module StartApp_General
     End Sub
 
     ''' <summary>
-    ''' Ids read by frmVersionInfo; each needs a matching "str" entry, e.g. gID_OK needs "str151".
+    ''' Ids read by frmVersionInfo and the splash; each needs a matching "str" entry, e.g. gID_OK needs "str151".
     ''' </summary>
     Public Const gID_PRODUCT As Integer = 101
     Public Const gID_NAME As Integer = 102

@@ -71,10 +71,6 @@ Friend Class frmExperionPKSSplashScreen
 		Dim iLength As Integer
 		Dim iRet As Integer
         Dim oRegistry As New KB_Utilities.CRegistry
-		Dim strCopyright As String
-		Dim strNotice As String
-		Dim strPKS As String
-        Dim strVersion As String
         Dim SystemInfo As KB_Utilities.CSystemInfo
         Dim objDynHelp As New KB_Utilities.CDynHelp
 
@@ -96,22 +92,22 @@ Friend Class frmExperionPKSSplashScreen
 
 		bLoadMainForm = True
 
-		If strCmdLineStr = "5" Then
-			MsgBox("Please pass Fulllink as argument", 64, "Knowledge Builder")
+		If strCmdLineStr = msFIVE Then
+			MsgBox("Please pass Fulllink as argument", MsgBoxStyle.Information, "Knowledge Builder")
 			End
-		ElseIf Strings.Left(strCmdLineStr, 1) = "5" And Len(strCmdLineStr) > 1 Then
+		ElseIf Strings.Left(strCmdLineStr, 1) = msFIVE And Len(strCmdLineStr) > 1 Then
             objDynHelp.DynCallInfo = strCmdLineStr
 			Dim strSpp As String
 			Dim strArgs As String
 
-			strSpp = 5 & " "
+			strSpp = msFIVE & msSPACE
 			' InStr is 1-based and Len(" ") - 1 is 0, so the parameters are the text after the
 			' first space. For "5 abc.htm", iRet is 2 and strParms is Right(s, 9 - 2) = "abc.htm".
-			iRet = InStr(strCmdLineStr, " ")
-			iRet = iRet + (Len(" ") - 1)
+			iRet = InStr(strCmdLineStr, msSPACE)
+			iRet = iRet + (Len(msSPACE) - 1)
 			Dim strParms As String
 			strParms = vbNullString
-			If iRet > Len(" ") - 1 Then
+			If iRet > Len(msSPACE) - 1 Then
 				strParms = Strings.Right(strCmdLineStr, Len(strCmdLineStr) - iRet)
 
                 strParms = StartApp_General.TrimQuotes(strParms)
@@ -123,27 +119,21 @@ Friend Class frmExperionPKSSplashScreen
 			End If
 
 			' Dots become "@kb@" unless the marker is already present, so "a.b" becomes "a@kb@b".
-			If strParms.IndexOf("@kb@") = -1 Then
-                strParms = Replace(strParms, ".", "@kb@")
+			If strParms.IndexOf(msNEWFULL_LINK_DELIMETER) = -1 Then
+                strParms = Replace(strParms, msFULL_LINK_DELIMETER, msNEWFULL_LINK_DELIMETER)
 			End If
 
 			bLoadMainForm = False
 
-            Dim AppTitle As String
-            Dim varPrevAPP As String
-
-            varPrevAPP = Nothing
-            AppTitle = "Simple Knowledge Builder"
-
             ' A Nothing class name lets FindWindow match any window with exactly this title.
-            If FindWindow(varPrevAPP, AppTitle) <> 0 Then
-                ActivatePrevInstance("Simple Knowledge Builder")
+            If FindWindow(Nothing, gstrSIMPLE_KNOWLEDGE_BUILDER) <> 0 Then
+                ActivatePrevInstance(gstrSIMPLE_KNOWLEDGE_BUILDER)
             Else
                 objDynHelp.launchSimpleKB(strSpp + strParms)
             End If
 			Close()
 			Exit Sub
-		ElseIf strCmdLineStr = "6" Then
+		ElseIf strCmdLineStr = msSIX Then
 			Dim tobjDynAddHelp As New KB_Utilities.CDynAddHelp
 			Dim tobjRegistry As New KB_Utilities.CHKLMKBuilder
 			' A blank UseType is set to "Full" before help is added.
@@ -153,7 +143,7 @@ Friend Class frmExperionPKSSplashScreen
 			tobjDynAddHelp.AddHelp(Nothing, Nothing)
 			Close()
 			Exit Sub
-		ElseIf Strings.Left(strCmdLineStr, 1) = "6" And Len(strCmdLineStr) > 1 Then
+		ElseIf Strings.Left(strCmdLineStr, 1) = msSIX And Len(strCmdLineStr) > 1 Then
 			Dim tobjDynAddHelp As New KB_Utilities.CDynAddHelp
 			Dim tobjRegistry As New KB_Utilities.CHKLMKBuilder
 			Dim strToken As String
@@ -165,10 +155,10 @@ Friend Class frmExperionPKSSplashScreen
 
 			' iRet ends on the last character of "<*>". For "6abc<*>sec", InStr gives 5, iRet is 7
 			' and the section is Right(s, 10 - 7) = "sec".
-			iRet = InStr(strCmdLineStr, "<*>")
-			iRet = iRet + (Len("<*>") - 1)
+			iRet = InStr(strCmdLineStr, msGENERICSEPERATOR)
+			iRet = iRet + (Len(msGENERICSEPERATOR) - 1)
 			strSection = vbNullString
-			If iRet > Len("<*>") - 1 Then
+			If iRet > Len(msGENERICSEPERATOR) - 1 Then
 				strSection = Strings.Right(strCmdLineStr, Len(strCmdLineStr) - iRet)
                 strSection = StartApp_General.TrimQuotes(strSection)
 			End If
@@ -179,7 +169,7 @@ Friend Class frmExperionPKSSplashScreen
                 strToken = StartApp_General.TrimQuotes(Strings.Right(strCmdLineStr, iLength - 2))
 				tobjDynAddHelp.AddHelp(strToken, Nothing)
 			ElseIf Len(strSection) > 0 Then
-				iRet = InStr(strCmdLineStr, "<*>")
+				iRet = InStr(strCmdLineStr, msGENERICSEPERATOR)
 				' The token runs from character 3 up to the separator. For "6 abc<*>sec", InStr
 				' gives 6 and Mid(s, 3, 3) = "abc".
 				strToken = Mid(strCmdLineStr, 3, iRet - 3)
@@ -206,17 +196,13 @@ Friend Class frmExperionPKSSplashScreen
 
 		bLoadCheck = False
 		SystemInfo = New KB_Utilities.CSystemInfo
-        strVersion = SystemInfo.FileVersion(msKBSTARTAPP)
-        lblKB.Text = StartApp_General.objResource.getString("str102")
-		lblVersion.Text = strVersion
+        lblKB.Text = StartApp_General.objResource.getString("str" & gID_NAME)
+		lblVersion.Text = SystemInfo.FileVersion(msKBSTARTAPP)
 		lblVersion.ForeColor = Color.FromArgb(127, 127, 127)
-        strCopyright = StartApp_General.objResource.getString("str103")
-		lblCopyRight.Text = strCopyright
-        strNotice = StartApp_General.objResource.getString("str104")
+		lblCopyRight.Text = StartApp_General.objResource.getString("str" & gID_COPYRIGHT)
 		lblNotice.Font = Microsoft.VisualBasic.Compatibility.VB6.FontChangeSize(lblNotice.Font, 7)
-		lblNotice.Text = strNotice
-        strPKS = StartApp_General.objResource.getString("str107")
-		lblPKS.Text = strPKS
+		lblNotice.Text = StartApp_General.objResource.getString("str104")
+		lblPKS.Text = StartApp_General.objResource.getString("str107")
 
 		Me.Refresh()
 		If bLoadMainForm Then
@@ -244,7 +230,7 @@ SubError:
 				frm.Show()
 			End If
 		Catch e1 As Exception
-			MsgBox(e1.Message, 0, System.Reflection.MethodInfo.GetCurrentMethod.Name)
+			MsgBox(e1.Message, MsgBoxStyle.OkOnly, System.Reflection.MethodInfo.GetCurrentMethod.Name)
 		End Try
 	End Sub
 
@@ -261,17 +247,13 @@ SubError:
 	End Function
 
 	Private Sub ActivatePrevInstance(ByVal argStrAppToFind As String)
-        Dim appTitle As String
-        appTitle = argStrAppToFind
-
-        Dim objProcess As New System.Diagnostics.Process()
+        Dim objProcess As System.Diagnostics.Process
         Dim objProcessesBy() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcesses()
         Dim objProcess_MainWindowHwnd As Long
-        Dim ret As Long
         For Each objProcess In objProcessesBy
             ' Titles are compared without regard to case, and the first process that matches is
             ' used.
-            If UCase(objProcess.MainWindowTitle) = UCase(appTitle) Then
+            If UCase(objProcess.MainWindowTitle) = UCase(argStrAppToFind) Then
                 objProcess_MainWindowHwnd = objProcess.MainWindowHandle.ToInt32
                 Exit For
             End If
@@ -283,8 +265,8 @@ SubError:
             Exit Sub
         Else
             'must be minimized
-            ret = OpenIcon(objProcess_MainWindowHwnd)
-            ret = SetForegroundWindow(objProcess_MainWindowHwnd)
+            OpenIcon(objProcess_MainWindowHwnd)
+            SetForegroundWindow(objProcess_MainWindowHwnd)
             End
         End If
 	End Sub
@@ -327,12 +309,12 @@ SubError:
                 tmpFile = Microsoft.VisualBasic.Compatibility.VB6.GetPath() & "\" & arrFiles(i)
                 ' A missing file ends the process before any launch mode is handled.
                 If fso.FileExists(tmpFile) = False Then
-                    MsgBox(arrFiles(i) & " does not exist in the current directory. Please re-install Knowledge Builder.", 64, "Knowledge Builder")
+                    MsgBox(arrFiles(i) & " does not exist in the current directory. Please re-install Knowledge Builder.", MsgBoxStyle.Information, "Knowledge Builder")
                     End
                 End If
             Next
         Catch e1 As Exception
-            MsgBox(e1.Message, 0, "StartApp :: " & System.Reflection.MethodInfo.GetCurrentMethod.Name)
+            MsgBox(e1.Message, MsgBoxStyle.OkOnly, "StartApp :: " & System.Reflection.MethodInfo.GetCurrentMethod.Name)
         End Try
 	End Function
 	Private Sub HideOtherLanguageBookset()
@@ -370,7 +352,7 @@ SubError:
 
 			objCRegistry.SetValueName(&H80000001, msSEARCH_REGISTRY_PATH, msHIDEKB, tmp)
 		Catch e As Exception
-			MsgBox(e.Message, 0, "StartApp :: " & System.Reflection.MethodInfo.GetCurrentMethod.Name)
+			MsgBox(e.Message, MsgBoxStyle.OkOnly, "StartApp :: " & System.Reflection.MethodInfo.GetCurrentMethod.Name)
 		End Try
 
 	End Sub
@@ -378,7 +360,7 @@ SubError:
 	Private Function GetOtherLanguageProjects(ByVal strLangID As String) As ArrayList
         Try
             Dim arrOtherLangProjects As ArrayList
-            Dim Endloop As Integer
+            Dim iProduct As Integer
             Dim i As Integer
             Dim oRegistry As New KB_Utilities.CRegistry
             Dim oContentRepositories As KB_Utilities.CKBContentRepositories
@@ -416,15 +398,15 @@ SubError:
 
             If strLangID <> "ENU" Then
 
-                For Endloop = 0 To arrAvailableProducts.Count - 1
+                For iProduct = 0 To arrAvailableProducts.Count - 1
                     ' For language DEU, "Book_DEU" gives "Book_", which is trimmed to "Book" and
                     ' kept visible. A product without "_DEU" gives "", which removes nothing.
-                    Dim strtest As String = Mid(arrAvailableProducts.Item(Endloop), 1, InStr(arrAvailableProducts.Item(Endloop), "_" & strLangID))
-                    If InStrRev(strtest, "_") > 0 Then
-                        strtest = Mid(strtest, 1, InStrRev(strtest, "_") - 1)
+                    Dim strBaseName As String = Mid(arrAvailableProducts.Item(iProduct), 1, InStr(arrAvailableProducts.Item(iProduct), "_" & strLangID))
+                    If InStrRev(strBaseName, "_") > 0 Then
+                        strBaseName = Mid(strBaseName, 1, InStrRev(strBaseName, "_") - 1)
                     End If
-                    If arrOtherLangProjects.Contains(strtest) Then
-                        arrOtherLangProjects.Remove(strtest)
+                    If arrOtherLangProjects.Contains(strBaseName) Then
+                        arrOtherLangProjects.Remove(strBaseName)
                     End If
                 Next
             End If
@@ -432,7 +414,7 @@ SubError:
             ' the message.
             GetOtherLanguageProjects = arrOtherLangProjects
         Catch e As Exception
-            MsgBox(e.Message, 0, "StartApp :: " & System.Reflection.MethodInfo.GetCurrentMethod.Name)
+            MsgBox(e.Message, MsgBoxStyle.OkOnly, "StartApp :: " & System.Reflection.MethodInfo.GetCurrentMethod.Name)
         End Try
 
 	End Function
