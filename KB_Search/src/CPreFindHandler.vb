@@ -61,15 +61,15 @@ Public Class CPreFindHandler
             lMemberCount = .Count
 
             If iDirection = enumSearchWordArray.swaArrWordLoc Then
-                arrSearchWords = CType(.Item(lMemberCount), Object)
+                arrSearchWords = .Item(lMemberCount)
             Else
-                arrSearchWords = CType(mcolSearchWords.Item(1), Object)
+                arrSearchWords = mcolSearchWords.Item(1)
             End If
 
             If .Count = 1 Then
                 i = 1
                 Do Until i > lMemberCount
-                    colSearchWords = CType(.Item(i), Object)
+                    colSearchWords = .Item(i)
                     j = 1
                     Do Until j > colSearchWords.Count
                         objSearchHit = CType(colSearchWords(j), CSearchHitInfo)
@@ -90,7 +90,7 @@ Public Class CPreFindHandler
 
                 Do Until i > lMemberCount
 
-                    colSearchWords = CType(.Item(i), Object)
+                    colSearchWords = .Item(i)
                     j = 1
 
                     Do Until j > colSearchWords.Count
@@ -100,7 +100,7 @@ Public Class CPreFindHandler
                         objSearchHit = CType(colSearchWords(j), CSearchHitInfo)
 
                         For k = 0 To arrSearchWords.Length - 1 Step 1
-                            vSearchWord = CType(arrSearchWords(k), Object)
+                            vSearchWord = arrSearchWords(k)
                             objTmpResult = mcolSearchWords(vSearchWord)
                             If objTmpResult Is Nothing Then
                                 fFoundInAll = False
@@ -137,7 +137,7 @@ Public Class CPreFindHandler
         lMemberCount = mcolSearchWords.Count
         i = 1
         Do Until i > lMemberCount
-            colResults = CType(mcolSearchWords.Item(i), Object)
+            colResults = mcolSearchWords.Item(i)
             j = 1
             Do Until j > colResults.Count
                 objSearchHit = CType(colResults.Item(j), CSearchHitInfo)
