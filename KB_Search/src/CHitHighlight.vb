@@ -289,8 +289,8 @@ Public Class CHitHighlight
             ProcessFile = False
 
             If objWebBrowser Is Nothing Then
-                Err.Description = GNGetResString(2040)
-                Err.Number = vbObjectError + 2040
+                Err.Description = GNGetResString(gERR_INV_WEB_BROWSER_OBJ)
+                Err.Number = vbObjectError + gERR_INV_WEB_BROWSER_OBJ
                 Err.Raise(Err.Number)
             End If
 
@@ -343,15 +343,15 @@ Public Class CHitHighlight
 
                 If objHtmlDoc Is Nothing Then
                     If sTargetFrame = vbNullString Then
-                        Err.Description = GNGetResString(2058)
-                        Err.Number = vbObjectError + 2058
+                        Err.Description = GNGetResString(gERR_RETRIEVE_DOC_OBJECT)
+                        Err.Number = vbObjectError + gERR_RETRIEVE_DOC_OBJECT
                         Err.Raise(Err.Number)
                     Else
-                        Err.Description = GNGetResString(2059)
+                        Err.Description = GNGetResString(gERR_RETRIEVE_FRAME_DOC_OBJECT)
                         ' The resource text carries a %s placeholder that is filled with the frame
                         ' name.
-                        Err.Description = Replace(Err.Description, "%s", sTargetFrame)
-                        Err.Number = vbObjectError + 2059
+                        Err.Description = Replace(Err.Description, gsSTRING_PLACE_HOLDER, sTargetFrame)
+                        Err.Number = vbObjectError + gERR_RETRIEVE_FRAME_DOC_OBJECT
                         Err.Raise(Err.Number)
                     End If
                 End If
@@ -359,13 +359,13 @@ Public Class CHitHighlight
                 '*** A DispHTMLDcumnet.Body is set at this point
                 If objHtmlDoc.body Is Nothing Then
                     If sTargetFrame = vbNullString Then
-                        Err.Description = GNGetResString(2058)
-                        Err.Number = vbObjectError + 2058
+                        Err.Description = GNGetResString(gERR_RETRIEVE_DOC_OBJECT)
+                        Err.Number = vbObjectError + gERR_RETRIEVE_DOC_OBJECT
                         Err.Raise(Err.Number)
                     Else
-                        Err.Description = GNGetResString(2059)
-                        Err.Description = Replace(Err.Description, "%s", sTargetFrame)
-                        Err.Number = vbObjectError + 2059
+                        Err.Description = GNGetResString(gERR_RETRIEVE_FRAME_DOC_OBJECT)
+                        Err.Description = Replace(Err.Description, gsSTRING_PLACE_HOLDER, sTargetFrame)
+                        Err.Number = vbObjectError + gERR_RETRIEVE_FRAME_DOC_OBJECT
                         Err.Raise(Err.Number)
                     End If
                 End If
@@ -413,33 +413,33 @@ Public Class CHitHighlight
     End Function
 #Region "Highlight in Word Doc"
     Public Sub HighLightWordInWordDocument(ByVal searchstring As String, ByVal blnMatchCase As Boolean, ByVal spath As String)
-        Dim counter, strCount As Integer
+        Dim counter, iPassCount As Integer
         Dim app As Word.Application
         Dim doc As Word.Document
         Dim work As Word.Find
-        Dim strArray_Renamed() As String
+        Dim arrsWords() As String
         Try
             app = New Word.ApplicationClass
             app.Visible = False
             If mbExactPhrase Then
-                strCount = 1
+                iPassCount = 1
             Else
                 ' Each word separated by one space gets its own pass; for example "red apple tree"
                 ' gives three passes, while an exact phrase always gives one.
-                strArray_Renamed = searchstring.Split(" "c)
-                strCount = strArray_Renamed.Length
+                arrsWords = searchstring.Split(" "c)
+                iPassCount = arrsWords.Length
             End If
             counter = 1
 
             doc = app.Documents.Open(FileName:=spath, ReadOnly:=False)
-            While counter <= strCount
+            While counter <= iPassCount
                 work = doc.Content.Find
                 work.Forward = True
                 work.MatchCase = blnMatchCase
                 If mbExactPhrase Then
                     work.Text = searchstring
                 Else
-                    work.Text = strArray_Renamed(counter - 1)
+                    work.Text = arrsWords(counter - 1)
                 End If
                 ' With wdReplaceAll and no replacement text, every hit keeps its text and only
                 ' takes on this color.
