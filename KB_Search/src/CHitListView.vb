@@ -199,11 +199,11 @@ Public Class CHitListView
                 ' ShellExecute returns 32 or less when it fails. iRetValue stays 0 when no client
                 ' path is set, so message 2060 is also shown in that case.
                 If iRetValue <= 32 Then
-                    MsgBox(KB_General.GNGetResString(2060), MsgBoxStyle.Information)
+                    MsgBox(KB_General.GNGetResString(gERR_PRINT), MsgBoxStyle.Information)
                 End If
             End If
         Catch exp As Exception
-            KB_General.GNShowErrorMessage(2060, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Information)
+            KB_General.GNShowErrorMessage(gERR_PRINT, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Information)
         End Try
     End Sub
 #End Region
@@ -220,10 +220,10 @@ Public Class CHitListView
             Dim columns As ListView.ColumnHeaderCollection
 
             popupMenu = New ContextMenu
-            mnuPrint = New MenuItem(KB_General.objResource.getString("str" & 118.ToString))
-            mnuAddToFavorites = New MenuItem(KB_General.objResource.getString("str" & 119.ToString))
-            mnuCopyReferenceLink = New MenuItem(KB_General.objResource.getString("str" & 120.ToString))
-            mnuHelp = New MenuItem(KB_General.objResource.getString("str" & 121.ToString))
+            mnuPrint = New MenuItem(KB_General.objResource.getString("str" & gID_PRINT))
+            mnuAddToFavorites = New MenuItem(KB_General.objResource.getString("str" & gID_ADD_TO_FAVORITES))
+            mnuCopyReferenceLink = New MenuItem(KB_General.objResource.getString("str" & gID_COPY_REFERNCE_LINK))
+            mnuHelp = New MenuItem(KB_General.objResource.getString("str" & gID_HELP))
             mnuSep3 = New MenuItem("-")
             columns = lstResultView.Columns
 
@@ -240,20 +240,20 @@ Public Class CHitListView
             mlngHitColWidth = 0
             miHitCountColWidth = 0
 
-            columns.Add(KB_General.GNGetResString(6510), 10, HorizontalAlignment.Center)
-            columns.Add(KB_General.objResource.getString("str" & 122.ToString), 10, HorizontalAlignment.Center)
+            columns.Add(KB_General.GNGetResString(gIDS_HIT), 10, HorizontalAlignment.Center)
+            columns.Add(KB_General.objResource.getString("str" & gID_OCCURENCES), 10, HorizontalAlignment.Center)
             ' These assignments replace the captions given to the items at construction.
-            mnuAddToFavorites.Text = KB_General.GNGetResString(6512)
-            mnuCopyReferenceLink.Text = KB_General.GNGetResString(6513)
-            mnuHelp.Text = KB_General.GNGetResString(6515)
-            mnuPrint.Text = KB_General.GNGetResString(6531)
+            mnuAddToFavorites.Text = KB_General.GNGetResString(gIDS_ADDTOFAV)
+            mnuCopyReferenceLink.Text = KB_General.GNGetResString(gIDS_COPYREFLINK)
+            mnuHelp.Text = KB_General.GNGetResString(gIDS_HELP)
+            mnuPrint.Text = KB_General.GNGetResString(gIDS_PRINT)
 
 
             mbStopShowResult = False
             mbReportProgress = True
 
         Catch exp As Exception
-            KB_General.GNShowErrorMessage(2039, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Information)
+            KB_General.GNShowErrorMessage(gERR_INIT_MEM_VARS, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Information)
         End Try
     End Sub
 
@@ -268,8 +268,8 @@ Public Class CHitListView
             If Not Me.DesignMode Then
 
                 If Not bResult Then
-                    mlngHitColWidth = CInt(IIf(KB_General.GNbReadRegistry("HitColumnWidth", retValue), retValue, 0))
-                    miHitCountColWidth = CInt(IIf(KB_General.GNbReadRegistry("HitCountColumnWidth", retValue), retValue, 0))
+                    mlngHitColWidth = CInt(IIf(KB_General.GNbReadRegistry(gsPROP_HITCOLUMNWIDTH, retValue), retValue, 0))
+                    miHitCountColWidth = CInt(IIf(KB_General.GNbReadRegistry(gsPROP_HITCOUNTCOLUMNWIDTH, retValue), retValue, 0))
                     bResult = True
                 End If
 
@@ -286,7 +286,7 @@ Public Class CHitListView
         Try
             ClearResultColl()
         Catch exp As Exception
-            KB_General.GNShowErrorMessage(2028, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
+            KB_General.GNShowErrorMessage(gERR_CLEAN_INTERNAL_MEMORY, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
         End Try
     End Sub
 
@@ -304,8 +304,8 @@ Public Class CHitListView
 
             columns = lstResultView.Columns
 
-            columns.Add(KB_General.GNGetResString(6510), 10, HorizontalAlignment.Center)
-            columns.Add(KB_General.objResource.getString("str" & 122.ToString), 10, HorizontalAlignment.Center)
+            columns.Add(KB_General.GNGetResString(gIDS_HIT), 10, HorizontalAlignment.Center)
+            columns.Add(KB_General.objResource.getString("str" & gID_OCCURENCES), 10, HorizontalAlignment.Center)
 
             lstResultView.Refresh()
 
@@ -377,7 +377,7 @@ Public Class CHitListView
                 mnuAddToFavorites.Enabled = False
             End If
         Catch exp As Exception
-            KB_General.GNShowErrorMessage(2029, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
+            KB_General.GNShowErrorMessage(gERR_UPDATE_MENU, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
         End Try
     End Sub
     'At this point, the hit array is sorted in descending order according to
@@ -443,7 +443,7 @@ Public Class CHitListView
         Exit Function
 Handler:
         ' Any other error is raised again with this class and method as its source.
-        If Err.Number = 5 Then
+        If Err.Number = gERR_ITEM_NOT_FOUND Then
             rbRetIsNew = True
             Resume Next
         End If
@@ -496,7 +496,7 @@ Handler:
             'indicate start of process 
             StopShowResult = False
             'hide area or Book options
-            hideareas = IIf(KB_General.GNbReadRegistry("HideAreas", setemparray), setemparray, "")
+            hideareas = IIf(KB_General.GNbReadRegistry(gsPROP_HIDEAREAS, setemparray), setemparray, "")
             ' A semicolon-separated list of area names. Areas in it are passed over in the top-hit
             ' pass below.
             If hideareas <> vbNullString Then
@@ -607,9 +607,9 @@ Handler:
                             ' Progress runs from 90 to 100. Integer division is used, so hit 5 of
                             ' 20 gives 50 \ 20 + 90 = 92, and the last hit gives 100.
                             If ReportProgress = True Then
-                                lPerDone = lNewIndex * 10
+                                lPerDone = lNewIndex * giWORK_FOR_HITLISTVIEW
                                 lPerDone = lPerDone \ lHitsPerArea
-                                lPerDone = lPerDone + 65 + 25
+                                lPerDone = lPerDone + giWORK_FOR_ICH + giWORK_FOR_SM
                                 RaiseEvent evtSearchStatus(Me, New evtSearchStatusEventArgs(Nothing, lPerDone))
                             End If
                             ' A handler of evtSearchStatus may set StopShowResult. The loop then
@@ -674,7 +674,7 @@ Handler:
             AdjustListColWidth()
 
         Catch exp As Exception
-            KB_General.GNShowErrorMessage(2031, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
+            KB_General.GNShowErrorMessage(gERR_GROUP, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
         End Try
     End Sub
 
@@ -738,7 +738,7 @@ Handler:
             ' Attributes other than the title and link return an empty string.
             Select Case sAttribute
                 Case msFILE_TITLE_NODE_TITLE_ATT
-                    GetFileInfo = KB_General.GNGetResString(6529)
+                    GetFileInfo = KB_General.GNGetResString(gIDS_TITLE_UNKNOWN)
                     If Not robjHitResult Is Nothing Then
                         GetFileInfo = GetFileInfo & " - " & robjHitResult.KBLink
                     Else
@@ -837,7 +837,7 @@ Handler:
                 End If
             End If
         Catch exp As Exception
-            KB_General.GNShowErrorMessage(2032, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
+            KB_General.GNShowErrorMessage(gERR_ADD_TO_FAV, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
         End Try
     End Sub
 
@@ -868,10 +868,10 @@ Handler:
                 ClipboardSetText(sLink)
             Else
                 Err.Clear()
-                KB_General.GNShowErrorMessage(2051, "CHitListView CopyReferenceLink", MsgBoxStyle.Exclamation)
+                KB_General.GNShowErrorMessage(gERR_RETRIEVE_KBLINK, "CHitListView CopyReferenceLink", MsgBoxStyle.Exclamation)
             End If
         Catch exp As Exception
-            KB_General.GNShowErrorMessage(2033, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
+            KB_General.GNShowErrorMessage(gERR_COPY_TO_CLIPBOARD, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
         End Try
     End Sub
 
@@ -897,14 +897,14 @@ Handler:
             sServer = KB_General.GNGetKBServer()
             ' Help needs a configured KB server. Without one, message 2054 is shown and nothing is
             ' raised.
-            If sServer = vbNullString Then Err.Clear() : KB_General.GNShowErrorMessage(2054, "CHitlistView :: HelpClick", MsgBoxStyle.Exclamation) : Exit Sub
+            If sServer = vbNullString Then Err.Clear() : KB_General.GNShowErrorMessage(gERR_INV_SERVER_PATH, "CHitlistView :: HelpClick", MsgBoxStyle.Exclamation) : Exit Sub
 
             objFavOCXRepository = New KB_Utilities.CFavOCXRepository
             stopic = objFavOCXRepository.GetCompleteFilePath(msKB_SEARCH_HELP_FULL_LINK)
             RaiseEvent evtNavigateTo(Me, New evtNavigateToEventArgs(stopic))
 
         Catch exp As Exception
-            KB_General.GNShowErrorMessage(2055, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
+            KB_General.GNShowErrorMessage(gERR_SHOW_HELPFILE, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
         End Try
     End Sub
 
@@ -927,8 +927,8 @@ Handler:
             ' it sets the width.
             miHitCountColWidth = columns.Item(miHL_HASH_COL - 1).Width + 20
 
-            KB_General.GNSaveRegistry("HitColumnWidth", mlngHitColWidth)
-            KB_General.GNSaveRegistry("HitCountColumnWidth", miHitCountColWidth)
+            KB_General.GNSaveRegistry(gsPROP_HITCOLUMNWIDTH, mlngHitColWidth)
+            KB_General.GNSaveRegistry(gsPROP_HITCOUNTCOLUMNWIDTH, miHitCountColWidth)
         Catch exp As Exception
             MessageBox.Show(exp.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
             Exit Sub
@@ -947,7 +947,7 @@ Handler:
                 .Height = Me.ClientRectangle.Height
             End With
         Catch exp As Exception
-            KB_General.GNShowErrorMessage(2012, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
+            KB_General.GNShowErrorMessage(gERR_RESIZE_CONTROL, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
             Exit Sub
         End Try
     End Sub
@@ -1031,7 +1031,7 @@ Handler:
                     SelectedHitResult = KB_General.GNFormCompletePath(objInfoCollection.HitArea, objInfoCollection.KBLink)
                 End If
             Catch exp As Exception
-                KB_General.GNShowErrorMessage(2035, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
+                KB_General.GNShowErrorMessage(gERR_IDENTIFY_HIT_SEL_RESULT_PAGE, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
             End Try
         End Get
     End Property
@@ -1047,7 +1047,7 @@ Handler:
                     SelectedHitKBLink = objInfoCollection.HitArea & "@kb@" & GetFileInfo(objInfoCollection, msFILE_TITLE_NODE_LINK_ATT)
                 End If
             Catch exp As Exception
-                KB_General.GNShowErrorMessage(2035, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
+                KB_General.GNShowErrorMessage(gERR_IDENTIFY_HIT_SEL_RESULT_PAGE, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
             End Try
         End Get
     End Property
@@ -1061,7 +1061,7 @@ Handler:
                     lstResultView.Refresh()
                 End If
             Catch exp As Exception
-                KB_General.GNShowErrorMessage(2021, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
+                KB_General.GNShowErrorMessage(gERR_SET_RESULT_GRID, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
             End Try
         End Set
     End Property
@@ -1121,7 +1121,7 @@ Handler:
                 End If
             End If
         Catch exp As Exception
-            KB_General.GNShowErrorMessage(2035, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
+            KB_General.GNShowErrorMessage(gERR_IDENTIFY_HIT_SEL_RESULT_PAGE, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
         End Try
     End Function
 
@@ -1138,7 +1138,7 @@ Handler:
             AddToResultColl(rcolHitInfo)
             ShowResults()
         Catch exp As Exception
-            KB_General.GNShowErrorMessage(2036, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
+            KB_General.GNShowErrorMessage(gERR_SET_HIT_RESULT_INFO, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
             ClearResultColl()
             Exit Sub
         End Try
@@ -1196,12 +1196,12 @@ Handler:
             ' With no products an error is raised and handled by the Catch below, which shows
             ' message 2039.
             If colKBProducts Is Nothing Then
-                Err.Description = KB_General.GNGetResString(2042)
-                Err.Number = vbObjectError + 2042
+                Err.Description = KB_General.GNGetResString(gERR_NO_KB_INSTALLED)
+                Err.Number = vbObjectError + gERR_NO_KB_INSTALLED
                 Err.Raise(Err.Number)
             ElseIf colKBProducts.Count = 0 Then
-                Err.Description = KB_General.GNGetResString(2042)
-                Err.Number = vbObjectError + 2042
+                Err.Description = KB_General.GNGetResString(gERR_NO_KB_INSTALLED)
+                Err.Number = vbObjectError + gERR_NO_KB_INSTALLED
                 Err.Raise(Err.Number)
             End If
 
@@ -1225,8 +1225,8 @@ Handler:
                 sFilePath = KB_General.GNFormCompletePath(iPdt, strFileToCheck)
 
                 If objWebInfo.CheckFileExists(sFilePath) = False Then
-                    Err.Description = KB_General.GNGetResString(2049)
-                    Err.Description = Replace(Err.Description, "%s", iPdt, 1, -1, CompareMethod.Binary)
+                    Err.Description = KB_General.GNGetResString(gERR_TITLE_FILE_NOT_EXIST)
+                    Err.Description = Replace(Err.Description, gsSTRING_PLACE_HOLDER, iPdt, 1, -1, CompareMethod.Binary)
                     ' A missing main title file is reported for every product except "My
                     ' Favorites".
                     If Not tmpColl Is Nothing And iPdt <> "My Favorites" Then tmpColl.Add(Err.Description)
@@ -1239,8 +1239,8 @@ Handler:
                         ' so the two must match.
                         mcolFileTitlesNode.Add(nodeTitleLink, iPdt)
                     Catch
-                        Err.Description = KB_General.GNGetResString(2050)
-                        Err.Description = Replace(Err.Description, "%s", iPdt, 1, -1, CompareMethod.Binary)
+                        Err.Description = KB_General.GNGetResString(gERR_LOADING_TITLE_FILE_OF_KB)
+                        Err.Description = Replace(Err.Description, gsSTRING_PLACE_HOLDER, iPdt, 1, -1, CompareMethod.Binary)
                         If Not tmpColl Is Nothing Then tmpColl.Add(Err.Description)
                     End Try
                 End If
@@ -1269,14 +1269,14 @@ Handler:
                         ' msError is only appended to here and never cleared.
                         KB_General.msError = KB_General.msError & iControl & vbCrLf
                     Next iControl
-                    MessageBox.Show(KB_General.msError, KB_General.objResource.getString("str" & 101.ToString), MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    MessageBox.Show(KB_General.msError, KB_General.objResource.getString("str" & gIDS_KB_NAME), MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
             End If
 
         Catch exp As Exception
             KB_General.GNSaveErrorObject()
             KB_General.GNRestoreErrorObject()
-            KB_General.GNShowErrorMessage(2039, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
+            KB_General.GNShowErrorMessage(gERR_INIT_MEM_VARS, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
             bRetVal = False
         End Try
 
@@ -1311,7 +1311,7 @@ Handler:
 
 
         Catch exp As Exception
-            KB_General.GNShowErrorMessage(2024, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
+            KB_General.GNShowErrorMessage(gERR_CHANGE_FONT, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
         End Try
     End Function
 
@@ -1323,7 +1323,7 @@ Handler:
         Try
             Me.BackColor = System.Drawing.ColorTranslator.FromOle(iColor)
         Catch exp As Exception
-            KB_General.GNShowErrorMessage(2025, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
+            KB_General.GNShowErrorMessage(gERR_CHANGE_COLOR, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
         End Try
     End Function
 
@@ -1403,7 +1403,7 @@ Handler:
                 RaiseEvent evtResultItemSelected(Me, Nothing)
             End If
         Catch exp As Exception
-            KB_General.GNShowErrorMessage(2035, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
+            KB_General.GNShowErrorMessage(gERR_IDENTIFY_HIT_SEL_RESULT_PAGE, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
         End Try
 
     End Sub

@@ -181,7 +181,7 @@ Public Class CIndexContentHandler
                 Return GetCombinedHitCount
             End If
         Catch objException As Exception
-            If Err.Number = 5 Then 'Item not found return the iHitCount, as it is.
+            If Err.Number = gERR_ITEM_NOT_FOUND Then 'Item not found return the iHitCount, as it is.
                 GetCombinedHitCount = iHitCount
                 Exit Function
             End If
@@ -222,7 +222,7 @@ Public Class CIndexContentHandler
 ' Reached when Add finds the key in use. The stored entry takes the summed count in place, and the
 ' new object is not added.
 L0:
-        If Err.Number = 457 Then ' the key is already present
+        If Err.Number = gERR_DUPLICATE_KEY Then ' the key is already present
             objExistingHitInfo = CType(mcolWordResult.Item(sKey), CSearchHitInfo)
             objExistingHitInfo.Hits = iHits
             Resume Next
@@ -276,7 +276,7 @@ L0:
         End If
         Exit Function
 L0:
-        If Err.Number = 5 And bCreate Then
+        If Err.Number = gERR_ITEM_NOT_FOUND And bCreate Then
             Err.Clear()
             bCreateInternal = True
             Resume Next
@@ -850,11 +850,11 @@ L0:
 
         colItem = GNGetProducts()
         If colItem Is Nothing Then
-            Err.Description = GNGetResString(2042)
+            Err.Description = GNGetResString(gERR_NO_KB_INSTALLED)
             Err.Number = -2147219462
             Err.Raise(Err.Number)
         ElseIf colItem.Count = 0 Then
-            Err.Description = GNGetResString(2042)
+            Err.Description = GNGetResString(gERR_NO_KB_INSTALLED)
             Err.Number = -2147219462
             Err.Raise(Err.Number)
         End If
@@ -923,7 +923,7 @@ L0:
                     On Error GoTo L0
                     strURL = GNFormCompletePath(CStr(sItem), sSearchDirPath)
                     If strURL = Nothing Then
-                        Err.Description = GNGetResString(2043)
+                        Err.Description = GNGetResString(gERR_UNABLE_FORM_PATH)
                         Err.Number = -2147219461
                         Err.Raise(Err.Number)
                     End If
@@ -940,7 +940,7 @@ L0:
             ' Progress reaches 65 percent at most here. Example: one product and 10 words, after a
             ' group of 4: 4 * 65 \ 10 = 26. The divisor is never zero, because the loop needs
             ' words and the product list was checked non-empty.
-            lngPerDone = (lngTotalKBs * 65) \ lngTotalKBWordsToSearch
+            lngPerDone = (lngTotalKBs * giWORK_FOR_ICH) \ lngTotalKBWordsToSearch
             RaiseEvent evtSearchStatus(Nothing, lngPerDone)
         End While
 

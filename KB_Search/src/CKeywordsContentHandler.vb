@@ -181,11 +181,11 @@ Public Class CKeywordsContentHandler
                 ' Only when miParent is 1 does an absent or empty product list raise. The raise
                 ' lands in the outer catch and shows a message.
                 If (colEffectiveProducts Is Nothing) Then
-                    vb.Err.Description = KB_General.GNGetResString(2042)
+                    vb.Err.Description = KB_General.GNGetResString(gERR_NO_KB_INSTALLED)
                     vb.Err.Number = -2147219462
                     vb.Err.Raise(vb.Err.Number)
                 ElseIf (colEffectiveProducts.Count = 0) Then
-                    vb.Err.Description = KB_General.GNGetResString(2042)
+                    vb.Err.Description = KB_General.GNGetResString(gERR_NO_KB_INSTALLED)
                     vb.Err.Number = -2147219462
                     vb.Err.Raise(vb.Err.Number)
                 End If
@@ -264,13 +264,13 @@ Public Class CKeywordsContentHandler
                 'Handle core files - sKB_REL_MASTER
                 sFilePath = KB_General.GNFormCompletePath(sTemp, "Search_Words\" & msKB_MASTER_FILE)
                 If (sFilePath = vbNullString) Then
-                    vb.Err.Description = KB_General.GNGetResString(2043)
+                    vb.Err.Description = KB_General.GNGetResString(gERR_UNABLE_FORM_PATH)
                     If Not (mcolErrors Is Nothing) Then
                         mcolErrors.Add(vb.Err.Description)
                     End If
                 ElseIf Not (objWebInfo.CheckFileExists(sFilePath)) Then
-                    vb.Err.Description = KB_General.GNGetResString(2044)
-                    vb.Err.Description = vb.Replace(vb.Err.Description, "%s", CStr(objTemp))
+                    vb.Err.Description = KB_General.GNGetResString(gERR_KEYWORD_INDEX_DOESNOT_EXIST)
+                    vb.Err.Description = vb.Replace(vb.Err.Description, gsSTRING_PLACE_HOLDER, CStr(objTemp))
                     ' A missing core file for My Favorites is not reported. Any other product adds
                     ' resource string 2044 with its name in place of %s.
                     If (Not (mcolErrors Is Nothing)) And (objTemp <> "My Favorites") Then

@@ -208,7 +208,7 @@ Partial Public Class CKeywordsView
             ' The error message appears only on the first failure. Later failures just return
             ' False.
             If mbShowError = True Then
-                GNShowErrorMessage(2013, FName, vbExclamation)
+                GNShowErrorMessage(gERR_SET_KEYWORD, FName, vbExclamation)
                 mbShowError = False
             End If
             SetSearchString = False
@@ -268,7 +268,7 @@ Partial Public Class CKeywordsView
             Windows.Forms.Cursor.Current = oldCursor
             iError = vbExclamation
             If Err.Number = -2147219462 Then iError = vbCritical
-            GNShowErrorMessage(2038, System.Reflection.MethodBase.GetCurrentMethod().Name, iError)
+            GNShowErrorMessage(gERR_LOAD_KEYWORDS, System.Reflection.MethodBase.GetCurrentMethod().Name, iError)
         End Try
     End Sub
 
@@ -281,7 +281,7 @@ Partial Public Class CKeywordsView
             Me.Font = VB6.FontChangeBold(Me.Font, blnBold)
             Me.Font = VB6.FontChangeItalic(Me.Font, blnItalic)
         Catch exError As Exception
-            GNShowErrorMessage(2024, System.Reflection.MethodBase.GetCurrentMethod().Name, MsgBoxStyle.Exclamation)
+            GNShowErrorMessage(gERR_CHANGE_FONT, System.Reflection.MethodBase.GetCurrentMethod().Name, MsgBoxStyle.Exclamation)
         End Try
     End Function
 
@@ -292,7 +292,7 @@ Partial Public Class CKeywordsView
             ' An OLE color holds red in the low byte, so &HFF gives pure red.
             Me.BackColor = System.Drawing.ColorTranslator.FromOle(iColor)
         Catch exError As Exception
-            GNShowErrorMessage(2025, System.Reflection.MethodBase.GetCurrentMethod().Name, MsgBoxStyle.Exclamation)
+            GNShowErrorMessage(gERR_CHANGE_COLOR, System.Reflection.MethodBase.GetCurrentMethod().Name, MsgBoxStyle.Exclamation)
         End Try
     End Function
 #End Region

@@ -83,7 +83,7 @@ Friend Class CResizeControls
 			bInitObjects = True
 			
 		Catch ex As Exception
-			Call GNShowErrorMessage(2039, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly)
+			Call GNShowErrorMessage(gERR_INIT_MEM_VARS, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly)
 			bInitObjects = False
 		End Try
 	End Function

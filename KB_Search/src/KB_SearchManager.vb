@@ -166,7 +166,7 @@ Public Class KB_SearchManager
             End If
 
         Catch excep As Exception
-            If (Err.Number = 5) Then
+            If (Err.Number = gERR_ITEM_NOT_FOUND) Then
                 GetCombinedHitCount = iHitCount
                 Exit Function
             End If
@@ -261,7 +261,7 @@ ErrorHandler:
         ' This is the progress budget for this pass: 65 + 25 ends at 90. With the literal flag it
         ' gets 15 and ends at 80, leaving 80 to 90 for FindLiteral. Example: with 200 candidate
         ' links and 25 left, progress after 100 of them is 65 + 12 = 77.
-        iWorkStillNeeded = 100 - 65 - 10
+        iWorkStillNeeded = giPERCENT - giWORK_FOR_ICH - giWORK_FOR_HITLISTVIEW
 
         If (Me.SearchFlag And enumSearchOptions.soLiteralSearch) Then
             iWorkStillNeeded = iWorkStillNeeded - miWORK_FOR_LITERALSEARCH
@@ -314,13 +314,13 @@ ErrorHandler:
                     iOneThreshold += 1
 
                     iProcessed = (iOneThreshold * iWorkStillNeeded) \ colWordLocs.Count
-                    iProcessed = iProcessed + 65
+                    iProcessed = iProcessed + giWORK_FOR_ICH
                     RaiseEvent evtSearchStatus(Nothing, iProcessed)
                 Next objHitResult
 
             End If
         End If
-        RaiseEvent evtSearchStatus(Nothing, 65 + iWorkStillNeeded)
+        RaiseEvent evtSearchStatus(Nothing, giWORK_FOR_ICH + iWorkStillNeeded)
 
 
         Exit Sub
@@ -330,7 +330,7 @@ ErrorHandler:
 
         ' Error 5 here means a missing key in a Collection lookup. It marks the current link as
         ' not matching instead of ending the search.
-        If (Err.Number = 5) Then
+        If (Err.Number = gERR_ITEM_NOT_FOUND) Then
             fMatch = False
             Resume Next
         End If
@@ -381,7 +381,7 @@ ErrorHandler:
                     If (Me.StopSearch) Then Exit For
                     j += 1
                     iProcessed = (j * iOneThreshold) \ colWordLocs.Count
-                    iProcessed = iProcessed + 65
+                    iProcessed = iProcessed + giWORK_FOR_ICH
                     RaiseEvent evtSearchStatus(Nothing, iProcessed)
                     If mbMaxHitsReached Then Exit For
                 Next
@@ -407,7 +407,7 @@ ErrorHandler:
 
                     'To show the current process status
                     iProcessed = (N * iOneThreshold) \ iTotalToBeProcessed
-                    iProcessed = iProcessed + 65 + iOneThreshold
+                    iProcessed = iProcessed + giWORK_FOR_ICH + iOneThreshold
                     RaiseEvent evtSearchStatus(Nothing, iProcessed)
 
                     If mbMaxHitsReached Then Exit For
@@ -420,7 +420,7 @@ ErrorHandler:
 
 ErrorHandler:
 
-        If (Err.Number = 5) Then
+        If (Err.Number = gERR_ITEM_NOT_FOUND) Then
             fMatch = False
             Resume Next
         End If
@@ -556,7 +556,7 @@ ErrorHandler:
                 ' Progress runs from 80 to 90 across the documents. Example: with 40 documents,
                 ' after the 20th it reports 80 + (20 * 10) \ 40 = 85.
                 iProcessed = (iHit * miWORK_FOR_LITERALSEARCH) \ colCopyOfKBFile.Count
-                iProcessed = iProcessed + 65 + 15
+                iProcessed = iProcessed + giWORK_FOR_ICH + 15
 
                 RaiseEvent evtSearchStatus(Nothing, iProcessed)
             Next

@@ -68,7 +68,7 @@ Partial Public Class KB_SearchOCX
         MyBase.New()
         ' no DPI value found in the registry, assume the standard one
         If mintDPIValue = vbNullString Then
-            mintDPIValue = 96
+            mintDPIValue = giSTANDARD_DPI_VALUE
         End If
         'This call is required by the Windows Control Form Designer.
         InitializeComponent()
@@ -97,7 +97,7 @@ Partial Public Class KB_SearchOCX
         Try
             ' Directly shown advanced search page
             ShowAdvancedPage = Not ShowAdvancedPage
-            ToolTip1.SetToolTip(btnSearch, KB_General.objResource.getString("str" & 126))
+            ToolTip1.SetToolTip(btnSearch, KB_General.objResource.getString("str" & gID_SEARCH_FOR_ANY))
         Catch ex As Exception
             MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
@@ -125,16 +125,16 @@ Partial Public Class KB_SearchOCX
                 ' to All Words.
                 If Not bAdobeReaderInstalled And Not bCheckifwordInstalled Then
 
-                    i = MsgBox(KB_General.objResource.getString("str" & 128), vbOKCancel, KB_General.objResource.getString("str" & 101))
+                    i = MsgBox(KB_General.objResource.getString("str" & gIDS_EXACTPHRASE_ACROWRITER_WORD), vbOKCancel, KB_General.objResource.getString("str" & gIDS_KB_NAME))
 
                 ElseIf Not bAdobeReaderInstalled Then
-                    i = MsgBox(KB_General.objResource.getString("str" & 113) & vbNewLine & KB_General.objResource.getString("str" & 114), vbOKCancel, KB_General.objResource.getString("str" & 101))
+                    i = MsgBox(KB_General.objResource.getString("str" & gIDS_EXACTPHRASE_ACROWRITER1) & vbNewLine & KB_General.objResource.getString("str" & gIDS_EXACTPHRASE_ACROWRITER2), vbOKCancel, KB_General.objResource.getString("str" & gIDS_KB_NAME))
 
                 ElseIf Not bCheckifwordInstalled Then
-                    i = MsgBox(KB_General.objResource.getString("str" & 129), vbOKCancel, KB_General.objResource.getString("str" & 101))
+                    i = MsgBox(KB_General.objResource.getString("str" & gIDS_EXACTPHRASE_WORD), vbOKCancel, KB_General.objResource.getString("str" & gIDS_KB_NAME))
 
                 Else
-                    i = MsgBox(KB_General.objResource.getString("str" & 103), vbOKCancel, KB_General.objResource.getString("str" & 101))
+                    i = MsgBox(KB_General.objResource.getString("str" & gIDS_EXACTPHRASE_LONGTIME), vbOKCancel, KB_General.objResource.getString("str" & gIDS_KB_NAME))
 
                 End If
 
@@ -175,7 +175,7 @@ Partial Public Class KB_SearchOCX
                 ' reached. The flag it sets is used by the next search.
                 iQuoteCount = iQuoteCount + 1
                 If iQuoteCount = 2 Then
-                    iResult = MsgBox(KB_General.objResource.getString("str" & 103), vbOKCancel, KB_General.objResource.getString("str" & 101))
+                    iResult = MsgBox(KB_General.objResource.getString("str" & gIDS_EXACTPHRASE_LONGTIME), vbOKCancel, KB_General.objResource.getString("str" & gIDS_KB_NAME))
                     If iResult = MsgBoxResult.Ok Then mbForceExact = True
                     iQuoteCount = 0
                 End If
@@ -207,9 +207,9 @@ Partial Public Class KB_SearchOCX
                 mobjResizeCtl.bSetControlInfo(Me.lblProgressBar.Name, CResizeControls.enumResizeConstants.RESIZE_HOR)
                 mobjResizeCtl.bSetControlInfo(Me.ProgressBar1.Name, CResizeControls.enumResizeConstants.RESIZE_HOR)
                 ' the initial width depends on the screen DPI
-                If mintDPIValue <> 96 Then
+                If mintDPIValue <> giSTANDARD_DPI_VALUE Then
                     Dim iDPIDifference As Integer
-                    iDPIDifference = mintDPIValue - 96 + 5
+                    iDPIDifference = mintDPIValue - giSTANDARD_DPI_VALUE + 5
                     mobjResizeCtl.SetInitialSize(Me.btnSearch.Left + Me.btnSearch.Width + (iDPIDifference * 4), Me.ProgressBar1.Top + Me.ProgressBar1.Height)
 
                 Else
@@ -219,23 +219,23 @@ Partial Public Class KB_SearchOCX
         End If
 
         On Error GoTo Err_Handler2
-        btnSearch.Text = GNGetResString(6501) 'Load resource string from resource file.
+        btnSearch.Text = GNGetResString(gIDS_SEARCH) 'Load resource string from resource file.
         btnSearch.Enabled = False
-        chkMatchCase.Text = GNGetResString(6504)
-        fraMWS.Text = GNGetResString(6505)
-        optFindAll.Text = GNGetResString(6506)
-        optFindAny.Text = GNGetResString(6507)
-        optExact.Text = GNGetResString(6533)
-        optPartial.Text = GNGetResString(6532)
-        lblBasicSearch.Text = objResource.getString("str" & 108)
-        lblAdvancedSearch.Text = objResource.getString("str" & 109)
+        chkMatchCase.Text = GNGetResString(gIDS_MATCHCASE)
+        fraMWS.Text = GNGetResString(gIDS_MWS)
+        optFindAll.Text = GNGetResString(gIDS_FINDALL)
+        optFindAny.Text = GNGetResString(gIDS_FINDANY)
+        optExact.Text = GNGetResString(gIDS_EXACTPHRASE)
+        optPartial.Text = GNGetResString(gIDS_PARTIALWORDSEARCH)
+        lblBasicSearch.Text = objResource.getString("str" & gIDS_BASIC_SEARCH_NAME)
+        lblAdvancedSearch.Text = objResource.getString("str" & gIDS_ADVANCED_SEARCH_NAME)
 
         meMWSOption = enumMultiWordSearchOption.mwsFindAll
         mbShowResultGrid = True
         mbShowKeywordIndexGrid = True
         ProgressBar1.Maximum = 100
         ProgressBar1.Value = 0
-        lblProgressBar.Text = GNGetResString(6516)
+        lblProgressBar.Text = GNGetResString(gIDS_READY)
         ProgressBar1.Visible = False
         lblProgressBar.Visible = True
         Exit Sub
@@ -247,7 +247,7 @@ Err_Handler:
 Err_Handler1:
         Resume Next
 Err_Handler2:
-        GNShowErrorMessage(2004, "KB_Search Initialize", vbInformation)
+        GNShowErrorMessage(gERR_INIT_SEARCH_OCX, "KB_Search Initialize", vbInformation)
         Resume Next
     End Sub
 
@@ -390,7 +390,7 @@ Err_Handler:
                 Dim iSaveProgressValue As Integer
                 sSaveProgressMessage = lblProgressBar.Text
                 iSaveProgressValue = ProgressBar1.Value
-                lblProgressBar.Text = GNGetResString(6520)
+                lblProgressBar.Text = GNGetResString(gIDS_LOADINGKEYWORDS)
                 lblProgressBar.Visible = True
                 ProgressBar1.Visible = False
                 ProgressBar1.Value = 0
@@ -404,7 +404,7 @@ Err_Handler:
                 lblProgressBar.Visible = False
             End If
         Catch ex As Exception
-            GNShowErrorMessage(2004, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+            GNShowErrorMessage(gERR_INIT_SEARCH_OCX, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
         End Try
     End Sub
 
@@ -419,7 +419,7 @@ Err_Handler:
             ShowResultGrid = mbShowResultGrid
             btnSearch.Enabled = False
         Catch ex As Exception
-            GNShowErrorMessage(2006, System.Reflection.MethodBase.GetCurrentMethod.Name, vbInformation)
+            GNShowErrorMessage(gERR_INIT_SEARCH_OCX_PROP, System.Reflection.MethodBase.GetCurrentMethod.Name, vbInformation)
         End Try
     End Sub
 
@@ -467,7 +467,7 @@ Err_Handler:
                 lblBasicSearch.Visible = True
             End If
         Catch ex As Exception
-            GNShowErrorMessage(2007, System.Reflection.MethodBase.GetCurrentMethod.Name, vbInformation)
+            GNShowErrorMessage(gERR_HIDE_SHOW_ADV_PAGE, System.Reflection.MethodBase.GetCurrentMethod.Name, vbInformation)
         End Try
     End Sub
 
@@ -476,32 +476,32 @@ Err_Handler:
         Try
             ' GNbReadRegistry fills vTmp by reference. When the read fails, the default in the
             ' third argument is used.
-            mbShowAdvancedPage = IIf(GNbReadRegistry("ShowAdvancedPage", vTmp), vTmp, False)
-            mbMatchCase = IIf(GNbReadRegistry("MatchCase", vTmp), vTmp, False)
-            mbShowHitResultByRelease = IIf(GNbReadRegistry("ShowHitResultByRelease", vTmp), vTmp, False)
-            msHideAreas = IIf(GNbReadRegistry("HideAreas", vTmp), vTmp, "")
-            miHitColor = IIf(GNbReadRegistry("HitHighlightColor", vTmp), vTmp, System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red))
-            mbShowResultGrid = IIf(GNbReadRegistry("ShowResultGrid", vTmp), vTmp, True)
+            mbShowAdvancedPage = IIf(GNbReadRegistry(gsPROP_SHOWADVPAGE, vTmp), vTmp, False)
+            mbMatchCase = IIf(GNbReadRegistry(gsPROP_MATCHCASE, vTmp), vTmp, False)
+            mbShowHitResultByRelease = IIf(GNbReadRegistry(gsPROP_SHOWHITRESBYREL, vTmp), vTmp, False)
+            msHideAreas = IIf(GNbReadRegistry(gsPROP_HIDEAREAS, vTmp), vTmp, "")
+            miHitColor = IIf(GNbReadRegistry(gsPROP_HITHIGHLIGHTCOLOR, vTmp), vTmp, System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red))
+            mbShowResultGrid = IIf(GNbReadRegistry(gsPROP_SHOWRESULTGRID, vTmp), vTmp, True)
             ' The default here is False, while UserControl_Initialize starts it as True.
-            mbShowKeywordIndexGrid = IIf(GNbReadRegistry("ShowKeywordIndexGrid", vTmp), vTmp, False)
-            meMWSOption = IIf(GNbReadRegistry("MultiWordSearch", vTmp), vTmp, enumMultiWordSearchOption.mwsFindAll)
+            mbShowKeywordIndexGrid = IIf(GNbReadRegistry(gsPROP_SHOWKEYWORDINDEXGRID, vTmp), vTmp, False)
+            meMWSOption = IIf(GNbReadRegistry(gsPROP_MWS, vTmp), vTmp, enumMultiWordSearchOption.mwsFindAll)
         Catch ex As Exception
-            GNShowErrorMessage(2001, System.Reflection.MethodBase.GetCurrentMethod.Name, vbInformation)
+            GNShowErrorMessage(gERR_READ_REGISTRY, System.Reflection.MethodBase.GetCurrentMethod.Name, vbInformation)
         End Try
     End Sub
 
     Private Sub SaveAllToRegistry()
         Try
-            GNSaveRegistry("ShowAdvancedPage", ShowAdvancedPage)
-            GNSaveRegistry("MatchCase", MatchCase)
-            GNSaveRegistry("ShowHitResultByRelease", ShowHitResultByRelease)
-            GNSaveRegistry("HideAreas", HideAreas)
-            GNSaveRegistry("HitHighlightColor", HitHighlightColor)
-            GNSaveRegistry("MultiWordSearch", MultiWordSearch)
-            GNSaveRegistry("ShowResultGrid", mbShowResultGrid)
-            GNSaveRegistry("ShowKeywordIndexGrid", mbShowKeywordIndexGrid)
+            GNSaveRegistry(gsPROP_SHOWADVPAGE, ShowAdvancedPage)
+            GNSaveRegistry(gsPROP_MATCHCASE, MatchCase)
+            GNSaveRegistry(gsPROP_SHOWHITRESBYREL, ShowHitResultByRelease)
+            GNSaveRegistry(gsPROP_HIDEAREAS, HideAreas)
+            GNSaveRegistry(gsPROP_HITHIGHLIGHTCOLOR, HitHighlightColor)
+            GNSaveRegistry(gsPROP_MWS, MultiWordSearch)
+            GNSaveRegistry(gsPROP_SHOWRESULTGRID, mbShowResultGrid)
+            GNSaveRegistry(gsPROP_SHOWKEYWORDINDEXGRID, mbShowKeywordIndexGrid)
         Catch ex As Exception
-            GNShowErrorMessage(2002, "KB_Search SaveAllToRegistry", vbInformation)
+            GNShowErrorMessage(gERR_WRITE_REGISTRY, "KB_Search SaveAllToRegistry", vbInformation)
         End Try
     End Sub
 
@@ -522,7 +522,7 @@ Err_Handler:
             End If
             If Not btnSearch.Enabled Then btnSearch.Enabled = True
         Catch ex As Exception
-            GNShowErrorMessage(2008, System.Reflection.MethodBase.GetCurrentMethod.Name, vbInformation)
+            GNShowErrorMessage(gERR_UPDATE_MWS, System.Reflection.MethodBase.GetCurrentMethod.Name, vbInformation)
         End Try
     End Sub
 
@@ -587,10 +587,10 @@ Err_Handler:
 
                     If LCase$(Microsoft.VisualBasic.Right(sPath, 3)) = "pdf" And Not CheckAdobeReaderInstalled() Then
 
-                        MsgBox(objResource.getString("str" & 105), vbInformation)
+                        MsgBox(objResource.getString("str" & gIDS_ACROBATREADER_DOESNOT_EXISTS), vbInformation)
 
                     ElseIf (LCase$(Microsoft.VisualBasic.Right(sPath, 4)) = ".doc") And Not objWordRetriever.bCheckifwordInstalled() Then
-                        MsgBox(objResource.getString("str" & 130), vbInformation)
+                        MsgBox(objResource.getString("str" & gIDS_INSTALL_WORD), vbInformation)
                     ElseIf cWebInfo.miParent = 1 Then
                         If msTargetFrame = vbNullString Then
                             mobjWebBrowser.Navigate2(sPath)
@@ -604,12 +604,12 @@ Err_Handler:
             Else
                 ' Without a browser the raise lands in the Catch below, which reports error
                 ' 2010 and clears mbNavigated.
-                Err.Description = GNGetResString(2040)
+                Err.Description = GNGetResString(gERR_INV_WEB_BROWSER_OBJ)
                 Err.Number = -2147219464
                 Err.Raise(Err.Number)
             End If
         Catch ex As Exception
-            GNShowErrorMessage(2010, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+            GNShowErrorMessage(gERR_NAVIGATE_RESULT, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
             mbNavigated = False
         End Try
     End Sub
@@ -654,7 +654,7 @@ Err_Handler:
 
             gbNoiseWordFound = False
             ' The first combo entry or an empty selection both search every category.
-            If StrComp(Trim(ComboSearchCategory.Text), objResource.getString("str" & 132), vbBinaryCompare) = 0 Or Trim(ComboSearchCategory.Text) = vbNullString Then
+            If StrComp(Trim(ComboSearchCategory.Text), objResource.getString("str" & gIDS_SELECT_CATEGORY), vbBinaryCompare) = 0 Or Trim(ComboSearchCategory.Text) = vbNullString Then
                 gsCategoryName = "All"
             Else
                 gsCategoryName = Trim(ComboSearchCategory.Text)
@@ -667,12 +667,12 @@ Err_Handler:
                 ' For example, "ab" is refused and "abc" is accepted.
                 If InStr(1, sSearchCriteria, " ") > 0 Then
                     ComboSearch.Text = sSearchCriteria
-                    MsgBox(objResource.getString("str" & 106), vbInformation)
+                    MsgBox(objResource.getString("str" & gIDS_MULTIWORD_SEP_SPACE), vbInformation)
                     ComboSearch.Focus()
                     Exit Sub
                 ElseIf Len(sSearchCriteria) <= 2 Then
                     ComboSearch.Text = sSearchCriteria
-                    MsgBox(objResource.getString("str" & 107), vbInformation)
+                    MsgBox(objResource.getString("str" & gIDS_PARTIALWORD_THREECHARS), vbInformation)
                     ComboSearch.Focus()
                     Exit Sub
                 End If
@@ -748,7 +748,7 @@ Err_Handler:
                 If cWebInfo.miParent = 1 Then
                     mobjSearchManager.SearchFlag = KB_SearchManager.enumSearchOptions.soLiteralSearch
                 Else
-                    MsgBox(objResource.getString("str" & 131), vbInformation)
+                    MsgBox(objResource.getString("str" & gIDS_WEB_KB_NO_MULTIWORD), vbInformation)
 
                 End If
             End If
@@ -785,16 +785,16 @@ Err_Handler:
 
             If mobjSearchManager.StopSearch Then
                 ' Show the user Search is stopped
-                lblProgressBar.Text = GNGetResString(6518)
+                lblProgressBar.Text = GNGetResString(gIDS_CANCELLED)
                 ProgressBar1.Visible = False
                 lblProgressBar.Visible = True
             Else
                 ' show the total number of results
                 ' Check if the total hits are greater than the display limit
                 If gintTotalHits > gintDisplayLimit Then
-                    lblProgressBar.Text = GNGetResString(6517) & " - " & gintDisplayLimit & " " & GNGetResString(6530)
+                    lblProgressBar.Text = GNGetResString(gIDS_COMPLETED) & " - " & gintDisplayLimit & " " & GNGetResString(gIDS_HITS)
                 Else
-                    lblProgressBar.Text = GNGetResString(6517) & " - " & gintTotalHits & " " & GNGetResString(6530)
+                    lblProgressBar.Text = GNGetResString(gIDS_COMPLETED) & " - " & gintTotalHits & " " & GNGetResString(gIDS_HITS)
                 End If
                 ProgressBar1.Visible = False
                 lblProgressBar.Visible = True
@@ -816,13 +816,13 @@ Err_Handler:
             If (mobjSearchManager.MaxHitsReached) And Not (mobjSearchManager.StopSearch) Then
                 ' Too Many Hits
                 Err.Clear()
-                GNShowErrorMessage(2057, "KB_Search SearchClick", vbExclamation)
+                GNShowErrorMessage(gERR_MAX_HITS_REACHED, "KB_Search SearchClick", vbExclamation)
             End If
         Catch ex As Exception
             System.Windows.Forms.Cursor.Current = oCursor
             MessageBox.Show(ex.Message)
 
-            lblProgressBar.Text = GNGetResString(6519)
+            lblProgressBar.Text = GNGetResString(gIDS_ABORTED)
             lblProgressBar.Visible = True
             ProgressBar1.Visible = False
             ProgressBar1.Value = 0
@@ -842,7 +842,7 @@ Err_Handler:
                 End If
             End If
         Catch ex As Exception
-            GNShowErrorMessage(2053, System.Reflection.MethodBase.GetCurrentMethod.Name, vbInformation)
+            GNShowErrorMessage(gERR_SYNC_WITH_TREE_VIEW, System.Reflection.MethodBase.GetCurrentMethod.Name, vbInformation)
         End Try
     End Sub
 
@@ -870,7 +870,7 @@ Err_Handler:
         Try
             Call NavigateToPath(sPath)
         Catch ex As Exception
-            GNShowErrorMessage(2055, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+            GNShowErrorMessage(gERR_SHOW_HELPFILE, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
         End Try
     End Sub
 
@@ -905,7 +905,7 @@ Err_Handler:
                     If cWebInfo.miParent = 1 Then
                         If StrComp(Microsoft.VisualBasic.Right(sPath, 4), ".doc", vbTextCompare) = 0 Then
                             If Not objWordRetriever.bCheckifwordInstalled() Then
-                                MsgBox(objResource.getString("str" & 133), vbInformation)
+                                MsgBox(objResource.getString("str" & gIDS_MSWORD_NOT_INSTALLED), vbInformation)
                                 Exit Sub
                             End If
 
@@ -983,7 +983,7 @@ Err_Handler:
                 End If
             End If
         Catch ex As Exception
-            GNShowErrorMessage(2010, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+            GNShowErrorMessage(gERR_NAVIGATE_RESULT, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
 
             mbNavigated = False
         End Try
@@ -1062,7 +1062,7 @@ Err_Handler:
         Try
             Dim objCmbSearch As ComboBox
             If mbUpdateProgressBar Then
-                lblProgressBar.Text = GNGetResString(6516)
+                lblProgressBar.Text = GNGetResString(gIDS_READY)
                 lblProgressBar.Visible = True
                 ProgressBar1.Visible = False
                 ProgressBar1.Value = 0
@@ -1083,7 +1083,7 @@ Err_Handler:
 
             End If
         Catch ex As Exception
-            GNShowErrorMessage(2013, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+            GNShowErrorMessage(gERR_SET_KEYWORD, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
         End Try
     End Sub
 
@@ -1116,7 +1116,7 @@ Err_Handler:
                 Call AdjustControls(Me.ClientRectangle.Width, Me.ClientRectangle.Height)
             End If
         Catch ex As Exception
-            GNShowErrorMessage(2012, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+            GNShowErrorMessage(gERR_RESIZE_CONTROL, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
         End Try
     End Sub
 
@@ -1164,11 +1164,11 @@ Err_Handler:
                 ' layout is reapplied on every set, even with an unchanged value.
                 If mbShowAdvancedPage <> bData And Not Me.DesignMode Then
                     mbShowAdvancedPage = bData
-                    GNSaveRegistry("ShowAdvancedPage", mbShowAdvancedPage)
+                    GNSaveRegistry(gsPROP_SHOWADVPAGE, mbShowAdvancedPage)
                 End If
                 Call HideShowAdvancedPage()
             Catch ex As Exception
-                GNShowErrorMessage(2015, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+                GNShowErrorMessage(gERR_SET_ADV_PAGE, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
             End Try
         End Set
     End Property
@@ -1185,14 +1185,14 @@ Err_Handler:
             Try
                 If mbMatchCase <> bData And Not Me.DesignMode Then
                     mbMatchCase = bData
-                    GNSaveRegistry("MatchCase", mbMatchCase)
+                    GNSaveRegistry(gsPROP_MATCHCASE, mbMatchCase)
                 End If
                 ' 1 is Checked and 0 is Unchecked. Changing the state fires
                 ' chkMatchCase_CheckStateChanged, which calls back into this setter with the
                 ' same value. That call saves nothing and ends the cycle.
                 chkMatchCase.CheckState = IIf(mbMatchCase, 1, 0)
             Catch ex As Exception
-                GNShowErrorMessage(2016, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+                GNShowErrorMessage(gERR_SET_MATCH_CASE, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
             End Try
         End Set
     End Property
@@ -1209,7 +1209,7 @@ Err_Handler:
             Try
                 If meMWSOption <> eData Then
                     meMWSOption = eData
-                    GNSaveRegistry("MultiWordSearch", meMWSOption)
+                    GNSaveRegistry(gsPROP_MWS, meMWSOption)
                 End If
                 ' The option button is set even when the value did not change, so the buttons
                 ' always match the property. Checking optExact runs its handler, which shows
@@ -1228,7 +1228,7 @@ Err_Handler:
                     meMWSOption = enumMultiWordSearchOption.mwsFindAll
                 End If
             Catch ex As Exception
-                GNShowErrorMessage(2017, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+                GNShowErrorMessage(gERR_SET_MWS, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
             End Try
         End Set
     End Property
@@ -1245,11 +1245,11 @@ Err_Handler:
             Try
                 If mbShowHitResultByRelease <> bData Then
                     mbShowHitResultByRelease = bData
-                    GNSaveRegistry("ShowHitResultByRelease", mbShowHitResultByRelease)
+                    GNSaveRegistry(gsPROP_SHOWHITRESBYREL, mbShowHitResultByRelease)
                 End If
                 CHitListView1.GroupByRelease = mbShowHitResultByRelease
             Catch ex As Exception
-                GNShowErrorMessage(2018, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+                GNShowErrorMessage(gERR_SET_SHOW_HIT_RELEASE, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
             End Try
         End Set
     End Property
@@ -1266,10 +1266,10 @@ Err_Handler:
             Try
                 If miHitColor <> iData Then
                     miHitColor = iData
-                    GNSaveRegistry("HitHighlightColor", miHitColor)
+                    GNSaveRegistry(gsPROP_HITHIGHLIGHTCOLOR, miHitColor)
                 End If
             Catch ex As Exception
-                GNShowErrorMessage(2019, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+                GNShowErrorMessage(gERR_SET_HIT_HIGHLIGHT_COLOR, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
             End Try
         End Set
     End Property
@@ -1289,10 +1289,10 @@ Err_Handler:
                 sPreChoice = GNGetWebHiddenArea(sPreChoice)
                 If msHideAreas <> sPreChoice Then
                     msHideAreas = sPreChoice
-                    GNSaveRegistry("HideAreas", msHideAreas)
+                    GNSaveRegistry(gsPROP_HIDEAREAS, msHideAreas)
                 End If
             Catch ex As Exception
-                GNShowErrorMessage(2020, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+                GNShowErrorMessage(gERR_SET_HIDDEN_AREAS, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
             End Try
         End Set
     End Property
@@ -1309,11 +1309,11 @@ Err_Handler:
             Try
                 If mbShowResultGrid <> bData Then
                     mbShowResultGrid = bData
-                    GNSaveRegistry("ShowResultGrid", mbShowResultGrid)
+                    GNSaveRegistry(gsPROP_SHOWRESULTGRID, mbShowResultGrid)
                 End If
                 CHitListView1.ShowGrid = mbShowResultGrid
             Catch ex As Exception
-                GNShowErrorMessage(2021, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+                GNShowErrorMessage(gERR_SET_RESULT_GRID, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
             End Try
         End Set
     End Property
@@ -1340,7 +1340,7 @@ Err_Handler:
             Try
                 mobjWebBrowser = objBrowser
             Catch ex As Exception
-                GNShowErrorMessage(2023, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+                GNShowErrorMessage(gERR_SET_WEB_BROWSER, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
             End Try
         End Set
     End Property
@@ -1401,7 +1401,7 @@ Err_Handler:
             ' status texts.
             lblProgressBar.Text = "Ready"
         Catch ex As Exception
-            GNShowErrorMessage(2001, "KB_Search RefreshProperties", vbExclamation)
+            GNShowErrorMessage(gERR_READ_REGISTRY, "KB_Search RefreshProperties", vbExclamation)
             CHitListView1.ReportProgress = True
         End Try
     End Sub
@@ -1441,7 +1441,7 @@ Err_Handler:
             ' whatever is in the box after loading.
             Call ComboSearch_TextChanged(Me, Nothing)
         Catch ex As Exception
-            GNShowErrorMessage(2039, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+            GNShowErrorMessage(gERR_INIT_MEM_VARS, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
             InitialLoad = True
         End Try
     End Function
@@ -1599,7 +1599,7 @@ Err_Handler:
             ' fit the groupbox to the widest option
             Me.fraMWS.Width = Me.optExact.Width + 50
         Catch ex As Exception
-            GNShowErrorMessage(2024, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+            GNShowErrorMessage(gERR_CHANGE_FONT, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
         End Try
     End Function
 
@@ -1623,7 +1623,7 @@ Err_Handler:
             ' with the invalid colour.
             SetInvalidColor(mbInvalidKeyword)
         Catch ex As Exception
-            GNShowErrorMessage(2025, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+            GNShowErrorMessage(gERR_CHANGE_COLOR, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
         End Try
     End Function
 
@@ -1636,14 +1636,14 @@ Err_Handler:
             End If
             ComboSearch.Focus()
         Catch ex As Exception
-            GNShowErrorMessage(2009, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+            GNShowErrorMessage(gERR_SEARCH_KB, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
         End Try
     End Sub
 
     Public Sub ClearItems()
         Try
             CHitListView1.ClearItems()
-            lblProgressBar.Text = GNGetResString(6516)
+            lblProgressBar.Text = GNGetResString(gIDS_READY)
             lblProgressBar.Visible = True
             ProgressBar1.Visible = False
             ComboSearch.Text = vbNullString
@@ -1693,7 +1693,7 @@ Err_Handler:
                 CKeywordsView1.ShowGrid = False
             End If
             If Not objSearchCtrl.ShowAdvance Then
-                ToolTip1.SetToolTip(btnSearch, KB_General.objResource.getString("str" & 126))
+                ToolTip1.SetToolTip(btnSearch, KB_General.objResource.getString("str" & gID_SEARCH_FOR_ANY))
             End If
             strKBInstalPath = cre.GetKBServer()
             ' Get all the categories of all the products
@@ -1701,7 +1701,7 @@ Err_Handler:
 
             ' Index 0 is the resource "all" entry that the search maps to "All". Both it and
             ' the literal "All" item search every category.
-            ComboSearchCategory.Items.Add(objResource.getString("str" & 132))
+            ComboSearchCategory.Items.Add(objResource.getString("str" & gIDS_SELECT_CATEGORY))
             ComboSearchCategory.Items.Add("All")
             For i = 0 To avCategory.Length - 1
                 If StrComp(Trim(avCategory(i)), "", vbBinaryCompare) <> 0 Then
@@ -1720,7 +1720,7 @@ Err_Handler:
             ComboSearch.Text = sKeyword
             Call cmdSearch_Click(btnSearch, New System.EventArgs())
         Catch ex As Exception
-            GNShowErrorMessage(2037, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
+            GNShowErrorMessage(gERR_IDENTIFY_SEL_KEYWORD, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
         End Try
     End Sub
 

@@ -130,13 +130,13 @@ Public Class KB_SearchProperties
         End If
 
         'TAR 358050
-        chkShowSearchHits.Text = GNGetResString(6522) 'Show search results by book set
-        lblHitHighlight.Text = GNGetResString(6523) 'Hit highlight
-        btnChangeColor.Text = GNGetResString(6526) 'Change ..
-        chkShowResultGrid.Text = GNGetResString(6524) 'Show search results grid
-        chkShowKeywordGrid.Text = GNGetResString(6525) 'Show search keyword grid
-        lblSearchResultLength.Text = objResource.getString("str" + 116.ToString) 'Search Result Length
-        lblMax.Text = objResource.getString("str" + 117.ToString) '(Max 4000)
+        chkShowSearchHits.Text = GNGetResString(gIDS_SHOWHITSBYRELEASE) 'Show search results by book set
+        lblHitHighlight.Text = GNGetResString(gIDS_HITHIGHLIGHTCOLOR) 'Hit highlight
+        btnChangeColor.Text = GNGetResString(gIDS_CHANGE) 'Change ..
+        chkShowResultGrid.Text = GNGetResString(gIDS_SHOWRESULTGRID) 'Show search results grid
+        chkShowKeywordGrid.Text = GNGetResString(gIDS_SHOWINDEXGRID) 'Show search keyword grid
+        lblSearchResultLength.Text = objResource.getString("str" + gIDS_SEARCHRESULTLENGTH.ToString) 'Search Result Length
+        lblMax.Text = objResource.getString("str" + gIDS_Max.ToString) '(Max 4000)
 
         ' Assigning the captions above does not change any CheckState. Save starts disabled so the
         ' panel opens as unmodified.
@@ -148,7 +148,7 @@ ErrHandler:
         Resume Next
 ErrHandlerMsg:
         'TAR 358050
-        GNShowErrorMessage(2027, "KB_SearchProperties Initialize", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
+        GNShowErrorMessage(gERR_INIT_KB_SEARCH_OCX_PP, "KB_SearchProperties Initialize", MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
         Resume Next
 
     End Sub
@@ -333,7 +333,7 @@ ErrHandler:
 
             End If
         Catch ex As Exception
-            GNShowErrorMessage(2027, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
+            GNShowErrorMessage(gERR_INIT_KB_SEARCH_OCX_PP, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
         End Try
 
     End Sub
@@ -367,7 +367,7 @@ ErrHandler:
             ' Save is enabled whether or not a different colour was picked.
             btnSaveSetting.Enabled = True
         Catch ex As Exception
-            GNShowErrorMessage(2047, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
+            GNShowErrorMessage(gERR_CHANGE_HIT_COLOR, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
         End Try
     End Sub
 
@@ -417,7 +417,7 @@ ErrHandler:
                 Next
                 HideSearchAreas = sHideArea
             Catch ex As Exception
-                GNShowErrorMessage(2048, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
+                GNShowErrorMessage(gERR_GET_HIDDEN_AREAS, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
 
             End Try
 
@@ -459,7 +459,7 @@ ErrHandler:
                 btnSaveSetting.Enabled = False
 
             Catch ex As Exception
-                GNShowErrorMessage(2020, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
+                GNShowErrorMessage(gERR_SET_HIDDEN_AREAS, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
 
             End Try
 
@@ -486,7 +486,7 @@ ErrHandler:
                 Next
                 HideContentAreas = sHideArea
             Catch ex As Exception
-                GNShowErrorMessage(2048, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
+                GNShowErrorMessage(gERR_GET_HIDDEN_AREAS, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
 
             End Try
 
@@ -524,7 +524,7 @@ ErrHandler:
                 Next
                 btnSaveSetting.Enabled = False
             Catch ex As Exception
-                GNShowErrorMessage(2020, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
+                GNShowErrorMessage(gERR_SET_HIDDEN_AREAS, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
             End Try
         End Set
 
@@ -635,13 +635,13 @@ ErrHandler:
 
             ' An empty or non-numeric entry gives Val 0 and is rejected by the next check. So the
             ' accepted range is 1 to 4000.
-            If Val(txtMaxEntries.Text) > 4000 Then
-                MsgBox(objResource.getString("str" + 124.ToString), 64, objResource.getString("str" + 101.ToString))
+            If Val(txtMaxEntries.Text) > giMAX_SEARCH_LENGTH Then
+                MsgBox(objResource.getString("str" + gID_SEARCH_RESULT_LENGTH.ToString), MsgBoxStyle.Information, objResource.getString("str" + gIDS_KB_NAME.ToString))
                 Exit Sub
             End If
 
             If Val(txtMaxEntries.Text) <= 0 Then
-                MsgBox(objResource.getString("str" + 127.ToString), 64, objResource.getString("str" + 101.ToString))
+                MsgBox(objResource.getString("str" + gIDS_VALID_LENGTH.ToString), MsgBoxStyle.Information, objResource.getString("str" + gIDS_KB_NAME.ToString))
                 Exit Sub
             End If
 
@@ -657,7 +657,7 @@ ErrHandler:
             'Change caption and showmsg if necessary
             If bSearch = False Or bContent = False Then
                 Err.Clear()
-                MsgBox(objResource.getString("str" + 110.ToString), 64, "KB_SearchProperties SaveProperties")
+                MsgBox(objResource.getString("str" + gIDS_ATLEAST_ONEBOOK.ToString), MsgBoxStyle.Information, "KB_SearchProperties SaveProperties")
                 Exit Sub
             End If
 
@@ -669,7 +669,7 @@ ErrHandler:
             If bKBModified = True AndAlso IsKBModified Then
                 'Static Resource Changed, make changes only when L1 switch is not off
                 'Save property into registry.
-                GNSaveRegistry("HideAreas", HideSearchAreas)
+                GNSaveRegistry(gsPROP_HIDEAREAS, HideSearchAreas)
                 RaiseEvent evtSearchLoadBookSetsSearchWords(Me, Nothing)
             End If
 
@@ -678,17 +678,17 @@ ErrHandler:
             ' The content hide list is compared on its own. The tree is reloaded only when it
             ' changed.
             If bIsContentKBsModified Then
-                GNSaveRegistry("HideContentAreas", HideContentAreas)
+                GNSaveRegistry(gsPROP_CONTENTHIDEAREAS, HideContentAreas)
                 'Events Used for EPL 
                 RaiseEvent evtLoadTree(Me, Nothing)
             End If
 
             ' These four values are written on every successful save, changed or not.
-            GNSaveRegistry("ShowHitResultByRelease", ShowHitResultByRelease)
-            GNSaveRegistry("HitHighlightColor", HitHighlightColor)
+            GNSaveRegistry(gsPROP_SHOWHITRESBYREL, ShowHitResultByRelease)
+            GNSaveRegistry(gsPROP_HITHIGHLIGHTCOLOR, HitHighlightColor)
 
-            GNSaveRegistry("ShowKeywordIndexGrid", ShowKeywordIndexGrid)
-            GNSaveRegistry("ShowResultGrid", ShowResultGrid)
+            GNSaveRegistry(gsPROP_SHOWKEYWORDINDEXGRID, ShowKeywordIndexGrid)
+            GNSaveRegistry(gsPROP_SHOWRESULTGRID, ShowResultGrid)
 
             ' The result length is handed to KB_Utilities.CSearch. It is not one of the registry
             ' values written above.
@@ -698,12 +698,12 @@ ErrHandler:
 
             RaiseEvent evtSearchLoadOtherSetting(Me, Nothing)
             'Settings have been saved
-            MsgBox(objResource.getString("str" + 104.ToString), 64, objResource.getString("str" + 101.ToString))
+            MsgBox(objResource.getString("str" + gIDS_SEARCHPROPERTIES_SAVED.ToString), MsgBoxStyle.Information, objResource.getString("str" + gIDS_KB_NAME.ToString))
             btnSaveSetting.Enabled = False
 
 
         Catch ex As Exception
-            GNShowErrorMessage(2002, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
+            GNShowErrorMessage(gERR_WRITE_REGISTRY, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
         End Try
     End Sub
 
@@ -716,19 +716,19 @@ ErrHandler:
 
         Try
             Dim lsValue As Object
-            HideSearchAreas = IIf(GNbReadRegistry("HideAreas", lsValue) = True, lsValue, "")
+            HideSearchAreas = IIf(GNbReadRegistry(gsPROP_HIDEAREAS, lsValue) = True, lsValue, "")
             ' Must follow HideSearchAreas. Setting the search list checks every content box, so
             ' content has to be applied afterwards to keep its hidden entries. Hiding content then
             ' also unchecks those libraries' search boxes.
-            HideContentAreas = IIf(GNbReadRegistry("HideContentAreas", lsValue) = True, lsValue, "")
-            ShowHitResultByRelease = IIf(GNbReadRegistry("ShowHitResultByRelease", lsValue) = True, lsValue, False)
-            HitHighlightColor = IIf(GNbReadRegistry("HitHighlightColor", lsValue) = True, lsValue, System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red))
+            HideContentAreas = IIf(GNbReadRegistry(gsPROP_CONTENTHIDEAREAS, lsValue) = True, lsValue, "")
+            ShowHitResultByRelease = IIf(GNbReadRegistry(gsPROP_SHOWHITRESBYREL, lsValue) = True, lsValue, False)
+            HitHighlightColor = IIf(GNbReadRegistry(gsPROP_HITHIGHLIGHTCOLOR, lsValue) = True, lsValue, System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red))
 
-            ShowKeywordIndexGrid = IIf(GNbReadRegistry("ShowKeywordIndexGrid", lsValue) = True, lsValue, False)
-            ShowResultGrid = IIf(GNbReadRegistry("ShowResultGrid", lsValue) = True, lsValue, False)
+            ShowKeywordIndexGrid = IIf(GNbReadRegistry(gsPROP_SHOWKEYWORDINDEXGRID, lsValue) = True, lsValue, False)
+            ShowResultGrid = IIf(GNbReadRegistry(gsPROP_SHOWRESULTGRID, lsValue) = True, lsValue, False)
 
         Catch ex As Exception
-            GNShowErrorMessage(2001, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
+            GNShowErrorMessage(gERR_READ_REGISTRY, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
         End Try
     End Sub
     ''' <summary>
@@ -747,7 +747,7 @@ ErrHandler:
             bModified = False
             CollFromRegistry = New Collection
             CollFromControl = New Collection
-            lsValue = IIf(GNbReadRegistry("HideAreas", lsValue) = True, lsValue, "")
+            lsValue = IIf(GNbReadRegistry(gsPROP_HIDEAREAS, lsValue) = True, lsValue, "")
             GNStringToColl(lsValue, CollFromRegistry)
             GNStringToColl(HideSearchAreas, CollFromControl)
             'TAR356978
@@ -779,31 +779,31 @@ ErrHandler:
                 Return bModified
             End If
 
-            lsValue = IIf(GNbReadRegistry("ShowHitResultByRelease", lsValue) = True, lsValue, False)
+            lsValue = IIf(GNbReadRegistry(gsPROP_SHOWHITRESBYREL, lsValue) = True, lsValue, False)
             ' The stored value and the property are compared late-bound, under Option Strict Off.
             If lsValue <> ShowHitResultByRelease Then
                 bModified = True
                 Return bModified
             End If
-            lsValue = IIf(GNbReadRegistry("HitHighlightColor", lsValue) = True, lsValue, System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red))
+            lsValue = IIf(GNbReadRegistry(gsPROP_HITHIGHLIGHTCOLOR, lsValue) = True, lsValue, System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red))
             If lsValue <> HitHighlightColor Then
                 bModified = True
                 Return bModified
             End If
 
-            lsValue = IIf(GNbReadRegistry("ShowKeywordIndexGrid", lsValue) = True, lsValue, False)
+            lsValue = IIf(GNbReadRegistry(gsPROP_SHOWKEYWORDINDEXGRID, lsValue) = True, lsValue, False)
             If lsValue <> ShowKeywordIndexGrid Then
                 bModified = True
                 Return bModified
             End If
-            lsValue = IIf(GNbReadRegistry("ShowResultGrid", lsValue) = True, lsValue, False)
+            lsValue = IIf(GNbReadRegistry(gsPROP_SHOWRESULTGRID, lsValue) = True, lsValue, False)
             If lsValue <> ShowResultGrid Then
                 bModified = True
                 Return bModified
             End If
 
         Catch ex As Exception
-            GNShowErrorMessage(2026, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
+            GNShowErrorMessage(gERR_IS_MODIFIED, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
             bModified = False
         End Try
         'TAR359260
@@ -826,7 +826,7 @@ ErrHandler:
             bModified = False
             CollFromRegistry = New Collection
             CollFromControl = New Collection
-            lsValue = IIf(GNbReadRegistry("HideContentAreas", lsValue) = True, lsValue, "")
+            lsValue = IIf(GNbReadRegistry(gsPROP_CONTENTHIDEAREAS, lsValue) = True, lsValue, "")
             GNStringToColl(lsValue, CollFromRegistry)
             GNStringToColl(HideContentAreas, CollFromControl)
             If CollFromRegistry.Count <> CollFromControl.Count Then
@@ -846,7 +846,7 @@ ErrHandler:
                 Next
             End If
         Catch ex As Exception
-            GNShowErrorMessage(2026, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
+            GNShowErrorMessage(gERR_IS_MODIFIED, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
             bModified = False
         End Try
         'TAR359260
@@ -885,12 +885,12 @@ ErrHandler:
                     ' Nothing from GNGetProducts skips the grid.
                     If allKBs.Count = 0 Then
                         Err.Clear()
-                        GNShowErrorMessage(2042, "KB_SearchProperties InitialLoad", vbOKOnly + vbInformation)
+                        GNShowErrorMessage(gERR_NO_KB_INSTALLED, "KB_SearchProperties InitialLoad", vbOKOnly + vbInformation)
                     End If
                     UpdateFlexGrid()
                 Else
                     Err.Clear()
-                    GNShowErrorMessage(2042, "KB_SearchProperties InitialLoad", vbOKOnly + vbInformation)
+                    GNShowErrorMessage(gERR_NO_KB_INSTALLED, "KB_SearchProperties InitialLoad", vbOKOnly + vbInformation)
 
                 End If
             Else
@@ -913,7 +913,7 @@ ErrHandler:
             ReadProperties()
             InitialLoad = True
         Catch ex As Exception
-            GNShowErrorMessage(2039, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
+            GNShowErrorMessage(gERR_INIT_MEM_VARS, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
             InitialLoad = False
         End Try
 
@@ -1015,7 +1015,7 @@ ErrHandler:
                 End If
             End With
         Catch ex As Exception
-            GNShowErrorMessage(2024, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
+            GNShowErrorMessage(gERR_CHANGE_FONT, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
         End Try
 
 
@@ -1033,7 +1033,7 @@ ErrHandler:
             chkShowResultGrid.BackColor = System.Drawing.ColorTranslator.FromOle(iColor)
             chkShowSearchHits.BackColor = System.Drawing.ColorTranslator.FromOle(iColor)
         Catch ex As Exception
-            GNShowErrorMessage(2025, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
+            GNShowErrorMessage(gERR_CHANGE_COLOR, System.Reflection.MethodInfo.GetCurrentMethod.Name, MsgBoxStyle.OkOnly + MsgBoxStyle.Exclamation)
         End Try
 
     End Function
@@ -1140,7 +1140,7 @@ ErrorHandler:
         End If
         gstrMsg = " Error updating FlexGrid  " & CStr(Err.Number)
         gstrMsg = gstrMsg & ": " & Err.Description
-        MsgBox(gstrMsg, 64, "KB_SearchProperties :: UpdateFlexGrid")
+        MsgBox(gstrMsg, MsgBoxStyle.Information, "KB_SearchProperties :: UpdateFlexGrid")
         Exit Sub
     End Sub
     Private Sub MoveCheckBox(ByVal lCount As Integer, ByVal iColumn As Integer)
