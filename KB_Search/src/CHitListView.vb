@@ -454,7 +454,7 @@ Handler:
         ' Rebuilds the list from mcolResultInfo. The steps are: drop hits outside the chosen
         ' category, move each area's top hit to the front in product rank order, insert the rows
         ' area by area, then fill in the hit count on each header row.
-        Dim coll As Collection
+        Dim colRankedProducts As Collection
         Dim lInd1 As Integer
         Dim lIndex As Integer
         Dim lIndex2 As Integer
@@ -470,22 +470,19 @@ Handler:
         Dim colLVItems As ListView.ListViewItemCollection
         Dim objKBContentRepositories As KB_Utilities.CKBContentRepositories
         Dim vTemp As Object
-        Dim tkbsearch As KB_SearchManager
         Dim objSearch As New KB_Utilities.CSearch
-        Dim scr1 As String, strbookfile As String
+        Dim sArea As String, strbookfile As String
         Dim sTitle As String
         Dim Hideareasarray() As String
 
-        Dim tempcolResultInfo() As String
-        Dim strArray() As String
+        Dim arrsCategoryBookFiles() As String
+        Dim arrsKeysToRemove() As String
         Dim hideareas As String
-        Dim setemparray As Object
+        Dim vHideAreas As Object
 
         Try
-            tkbsearch = New KB_SearchManager
-
             objKBContentRepositories = New KB_Utilities.CKBContentRepositories
-            coll = New Collection
+            colRankedProducts = New Collection
             mcolAreaIndex = New Collection
             mcolAreas = New Collection
             mdictAreaHits = New Interop.Scripting.Dictionary
@@ -496,7 +493,7 @@ Handler:
             'indicate start of process 
             StopShowResult = False
             'hide area or Book options
-            hideareas = IIf(KB_General.GNbReadRegistry(gsPROP_HIDEAREAS, setemparray), setemparray, "")
+            hideareas = IIf(KB_General.GNbReadRegistry(gsPROP_HIDEAREAS, vHideAreas), vHideAreas, "")
             ' A semicolon-separated list of area names. Areas in it are passed over in the top-hit
             ' pass below.
             If hideareas <> vbNullString Then
@@ -521,7 +518,7 @@ Handler:
                 ' The row count is capped by SearchResultLength before the category filter runs.
                 ' Indexes past the filtered Count make GetHitInfo return Nothing, and those rows
                 ' are skipped.
-                coll = objKBContentRepositories.GetRankSortedProducts()
+                colRankedProducts = objKBContentRepositories.GetRankSortedProducts()
                 lHitsPerArea = mcolResultInfo.Count
                 lMaxIndex = objSearch.SearchResultLength
                 If lMaxIndex < lHitsPerArea Then
@@ -531,21 +528,21 @@ Handler:
                 ' Only runs for a specific category. A hit is removed when "area\link" is not
                 ' among the category's book files.
                 If StrComp(KB_General.gsCategoryName, "All") <> 0 Then
-                    tempcolResultInfo = Me.GetAllBookFiles(KB_General.gsCategoryName)
-                    ReDim strArray(0)
+                    arrsCategoryBookFiles = Me.GetAllBookFiles(KB_General.gsCategoryName)
+                    ReDim arrsKeysToRemove(0)
                     For lIndex = 1 To mcolResultInfo.Count
                         objInfoCollection = DirectCast(mcolResultInfo.Item(lIndex), CSearchHitInfo)
-                        If Array.IndexOf(tempcolResultInfo, objInfoCollection.HitArea & "\" & objInfoCollection.KBLink) = -1 Then
+                        If Array.IndexOf(arrsCategoryBookFiles, objInfoCollection.HitArea & "\" & objInfoCollection.KBLink) = -1 Then
                             ' The removal key is HitArea & KBLink with no separator, the same form
                             ' used as the key when hits are added back below.
-                            strArray(UBound(strArray)) = objInfoCollection.HitArea & objInfoCollection.KBLink
-                            ReDim Preserve strArray(UBound(strArray) + 1)
+                            arrsKeysToRemove(UBound(arrsKeysToRemove)) = objInfoCollection.HitArea & objInfoCollection.KBLink
+                            ReDim Preserve arrsKeysToRemove(UBound(arrsKeysToRemove) + 1)
                         End If
                     Next
-                    ' strArray always ends with one empty slot, which the Trim test skips.
-                    For lIndex2 = 0 To UBound(strArray)
-                        If Trim(strArray(lIndex2)) <> vbNullString Then
-                            mcolResultInfo.Remove(strArray(lIndex2))
+                    ' arrsKeysToRemove always ends with one empty slot, which the Trim test skips.
+                    For lIndex2 = 0 To UBound(arrsKeysToRemove)
+                        If Trim(arrsKeysToRemove(lIndex2)) <> vbNullString Then
+                            mcolResultInfo.Remove(arrsKeysToRemove(lIndex2))
                         End If
                     Next
                 End If
@@ -554,14 +551,14 @@ Handler:
                 KB_General.gintTotalHits = mcolResultInfo.Count
                 lInd1 = 1
                 'set the most relavent result at the top
-                For lInd2 = 1 To coll.Count
+                For lInd2 = 1 To colRankedProducts.Count
                     If Not mcolResultInfo Is Nothing And _
-                    (Hideareasarray Is Nothing OrElse Array.IndexOf(Hideareasarray, coll.Item(lInd2)) < 0) Then
+                    (Hideareasarray Is Nothing OrElse Array.IndexOf(Hideareasarray, colRankedProducts.Item(lInd2)) < 0) Then
 
                         For lIndex = 1 To mcolResultInfo.Count
                             objInfoCollection = DirectCast(mcolResultInfo.Item(lIndex), CSearchHitInfo)
                             strbookfile = objInfoCollection.HitArea & objInfoCollection.KBLink()
-                            If StrComp(objInfoCollection.HitArea, CStr(coll.Item(lInd2)), CompareMethod.Text) = 0 Then
+                            If StrComp(objInfoCollection.HitArea, CStr(colRankedProducts.Item(lInd2)), CompareMethod.Text) = 0 Then
                                 vTemp = mcolResultInfo.Item(lIndex)
                                 ' The hit is removed before it is added back because the same key
                                 ' is reused, and a Collection rejects a duplicate key. Add with
@@ -586,7 +583,7 @@ Handler:
                 For lNewIndex = 1 To lHitsPerArea
                     objInfoCollection = GetHitInfo(lNewIndex)
                     If objInfoCollection Is Nothing = False Then
-                        scr1 = objInfoCollection.HitArea
+                        sArea = objInfoCollection.HitArea
 
                         lAreaIndex = lngGetAreaIndex(objInfoCollection.HitArea, bRetIsNew)
 
@@ -594,7 +591,7 @@ Handler:
                             If bRetIsNew Then
                                 ' The header's count column gets a blank for now; the count is
                                 ' filled in by the pass after the loop.
-                                objListItem = lstResultView.Items.Add(scr1)
+                                objListItem = lstResultView.Items.Add(sArea)
 
                                 objListItem.SubItems.Add(" ")
                                 objListItem.Tag = msAREA_ROW
@@ -621,7 +618,7 @@ Handler:
                                 ' The tag is the hit's collection index, which
                                 ' GetSelectedHitObject reads back.
                                 objListItem.Tag = CStr(lNewIndex)
-                                CountAreaHits(scr1)
+                                CountAreaHits(sArea)
                             End If
                         End If
                     End If
@@ -639,12 +636,12 @@ Handler:
                 lMaxIndex = mcolAreas.Count
                 If lMaxIndex >= 1 Then
                     For lIndex = 1 To lMaxIndex
-                        scr1 = CStr(mcolAreas.Item(lIndex))
-                        lHitsPerArea = AreaHits(scr1)
+                        sArea = CStr(mcolAreas.Item(lIndex))
+                        lHitsPerArea = AreaHits(sArea)
 
                         ' Each call here adds 1 to this area's row and to every row after it. So
                         ' for the k-th area the result is its last hit row plus k.
-                        lAreaIndex = lngGetAreaIndex(scr1, bRetIsNew)
+                        lAreaIndex = lngGetAreaIndex(sArea, bRetIsNew)
                         If lAreaIndex <> -1 Then
                             ' Subtracting k and the area's hit count undoes that shift and gives
                             ' the 0-based header row. For a first area with 3 hits, the call
@@ -1166,8 +1163,8 @@ Handler:
         Dim strFileToCheck As String
         Dim nodeTitleLink As XmlNode
         Dim sFilePath As String
-        Dim iPdt As Object
-        Dim iControl As Object
+        Dim vProduct As Object
+        Dim vMessage As Object
 
         Try
 
@@ -1218,18 +1215,18 @@ Handler:
             tmpColl = New Collection()
             strFileToCheck = "Search_Words\" & msKB_TITLE_FILE
             iIndex = 0
-            For Each iPdt In colKBProducts
+            For Each vProduct In colKBProducts
                 objXmlDoc(iIndex) = New XmlDocument
                 ' Without a resolver, the loader does not fetch external DTDs or entities.
                 objXmlDoc(iIndex).XmlResolver = Nothing
-                sFilePath = KB_General.GNFormCompletePath(iPdt, strFileToCheck)
+                sFilePath = KB_General.GNFormCompletePath(vProduct, strFileToCheck)
 
                 If objWebInfo.CheckFileExists(sFilePath) = False Then
                     Err.Description = KB_General.GNGetResString(gERR_TITLE_FILE_NOT_EXIST)
-                    Err.Description = Replace(Err.Description, gsSTRING_PLACE_HOLDER, iPdt, 1, -1, CompareMethod.Binary)
+                    Err.Description = Replace(Err.Description, gsSTRING_PLACE_HOLDER, vProduct, 1, -1, CompareMethod.Binary)
                     ' A missing main title file is reported for every product except "My
                     ' Favorites".
-                    If Not tmpColl Is Nothing And iPdt <> "My Favorites" Then tmpColl.Add(Err.Description)
+                    If Not tmpColl Is Nothing And vProduct <> "My Favorites" Then tmpColl.Add(Err.Description)
                 Else
 
                     Try
@@ -1237,10 +1234,10 @@ Handler:
                         nodeTitleLink = objXmlDoc(iIndex).SelectSingleNode(msFILE_TITLE_LINK_NODE)
                         ' The key is the product name, and GetFileInfo looks nodes up by HitArea,
                         ' so the two must match.
-                        mcolFileTitlesNode.Add(nodeTitleLink, iPdt)
+                        mcolFileTitlesNode.Add(nodeTitleLink, vProduct)
                     Catch
                         Err.Description = KB_General.GNGetResString(gERR_LOADING_TITLE_FILE_OF_KB)
-                        Err.Description = Replace(Err.Description, gsSTRING_PLACE_HOLDER, iPdt, 1, -1, CompareMethod.Binary)
+                        Err.Description = Replace(Err.Description, gsSTRING_PLACE_HOLDER, vProduct, 1, -1, CompareMethod.Binary)
                         If Not tmpColl Is Nothing Then tmpColl.Add(Err.Description)
                     End Try
                 End If
@@ -1249,26 +1246,26 @@ Handler:
 
                 ' The DynamicHelp title file is optional. Load errors for it are ignored, and its
                 ' key matches the fallback in GetFileInfo.
-                sFilePath = KB_General.GNFormCompletePath(iPdt, "DynamicHelp\" & strFileToCheck)
+                sFilePath = KB_General.GNFormCompletePath(vProduct, "DynamicHelp\" & strFileToCheck)
                 objXmlDoc(iIndex) = New XmlDocument
                 objXmlDoc(iIndex).XmlResolver = Nothing
                 If objWebInfo.CheckFileExists(sFilePath) Then
                     Try
                         objXmlDoc(iIndex).Load(sFilePath)
                         nodeTitleLink = objXmlDoc(iIndex).SelectSingleNode(msFILE_TITLE_LINK_NODE)
-                        mcolFileTitlesNode.Add(nodeTitleLink, iPdt & "DynamicHelp")
+                        mcolFileTitlesNode.Add(nodeTitleLink, vProduct & "DynamicHelp")
                     Catch
                     End Try
                 End If
                 iIndex = iIndex + 1
-            Next iPdt
+            Next vProduct
 
             If Not tmpColl Is Nothing Then
                 If tmpColl.Count > 0 Then
-                    For Each iControl In tmpColl
+                    For Each vMessage In tmpColl
                         ' msError is only appended to here and never cleared.
-                        KB_General.msError = KB_General.msError & iControl & vbCrLf
-                    Next iControl
+                        KB_General.msError = KB_General.msError & vMessage & vbCrLf
+                    Next vMessage
                     MessageBox.Show(KB_General.msError, KB_General.objResource.getString("str" & gIDS_KB_NAME), MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
             End If
@@ -1379,7 +1376,6 @@ Handler:
     ''' SelectedItems(0) throws and message 2035 is shown.
     ''' </summary>
     Private Sub lstResultView_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstResultView.Click
-        Dim _Xpos As Boolean
         Dim clsGeneral As KB_GeneralTasks.CTasks
         Dim bRetValue As Boolean
         Dim mptCursorPos As KB_WinAPI.POINTAPI
@@ -1397,11 +1393,8 @@ Handler:
             strValue = lstResultView.SelectedItems(0).Selected
 
             If strValue = "" Then Exit Sub
-            _Xpos = True
 
-            If (_Xpos) Then
-                RaiseEvent evtResultItemSelected(Me, Nothing)
-            End If
+            RaiseEvent evtResultItemSelected(Me, Nothing)
         Catch exp As Exception
             KB_General.GNShowErrorMessage(gERR_IDENTIFY_HIT_SEL_RESULT_PAGE, System.Reflection.MethodBase.GetCurrentMethod.Name, MsgBoxStyle.Exclamation)
         End Try
@@ -1435,7 +1428,7 @@ Handler:
     Private Function GetAllBookFiles(ByVal strCategoryName As String) As String()
 
         Dim vTempArray() As String
-        Dim iRetValue As Integer
+        Dim iNode As Integer
         Dim iIndex As Integer
         Dim objRegistry As KB_Utilities.CRegistry
         Dim xmlDoc As System.Xml.XmlDocument
@@ -1443,7 +1436,7 @@ Handler:
         Dim strBookFiles() As String
         Dim strBookPath As String
         Dim vTempArray1() As String
-        Dim strBookFile As String, strBookFolder As String, strFileNameExt As String
+        Dim strBookFolder As String, strProduct As String, strFileNameExt As String
         Try
             strBookFiles = GetCategoryRelatedBookAcro(strCategoryName)
             objRegistry = New KB_Utilities.CRegistry
@@ -1451,12 +1444,11 @@ Handler:
             ReDim vTempArray1(0)
             For iIndex = 0 To UBound(strBookFiles)
                 If strBookFiles(iIndex) <> vbNullString Then
-                    ' Index 0 is the product and index 1 is the book folder, despite the variable
-                    ' names.
-                    strBookFile = strBookFiles(iIndex).Split("\"c).GetValue(1)
-                    strBookFolder = strBookFiles(iIndex).Split("\"c).GetValue(0)
+                    ' Index 0 is the product and index 1 is the book folder.
+                    strBookFolder = strBookFiles(iIndex).Split("\"c).GetValue(1)
+                    strProduct = strBookFiles(iIndex).Split("\"c).GetValue(0)
                     strFileNameExt = CStr(strBookFiles(iIndex).Split("\"c).GetValue(3))
-                    strBookPath = objRegistry.GetKBServer & "Docs\" & strBookFolder & "\" & strBookFile & "\" & strBookFiles(iIndex).Split("\"c).GetValue(2)
+                    strBookPath = objRegistry.GetKBServer & "Docs\" & strProduct & "\" & strBookFolder & "\" & strBookFiles(iIndex).Split("\"c).GetValue(2)
 
                     If StrComp(UCase(strFileNameExt), ".XML") = 0 Then
                         If IO.File.Exists(strBookPath) Then
@@ -1465,12 +1457,12 @@ Handler:
                             xmlDoc.Load(strBookPath)
                             If Not xmlDoc Is Nothing Then
                                 nodelist = xmlDoc.GetElementsByTagName("HFile")
-                                For iRetValue = 0 To nodelist.Count - 1
+                                For iNode = 0 To nodelist.Count - 1
                                     ' For an XML book each HFile value becomes one entry. An entry
                                     ' whose page is "x.htm" gives "P\F\x.htm", and repeated pages
                                     ' are added only once.
-                                    If Array.IndexOf(vTempArray1, strBookFolder & "\" & strBookFile & "\" & nodelist(iRetValue).InnerText) = -1 Then
-                                        vTempArray1(UBound(vTempArray1)) = strBookFolder & "\" & strBookFile & "\" & nodelist(iRetValue).InnerText
+                                    If Array.IndexOf(vTempArray1, strProduct & "\" & strBookFolder & "\" & nodelist(iNode).InnerText) = -1 Then
+                                        vTempArray1(UBound(vTempArray1)) = strProduct & "\" & strBookFolder & "\" & nodelist(iNode).InnerText
                                         ReDim Preserve vTempArray1(UBound(vTempArray1) + 1)
                                     End If
                                 Next
@@ -1478,7 +1470,7 @@ Handler:
                         End If
                     Else
                         ' A non-XML book contributes its own file as its only page.
-                        vTempArray1(UBound(vTempArray1)) = strBookFolder & "\" & strBookFile & "\" & strBookFiles(iIndex).Split("\"c).GetValue(2)
+                        vTempArray1(UBound(vTempArray1)) = strProduct & "\" & strBookFolder & "\" & strBookFiles(iIndex).Split("\"c).GetValue(2)
                         ReDim Preserve vTempArray1(UBound(vTempArray1) + 1)
                     End If
                 End If
@@ -1500,9 +1492,9 @@ Handler:
         Dim xmlDoc As System.Xml.XmlDocument
         Dim iCount As Integer, iIndex1 As Integer
         Dim iIndex As Integer
-        Dim booleanBookCat As Boolean, bookName As String
+        Dim booleanBookCat As Boolean, strBookPageList As String
         Dim nodelist As XmlNodeList
-        Dim nodeLCIDVariable As XmlNode
+        Dim nodeBookCategories As XmlNode
         Dim nodeCategories As XmlNodeList
         Dim objCollection As Collection
         Dim objKBContentRepositories As KB_Utilities.CKBContentRepositories
@@ -1526,10 +1518,10 @@ Handler:
                         For iCount = 0 To nodelist.Count - 1
                             booleanBookCat = False
 
-                            nodeLCIDVariable = nodelist(iCount).SelectSingleNode("Book_Categories")
+                            nodeBookCategories = nodelist(iCount).SelectSingleNode("Book_Categories")
                             ' Books with an empty category list match only "Other Category",
                             ' compared case-insensitively.
-                            If Trim(nodeLCIDVariable.InnerText) = vbNullString And StrComp(strCategoryName, msOTHER_CATEGORY, CompareMethod.Text) = 0 Then
+                            If Trim(nodeBookCategories.InnerText) = vbNullString And StrComp(strCategoryName, msOTHER_CATEGORY, CompareMethod.Text) = 0 Then
                                 booleanBookCat = True
                             Else
                                 nodeCategories = nodelist(iCount).SelectNodes("Book_Categories/Book_Category")
@@ -1545,8 +1537,8 @@ Handler:
                             If booleanBookCat = True Then
                                 ' If Book_<acro>.xml exists, the book is read from that page list;
                                 ' otherwise its Book_File is used directly.
-                                bookName = objRegistry.GetKBServer & "Docs\" & objCollection.Item(iIndex1) & "\" & nodelist(iCount).SelectSingleNode("Book_Folder").InnerText & "\Book_" & nodelist(iCount).SelectSingleNode("Book_Acro").InnerText & ".xml"
-                                If IO.File.Exists(bookName) Then
+                                strBookPageList = objRegistry.GetKBServer & "Docs\" & objCollection.Item(iIndex1) & "\" & nodelist(iCount).SelectSingleNode("Book_Folder").InnerText & "\Book_" & nodelist(iCount).SelectSingleNode("Book_Acro").InnerText & ".xml"
+                                If IO.File.Exists(strBookPageList) Then
                                     strTempType = ".XML"
                                     vTempArray(UBound(vTempArray)) = objCollection.Item(iIndex1) & "\" & nodelist(iCount).SelectSingleNode("Book_Folder").InnerText & "\Book_" & nodelist(iCount).SelectSingleNode("Book_Acro").InnerText & ".xml\" & strTempType
                                     ReDim Preserve vTempArray(UBound(vTempArray) + 1)
