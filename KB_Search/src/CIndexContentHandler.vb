@@ -63,7 +63,7 @@ Public Class CIndexContentHandler
             msSearchTagWord = Nothing
             msCurSearchArea = Nothing
             ' Text compare is the default until FindWords sets the mode from bMatchCase.
-            miCompareOption = 1 'vbTextCompare
+            miCompareOption = vbTextCompare
             mlngSearchCount = -1
             mlngSearchIndex = -1
             miKBsToSearch = 0
@@ -729,7 +729,7 @@ L0:
                 'is not present in the Search file
                 If StrComp(strLocalName, msTAG_SEARCHITEM) = 0 Then
                     'Where is it matched
-                    If miCompareOption = 1 Then 'vbTextCompare
+                    If miCompareOption = vbTextCompare Then
                         ' With text compare, a SrchItem that did not match but equals the group's
                         ' last word exactly also ends this file early.
                         sWordToFind = marrsSortedWords(mlngSearchIndex + mlngSearchCount - 1)
@@ -752,7 +752,7 @@ L0:
             ' code.
             If StrComp(strLocalName, msTAG_SEARCHITEM) = 0 Then
                 mbWordFound = False
-                If miCompareOption = 0 Then
+                If miCompareOption = vbBinaryCompare Then
                     mlngSearchWordsRead = mlngSearchWordsRead + 1
                     If mlngSearchWordsRead >= mlngSearchCount Then
                         'We have already found all the words we want.
@@ -851,11 +851,11 @@ L0:
         colItem = GNGetProducts()
         If colItem Is Nothing Then
             Err.Description = GNGetResString(gERR_NO_KB_INSTALLED)
-            Err.Number = -2147219462
+            Err.Number = vbObjectError + gERR_NO_KB_INSTALLED
             Err.Raise(Err.Number)
         ElseIf colItem.Count = 0 Then
             Err.Description = GNGetResString(gERR_NO_KB_INSTALLED)
-            Err.Number = -2147219462
+            Err.Number = vbObjectError + gERR_NO_KB_INSTALLED
             Err.Raise(Err.Number)
         End If
         If mcolWords Is Nothing Then
@@ -872,9 +872,9 @@ L0:
         CopySearchWords(rarrsWords)
 
         If bMatchCase Then
-            miCompareOption = 0 'vbBinaryCompare
+            miCompareOption = vbBinaryCompare
         Else
-            miCompareOption = 1 'vbTextCompare
+            miCompareOption = vbTextCompare
         End If
 
         objVBSAXErrorHandler = New ErrorHandlerImpl()
@@ -924,7 +924,7 @@ L0:
                     strURL = GNFormCompletePath(CStr(sItem), sSearchDirPath)
                     If strURL = Nothing Then
                         Err.Description = GNGetResString(gERR_UNABLE_FORM_PATH)
-                        Err.Number = -2147219461
+                        Err.Number = vbObjectError + gERR_UNABLE_FORM_PATH
                         Err.Raise(Err.Number)
                     End If
                     If objWebInfo.CheckFileExists(strURL) Then

@@ -177,16 +177,16 @@ Public Class CKeywordsContentHandler
             colEffectiveProducts = KB_General.GNGetEffectiveProducts()
 
             'No need to proceed if there are no effective products
-            If (KB_Utilities.cWebInfo.miParent = 1) Then
+            If (KB_Utilities.cWebInfo.miParent = mintWinParentValue) Then
                 ' Only when miParent is 1 does an absent or empty product list raise. The raise
                 ' lands in the outer catch and shows a message.
                 If (colEffectiveProducts Is Nothing) Then
                     vb.Err.Description = KB_General.GNGetResString(gERR_NO_KB_INSTALLED)
-                    vb.Err.Number = -2147219462
+                    vb.Err.Number = vbObjectError + gERR_NO_KB_INSTALLED
                     vb.Err.Raise(vb.Err.Number)
                 ElseIf (colEffectiveProducts.Count = 0) Then
                     vb.Err.Description = KB_General.GNGetResString(gERR_NO_KB_INSTALLED)
-                    vb.Err.Number = -2147219462
+                    vb.Err.Number = vbObjectError + gERR_NO_KB_INSTALLED
                     vb.Err.Raise(vb.Err.Number)
                 End If
             End If
@@ -246,7 +246,7 @@ Public Class CKeywordsContentHandler
                     Catch excep As Exception
                         ' A load failure is shown only when miParent is 1; otherwise the file is
                         ' just left out.
-                        If (KB_Utilities.cWebInfo.miParent = 1) Then
+                        If (KB_Utilities.cWebInfo.miParent = mintWinParentValue) Then
                             MessageBox.Show(excep.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
                         End If
                     End Try

@@ -267,7 +267,7 @@ Partial Public Class CKeywordsView
         Catch exError As Exception
             Windows.Forms.Cursor.Current = oldCursor
             iError = vbExclamation
-            If Err.Number = -2147219462 Then iError = vbCritical
+            If Err.Number = vbObjectError + gERR_NO_KB_INSTALLED Then iError = vbCritical
             GNShowErrorMessage(gERR_LOAD_KEYWORDS, System.Reflection.MethodBase.GetCurrentMethod().Name, iError)
         End Try
     End Sub

@@ -591,7 +591,7 @@ Err_Handler:
 
                     ElseIf (LCase$(Microsoft.VisualBasic.Right(sPath, 4)) = ".doc") And Not objWordRetriever.bCheckifwordInstalled() Then
                         MsgBox(objResource.getString("str" & gIDS_INSTALL_WORD), vbInformation)
-                    ElseIf cWebInfo.miParent = 1 Then
+                    ElseIf cWebInfo.miParent = mintWinParentValue Then
                         If msTargetFrame = vbNullString Then
                             mobjWebBrowser.Navigate2(sPath)
                         Else
@@ -605,7 +605,7 @@ Err_Handler:
                 ' Without a browser the raise lands in the Catch below, which reports error
                 ' 2010 and clears mbNavigated.
                 Err.Description = GNGetResString(gERR_INV_WEB_BROWSER_OBJ)
-                Err.Number = -2147219464
+                Err.Number = vbObjectError + gERR_INV_WEB_BROWSER_OBJ
                 Err.Raise(Err.Number)
             End If
         Catch ex As Exception
@@ -745,7 +745,7 @@ Err_Handler:
             If strtoken1 = """" And strtoken2 = """" Then
                 ' A quoted string is a literal search only when miParent is 1. Otherwise the
                 ' user gets a message and the mode chosen above stays.
-                If cWebInfo.miParent = 1 Then
+                If cWebInfo.miParent = mintWinParentValue Then
                     mobjSearchManager.SearchFlag = KB_SearchManager.enumSearchOptions.soLiteralSearch
                 Else
                     MsgBox(objResource.getString("str" & gIDS_WEB_KB_NO_MULTIWORD), vbInformation)
@@ -902,7 +902,7 @@ Err_Handler:
                 sFileName = oFSO.GetFileName(sPath)
                 mlngPrevIndex = CHitListView1.lstResultView.SelectedItems(0).Index
                 If sPath <> vbNullString Then
-                    If cWebInfo.miParent = 1 Then
+                    If cWebInfo.miParent = mintWinParentValue Then
                         If StrComp(Microsoft.VisualBasic.Right(sPath, 4), ".doc", vbTextCompare) = 0 Then
                             If Not objWordRetriever.bCheckifwordInstalled() Then
                                 MsgBox(objResource.getString("str" & gIDS_MSWORD_NOT_INSTALLED), vbInformation)
@@ -968,7 +968,7 @@ Err_Handler:
                         StrComp(Microsoft.VisualBasic.Right(sPath, 5), ".html", vbTextCompare) = 0 Or _
                         StrComp(Microsoft.VisualBasic.Right(sPath, 4), ".txt", vbTextCompare) = 0 Then
                             ' Make sure you dont raise the event for Internet connection.
-                            If cWebInfo.miParent = 1 Then
+                            If cWebInfo.miParent = mintWinParentValue Then
 
                                 ' For these text types with miParent 1, highlighting is
                                 ' started directly instead of waiting for a browser event.
@@ -1133,7 +1133,7 @@ Err_Handler:
                 ' The highlighter gets its own copy of the search words, so a new search does
                 ' not change the words it holds.
                 oHitHighlight.SearchWords = VB6.CopyArray(marrsSearchedStrings)
-                If cWebInfo.miParent = 1 Then
+                If cWebInfo.miParent = mintWinParentValue Then
                     If optExact.Checked Then
                         strSearchWord = TrimQuotes(msSearchedString)
                         oHitHighlight.ProcessFile("", TargetFrame, mobjWebBrowser, MatchCase, strSearchWord)
@@ -1678,7 +1678,7 @@ Err_Handler:
             objSearchCtrl = New CSearch
             ' A value of -1 means the panel was launched through the Internet, where exact
             ' phrase search is not offered.
-            If cWebInfo.miParent = -1 Then
+            If cWebInfo.miParent = mintWebParentValue Then
                 optExact.Enabled = False 'when launched through Internet
             End If
             If objSearchCtrl.ShowResultGrid Then
