@@ -34,22 +34,22 @@ Public Class CKeywordsContentHandler
     ''' </summary>
     Private Sub MergeKeywords()
         Dim lMinCount As Integer
-        Dim lMinCountIndex As Integer
+        Dim lMinKeywordIndex As Integer
         Dim iIndex As Integer
         Dim objTempNode As XmlNode
         Dim blnEquivalent As Boolean
         Dim blnMarkForSelection As Boolean
         Dim sTempKeyword As String
-        Dim sMinCountKeyword As String
-        Dim sMaxCountKeyword As String
+        Dim sMinKeyword As String
+        Dim sMinKeywordAsSpelled As String
         Dim sCaseKeyword As String
         Dim objTemp As Object
 
         Try
 
             Do While True
-                sMinCountKeyword = vbNullString
-                lMinCountIndex = -1
+                sMinKeyword = vbNullString
+                lMinKeywordIndex = -1
 
                 iIndex = 0
                 For Each objTemp In marrobjKeywordNode
@@ -71,17 +71,17 @@ Public Class CKeywordsContentHandler
 
                         ' Only a strictly smaller word replaces the pick, so on a tie the earliest
                         ' list wins and its spelling is the one raised.
-                        If (lMinCountIndex = -1) Then
+                        If (lMinKeywordIndex = -1) Then
                             blnMarkForSelection = True
-                        ElseIf (StrComp(sTempKeyword, sMinCountKeyword, CompareMethod.Text) = -1) Then
+                        ElseIf (StrComp(sTempKeyword, sMinKeyword, CompareMethod.Text) = -1) Then
                             blnMarkForSelection = True
                         End If
 
                         If (blnMarkForSelection) Then
-                            'Mark newly found max for selection
-                            sMinCountKeyword = sTempKeyword
-                            sMaxCountKeyword = sCaseKeyword 'Case sensitive max count keyword
-                            lMinCountIndex = iIndex
+                            'Mark newly found min for selection
+                            sMinKeyword = sTempKeyword
+                            sMinKeywordAsSpelled = sCaseKeyword 'Case sensitive min keyword
+                            lMinKeywordIndex = iIndex
                         End If
                     End If
                     iIndex = iIndex + 1
@@ -89,12 +89,12 @@ Public Class CKeywordsContentHandler
 
                 ' All pointers are Nothing, so every list is exhausted. Each pass advances at
                 ' least the picked node, so the loop always ends.
-                If (lMinCountIndex = -1) Then
+                If (lMinKeywordIndex = -1) Then
                     Exit Do
                 End If
 
                 'Raise a keyword Read event for this word
-                RaiseEvent evtKeywordRead(sMaxCountKeyword)
+                RaiseEvent evtKeywordRead(sMinKeywordAsSpelled)
 
                 'Eliminate max count word from all lists
                 'Check if all Nodes are same. Store the one with least value of word
@@ -113,7 +113,7 @@ Public Class CKeywordsContentHandler
 
                         ' Nodes that are Nothing are ignored, so a word still counts as shared
                         ' when the other lists have run out.
-                        If (sTempKeyword <> sMinCountKeyword) Then
+                        If (sTempKeyword <> sMinKeyword) Then
                             blnEquivalent = False
                         End If
                     End If
@@ -131,7 +131,7 @@ Public Class CKeywordsContentHandler
                     For Each objTemp In marrobjKeywordNode
                         objTempNode = CType(objTemp, XmlNode)
                         If Not (objTempNode Is Nothing) Then
-                            If vb.LCase(KB_General.GNCheckSpecialCharecters(objTempNode.Attributes.GetNamedItem(msATT_KEYWORD_WORD).Value)) = sMinCountKeyword Then
+                            If vb.LCase(KB_General.GNCheckSpecialCharecters(objTempNode.Attributes.GetNamedItem(msATT_KEYWORD_WORD).Value)) = sMinKeyword Then
                                 marrobjKeywordNode(iIndex) = objTempNode.NextSibling
                             End If
                         End If
@@ -196,7 +196,7 @@ Public Class CKeywordsContentHandler
             'kb_master.xml of dynamic
             'kb_master.xml of Favorites
 
-            iTotalDocuments = CInt(2 * colEffectiveProducts.Count)
+            iTotalDocuments = 2 * colEffectiveProducts.Count
 
             ' ReDim takes an upper bound, so 3 products give iTotalDocuments 6 and seven slots.
             ' For a web KB the bound is 0, giving one slot.

@@ -93,7 +93,7 @@ Partial Public Class CKeywordsView
             For Each Value In arrsWord
                 If Len(Value) = 0 Then Exit For
                 iLowestIndex = 0
-                iHighIndex = CInt(mobjDict.Count - 1)
+                iHighIndex = mobjDict.Count - 1
                 iMidPoint = (iLowestIndex + iHighIndex) \ 2
                 isKeywordFound = False
                 sSerachWord = LCase(Value)
@@ -156,7 +156,7 @@ Partial Public Class CKeywordsView
         Dim asKeywords() As String
         Dim asTempKeywords() As String
         Dim aTempVal As Object
-        Dim bInputArray As Object
+        Dim vInputWord As Object
         Dim asWords() As String
         Dim aKeyword As Object
         Dim aKey As Object
@@ -176,17 +176,17 @@ Partial Public Class CKeywordsView
                 ' Keeps words from the raw search text that match, ignoring case, a word from
                 ' GNGetWordsArray. Each is stored once, in the order it appears in the text, up to
                 ' the size of asSearchWords.
-                For Each bInputArray In asWords
+                For Each vInputWord In asWords
                     For Each aKey In asSearchWords
-                        If StrComp(bInputArray, aKey, CompareMethod.Text) = 0 Then
+                        If StrComp(vInputWord, aKey, CompareMethod.Text) = 0 Then
                             bFound = False
                             For Each aKeyword In asTempKeywords
-                                If StrComp(aKeyword, bInputArray, CompareMethod.Text) = 0 Then
+                                If StrComp(aKeyword, vInputWord, CompareMethod.Text) = 0 Then
                                     bFound = True
                                 End If
                             Next aKeyword
                             If bFound = False Then
-                                asTempKeywords(iArraySize) = bInputArray
+                                asTempKeywords(iArraySize) = vInputWord
                                 iArraySize = iArraySize + 1
                                 ' Once this input word is stored, the remaining search words are
                                 ' skipped for it.
@@ -194,7 +194,7 @@ Partial Public Class CKeywordsView
                             End If
                         End If
                     Next aKey
-                Next bInputArray
+                Next vInputWord
                 SetSearchString = IsKeyword(asTempKeywords)
                 iIndex = FindKeywordLocation(asTempKeywords)
                 ' The list starts its display at the keyword found, or at the point where the
@@ -218,13 +218,13 @@ Partial Public Class CKeywordsView
     Public Sub LoadKeywords()
         Application.DoEvents()
         Dim iError As Integer
-        Dim mobjColl As Collection
-        Dim mobjutil As KB_GeneralTasks.CTasks
+        Dim colErrors As Collection
+        Dim objTasks As KB_GeneralTasks.CTasks
         Dim blnIsKBSelected As Boolean
         Dim oldCursor As Cursor
         Try
-            mobjutil = New KB_GeneralTasks.CTasks
-            blnIsKBSelected = mobjutil.checkKBSelectionExists(gblnShownTACHelpMsg)
+            objTasks = New KB_GeneralTasks.CTasks
+            blnIsKBSelected = objTasks.checkKBSelectionExists(gblnShownTACHelpMsg)
             ' With no KB selected nothing is loaded, and gblnShownTACHelpMsg is set to True.
             If blnIsKBSelected = False Then
                 gblnShownTACHelpMsg = True
@@ -253,11 +253,11 @@ Partial Public Class CKeywordsView
             ' Handler errors are appended to msError only while bShowError is False. Setting it
             ' True stops them being collected again.
             If bShowError = False Then
-                mobjColl = mobjKeywordsHandler.Errors
-                If Not mobjColl Is Nothing Then
-                    If mobjColl.Count > 0 Then
+                colErrors = mobjKeywordsHandler.Errors
+                If Not colErrors Is Nothing Then
+                    If colErrors.Count > 0 Then
                         Dim vVal As Object
-                        For Each vVal In mobjColl
+                        For Each vVal In colErrors
                             msError = msError & vVal & vbCrLf
                         Next
                         bShowError = True

@@ -50,14 +50,14 @@ Public Class CMasterKeyWordsReader
 			Try
 				NumberOfSearchWords = miCount
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod().Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod().Name)
 			End Try
 		End Get
 		Set(ByVal Value As Integer)
 			Try
 				miCount = Value
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod().Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod().Name)
 			End Try
 		End Set
 	End Property
@@ -116,7 +116,7 @@ Public Class CMasterKeyWordsReader
 			End If
 		Catch ex As Exception
 			' An error is shown for this element only and parsing carries on with the next one.
-			MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod().Name))
+			MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod().Name)
 		End Try
 	End Sub
 
@@ -131,7 +131,7 @@ Public Class CMasterKeyWordsReader
 		Try
 			getArray = VB6.CopyArray(msArraySearchWords)
 		Catch ex As Exception
-			MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod().Name))
+			MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod().Name)
 		End Try
 	End Function
 

@@ -58,7 +58,7 @@ Friend Class CResizeControls
 			mlngPrevCY = 0
 			
 		Catch ex As Exception
-			MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+			MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 		End Try
 		
 	End Sub
@@ -121,7 +121,7 @@ Friend Class CResizeControls
 				If mcolControlInfo.Contains(sName) Then Item = mcolControlInfo.Item(sName)
 				
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Get
 	End Property
@@ -133,14 +133,14 @@ Friend Class CResizeControls
 				PrevCX = mlngPrevCX
 				
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Get
 		Set(ByVal Value As Integer)
 			Try
 				mlngPrevCX = Value
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Set
 	End Property
@@ -152,7 +152,7 @@ Friend Class CResizeControls
 				PrevCY = mlngPrevCY
 				
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Get
 		Set(ByVal Value As Integer)
@@ -161,7 +161,7 @@ Friend Class CResizeControls
 				mlngPrevCY = Value
 				
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Set
 	End Property
@@ -173,7 +173,7 @@ Friend Class CResizeControls
 				MinWidth = mlngMinWidth
 				
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Get
 		Set(ByVal Value As Integer)
@@ -182,7 +182,7 @@ Friend Class CResizeControls
 				mlngMinWidth = Value
 				
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Set
 	End Property
@@ -194,7 +194,7 @@ Friend Class CResizeControls
 				MinHeight = mlngMinHeight
 				
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Get
 		Set(ByVal Value As Integer)
@@ -203,7 +203,7 @@ Friend Class CResizeControls
 				mlngMinHeight = Value
 				
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Set
 	End Property
@@ -216,7 +216,7 @@ Friend Class CResizeControls
 			mlngPrevCY = lngHeight
 			
 		Catch ex As Exception
-			MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+			MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 		End Try
 		
 	End Sub
@@ -229,7 +229,7 @@ Friend Class CResizeControls
 			mlngMinHeight = lngHeight
 			
 		Catch ex As Exception
-			MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+			MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 		End Try
 		
 	End Sub
@@ -243,8 +243,8 @@ Friend Class CResizeControls
 		Dim Y As Integer
 		Dim cx As Integer
 		Dim cy As Integer
-		Dim lngNewCX As Integer
-		Dim lngNewCY As Integer
+		Dim lngDeltaCX As Integer
+		Dim lngDeltaCY As Integer
 		Dim ctlChild As Control
 		Dim sName As String
 		
@@ -266,12 +266,12 @@ Friend Class CResizeControls
 			
 			' Example: previous width 400, new 520 gives a delta of 120. A RESIZE_HOR control 200
 			' wide becomes 320, and an ANCHORE_RIGHT control at Left 300 moves to 420.
-			lngNewCX = iCtlWidth - mlngPrevCX
-			lngNewCY = iCtlHeight - mlngPrevCY
+			lngDeltaCX = iCtlWidth - mlngPrevCX
+			lngDeltaCY = iCtlHeight - mlngPrevCY
 			
 			' Skipped while PrevCX is 0, meaning SetInitialSize was never called. Otherwise the
 			' delta would be the whole width.
-			If (mlngPrevCX <> 0) And (Not mrobjControls Is Nothing) And ((lngNewCX <> 0) Or (lngNewCY <> 0)) Then
+			If (mlngPrevCX <> 0) And (Not mrobjControls Is Nothing) And ((lngDeltaCX <> 0) Or (lngDeltaCY <> 0)) Then
 				
 				For	Each ctlChild In mrobjControls
 					
@@ -285,16 +285,16 @@ Friend Class CResizeControls
 						Y = ctlChild.Top
 						cy = ctlChild.Height
 						If (enOptions And enumResizeConstants.RESIZE_HOR) Then
-							cx = cx + lngNewCX
+							cx = cx + lngDeltaCX
 						End If
 						If (enOptions And enumResizeConstants.ANCHORE_RIGHT) Then
-							X = X + lngNewCX
+							X = X + lngDeltaCX
 						End If
 						If (enOptions And enumResizeConstants.RESIZE_VER) Then
-							cy = cy + lngNewCY
+							cy = cy + lngDeltaCY
 						End If
 						If (enOptions And enumResizeConstants.ANCHORE_BOTTOM) Then
-							Y = Y + lngNewCY
+							Y = Y + lngDeltaCY
 						End If
 						' Centring replaces any right-anchor shift and uses the resized width.
 						' Form Width 600 and cx 200 give X = 200.

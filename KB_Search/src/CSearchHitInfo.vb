@@ -38,7 +38,7 @@ Friend Class CSearchHitInfo
 			msHitArea = vbNullString
 			
 		Catch ex As Exception
-			MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+			MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 		End Try
 		
 	End Sub
@@ -55,7 +55,7 @@ Friend Class CSearchHitInfo
 				KBLink = msKBLink
 				
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Get
 		Set(ByVal Value As String)
@@ -64,7 +64,7 @@ Friend Class CSearchHitInfo
 				msKBLink = Value
 				
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Set
 	End Property
@@ -76,7 +76,7 @@ Friend Class CSearchHitInfo
 				Hits = miHits
 				
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Get
 		Set(ByVal Value As Integer)
@@ -85,7 +85,7 @@ Friend Class CSearchHitInfo
 				miHits = Value
 				
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Set
 	End Property
@@ -97,7 +97,7 @@ Friend Class CSearchHitInfo
 				HitArea = msHitArea
 				
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Get
 		Set(ByVal Value As String)
@@ -106,7 +106,7 @@ Friend Class CSearchHitInfo
 				msHitArea = Value
 				
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Set
 	End Property

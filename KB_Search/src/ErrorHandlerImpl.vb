@@ -45,7 +45,7 @@ Friend Class ErrorHandlerImpl
 			msErrorString = Replace(lctr.systemId, "%20", " ") & vbNewLine & " [" & CStr(lctr.lineNumber) & "," & CStr(lctr.columnNumber) & "] " & msg
 			
 		Catch ex As Exception
-			MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+			MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 		End Try
 		
 	End Sub
@@ -59,7 +59,7 @@ Friend Class ErrorHandlerImpl
 			msErrorString = Replace(lctr.systemId, "%20", " ") & vbNewLine & " [" & CStr(lctr.lineNumber) & "," & CStr(lctr.columnNumber) & "]" & msg
 			
 		Catch ex As Exception
-			MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+			MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 		End Try
 		
 	End Sub
@@ -80,7 +80,7 @@ Friend Class ErrorHandlerImpl
 				ErrorString = msErrorString
 				
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Get
 	End Property

@@ -64,7 +64,7 @@ Friend Class frmPickConfig
 						mlngCH = 326 'Common dialog Height
 				End Select
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Set
 	End Property
@@ -94,7 +94,7 @@ Friend Class frmPickConfig
 				End Try
 				CommonDlg = ocxFileOpen
 			Catch ex As Exception
-				MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+				MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 			End Try
 		End Get
 	End Property
@@ -105,7 +105,7 @@ Friend Class frmPickConfig
 		Try
 			eventArgs.Cancel = Cancel
 		Catch ex As Exception
-			MessageBox.Show(ex.Message, CStr(System.Reflection.MethodBase.GetCurrentMethod.Name))
+			MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
 		End Try
 	End Sub
 	
