@@ -227,7 +227,7 @@ ErrorHandler:
         ' 457 is the Collection error for a key that is already present. It comes up when the old
         ' entry had 0 hits, so nothing was removed. Resume Next skips the Add and the old entry
         ' stays.
-        If (Err.Number = &H1C9) Then
+        If (Err.Number = gERR_DUPLICATE_KEY) Then
             Resume Next
         End If
         Err.Raise(Err.Number, msCLASS_NAME & System.Reflection.MethodInfo.GetCurrentMethod.Name)
@@ -452,21 +452,21 @@ ErrorHandler:
         Dim iProcessed As Short
         Dim colCopyOfKBFile As Collection
         Dim objInfo As KB_Utilities.cWebInfo
-        Dim ThisPDOC As New KB_Utilities.CRegistry
+        Dim objRegistry As New KB_Utilities.CRegistry
         Dim fPDFCreationExists As Boolean
         Dim objTextStream As Interop.Scripting.TextStream
         Dim iFlags As Integer
         'This API wraps the level of doing searches for word docs
-        Dim MWord As New KB_WordRetriever.clsWordRetriever
-        Dim m_bWordInstalled As Boolean
-        Dim mstrInternetExplorerHome As String
+        Dim objWordRetriever As New KB_WordRetriever.clsWordRetriever
+        Dim bWordInstalled As Boolean
+        Dim strInternetExplorerHome As String
         Dim iMaxHitCount As Short
         Dim blnMatchCase As Boolean
 
-        mstrInternetExplorerHome = ThisPDOC.GetKBServer & "Docs\kb_contacts.htm"
+        strInternetExplorerHome = objRegistry.GetKBServer & "Docs\kb_contacts.htm"
         ' Internet Explorer supplies an HTML document object. Each text file's contents are loaded
         ' into its body so findText can run on them.
-        objInternetExplorer.Navigate(mstrInternetExplorerHome)
+        objInternetExplorer.Navigate(strInternetExplorerHome)
         ' The page loads on its own; its document is taken once the browser is no longer busy.
         Do While objInternetExplorer.Busy
             System.Windows.Forms.Application.DoEvents()
@@ -476,15 +476,14 @@ ErrorHandler:
         objInfo = New KB_Utilities.cWebInfo
 
         fPDFCreationExists = KB_General.CheckAdobeWriterInstalled '#3272
-        m_bWordInstalled = MWord.bCheckifwordInstalled()
+        bWordInstalled = objWordRetriever.bCheckifwordInstalled()
         blnMatchCase = IIf(SearchFlag And KB_SearchManager.enumSearchOptions.soMatchCase, True, False)
 
-        ' 2 and 4 equal miMATCH_WHOLE_WORDS and miMATCH_CASE, so the phrase must match whole words
-        ' and, with soMatchCase, the same case.
-        iFlags = 2
+        ' The phrase must match whole words and, with soMatchCase, the same case.
+        iFlags = miMATCH_WHOLE_WORDS
         'find flag to be passed to doc.find
         If blnMatchCase Then
-            iFlags = iFlags Or &H4
+            iFlags = iFlags Or miMATCH_CASE
         End If
 
         If Not mcolSearchResult Is Nothing Then
@@ -518,7 +517,7 @@ ErrorHandler:
                             objHitResult.Hits = iMaxHitCount
                             AddToResultColl(objHitResult)
                         End If
-                    ElseIf (StrComp(VB.Right(strFormCompletePath, 4), ".doc", VB.CompareMethod.Text) = 0) And m_bWordInstalled Then
+                    ElseIf (StrComp(VB.Right(strFormCompletePath, 4), ".doc", VB.CompareMethod.Text) = 0) And bWordInstalled Then
                         'Word
                         iMaxHitCount = GetHitCountForDOC(strFormCompletePath, msSearchString, blnMatchCase)
                         If iMaxHitCount > 0 Then
@@ -890,7 +889,7 @@ ErrorHandler:
         Dim objTempTextSel As Interop.Acrobat.CAcroPDTextSelect
         Dim iFinalCount As Integer, iPageCount As Integer
         Dim objPDFPage As Interop.Acrobat.CAcroPDPage
-        Dim objLeftWordContainer As Object, iWordCount As Integer
+        Dim objPageSize As Object, iWordCount As Integer
         Dim objRect As Interop.Acrobat.CAcroRect
         Dim strTempWordCombined As String
         Dim strTempWordCombinedAfterReplace As String, strTempWord As String
@@ -905,12 +904,12 @@ ErrorHandler:
                 strTempWordCombined = ""
                 For iPageCount = 0 To objCDoc.GetNumPages - 1
                     objPDFPage = objCDoc.AcquirePage(iPageCount)
-                    objLeftWordContainer = objPDFPage.GetSize()
+                    objPageSize = objPDFPage.GetSize()
                     objRect.Left = 0
                     ' The selection rectangle is ten times the page size so it covers all text on
                     ' the page.
-                    objRect.right = objLeftWordContainer.X * miWORK_FOR_LITERALSEARCH
-                    objRect.top = objLeftWordContainer.Y * miWORK_FOR_LITERALSEARCH
+                    objRect.right = objPageSize.X * miWORK_FOR_LITERALSEARCH
+                    objRect.top = objPageSize.Y * miWORK_FOR_LITERALSEARCH
                     objRect.bottom = 0
                     objTempTextSel = objCDoc.CreateTextSelect(iPageCount, objRect)
                     strTempWordCombinedAfterReplace = ""
@@ -964,16 +963,16 @@ ErrorHandler:
         Dim srchOptions As Interop.Word.Find
         Dim docWord As Interop.Word.Document
         Dim iCheckCount As Integer
-        Dim objZipContent As KB_Utilities.cWebInfo
+        Dim objWebInfo As KB_Utilities.cWebInfo
 
         Try
             'Loading the Words essential variables
             iCheckCount = 0
-            objZipContent = New KB_Utilities.cWebInfo
+            objWebInfo = New KB_Utilities.cWebInfo
             ww = New Interop.Word.Application
 
             'check for the file existence
-            If objZipContent.CheckFileExists(sPath) Then
+            If objWebInfo.CheckFileExists(sPath) Then
                 docWord = ww.Documents.Open(sPath)
 
                 ww.Visible = False
@@ -1020,7 +1019,7 @@ ErrorHandler:
     Private Function FindPartial(ByVal strPartialWord As String) As String()
 
 
-        Dim objSlaxReader As Interop.MSXML2.SAXXMLReader40
+        Dim objSAXReader As Interop.MSXML2.SAXXMLReader40
         Dim objContentHandler As CMasterKeyWordsReader
         Dim arrWords As String()
         Dim strCompFileName As String
@@ -1037,9 +1036,9 @@ ErrorHandler:
 
             objContentHandler = New CMasterKeyWordsReader
 
-            objSlaxReader = New Interop.MSXML2.SAXXMLReader40Class
+            objSAXReader = New Interop.MSXML2.SAXXMLReader40Class
 
-            objSlaxReader.contentHandler = objContentHandler
+            objSAXReader.contentHandler = objContentHandler
 
             objContentHandler.msPartialWord = Me.SearchString
             objContentHandler.NumberOfSearchWords = 0
@@ -1052,7 +1051,7 @@ ErrorHandler:
                 strCompFileName = KB_General.GNFormCompletePath(CStr(strDistProduct), "Search_Words\" & msKB_MASTER_FILE)
 
                 If objInfo.CheckFileExists(strCompFileName) Then
-                    objSlaxReader.parseURL(strCompFileName)
+                    objSAXReader.parseURL(strCompFileName)
                 End If
 
             Next
