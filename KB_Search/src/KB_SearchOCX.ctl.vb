@@ -254,7 +254,7 @@ Err_Handler2:
     Private Sub AdjustControls(ByVal iCtlWidth As Integer, ByVal iCtlHeight As Integer)
         On Error GoTo Err_Handler
 
-        Dim lIndex As String
+        Dim sKey As String
         Dim lCtlFlags As Integer
         Dim lCtlLeft As Integer, lCtlTop As Integer
         Dim lCtlWidth As Integer, lCtlHeight As Integer
@@ -292,9 +292,9 @@ Err_Handler2:
         Else
             For Each objCtl In Controls
                 ' Look up the info about the control
-                lIndex = objCtl.Name & objCtl.Tag
+                sKey = objCtl.Name & objCtl.Tag
                 ' Should we act on this control?
-                lCtlFlags = mobjResizeCtl.Item(lIndex)
+                lCtlFlags = mobjResizeCtl.Item(sKey)
                 ' The flags are bits, so one control can both resize and anchor.
                 If lCtlFlags <> -1 Then
                     ' Get its current dimensions
@@ -425,7 +425,7 @@ Err_Handler:
 
     Private Sub HideShowAdvancedPage()
         Try
-            Dim AdvancedSearchPageHeight As Integer
+            Dim iHitListHeight As Integer
             Dim iMargin As Integer
             iMargin = 6
 
@@ -440,13 +440,13 @@ Err_Handler:
                 lblSearchResults.Top = panSearch.Top + panSearch.Height + iMargin / 2
                 CHitListView1.Top = lblSearchResults.Top + lblSearchResults.Height + iMargin / 2
                 'Set the height of the Listview
-                AdvancedSearchPageHeight = Me.Height - ProgressBar1.Height - CHitListView1.Top - 4 * iMargin
+                iHitListHeight = Me.Height - ProgressBar1.Height - CHitListView1.Top - 4 * iMargin
                 ' The height is kept at least 1, so a very small control never sets a zero or
                 ' negative height.
-                If AdvancedSearchPageHeight <= 0 Then
-                    AdvancedSearchPageHeight = 1
+                If iHitListHeight <= 0 Then
+                    iHitListHeight = 1
                 End If
-                CHitListView1.Height = AdvancedSearchPageHeight
+                CHitListView1.Height = iHitListHeight
                 ProgressBar1.Top = Me.Height - 40
                 lblAdvancedSearch.Visible = True
                 lblBasicSearch.Visible = False
@@ -457,11 +457,11 @@ Err_Handler:
                 picHolder.Top = ComboSearch.Top + ComboSearch.Height + ComboSearchCategory.Height + 2 * iMargin
                 lblSearchResults.Top = picHolder.Top + picHolder.Height + iMargin
                 CHitListView1.Top = lblSearchResults.Top + lblSearchResults.Height
-                AdvancedSearchPageHeight = Me.Height - ProgressBar1.Height - CHitListView1.Top - 4 * iMargin
-                If AdvancedSearchPageHeight <= 0 Then
-                    AdvancedSearchPageHeight = 1
+                iHitListHeight = Me.Height - ProgressBar1.Height - CHitListView1.Top - 4 * iMargin
+                If iHitListHeight <= 0 Then
+                    iHitListHeight = 1
                 End If
-                CHitListView1.Height = AdvancedSearchPageHeight
+                CHitListView1.Height = iHitListHeight
                 ProgressBar1.Top = Me.Height - 40
                 lblAdvancedSearch.Visible = False
                 lblBasicSearch.Visible = True
@@ -629,8 +629,8 @@ Err_Handler:
         Dim sSearchCriteria As String
         Dim oCursor As System.Windows.Forms.Cursor
         Dim iLen As Integer
-        Dim strtoken1 As String
-        Dim strtoken2 As String
+        Dim strFirstChar As String
+        Dim strLastChar As String
 
         Try
             ' store the value entered in the combo box for
@@ -738,11 +738,11 @@ Err_Handler:
             iLen = Len(sSearchCriteria)
             ' sSearchCriteria is at least one character here, since an empty entry returned at
             ' the top. A single quote character alone counts as both first and last.
-            strtoken1 = Mid$(sSearchCriteria, 1, 1)
-            strtoken2 = Mid$(sSearchCriteria, iLen, 1)
+            strFirstChar = Mid$(sSearchCriteria, 1, 1)
+            strLastChar = Mid$(sSearchCriteria, iLen, 1)
 
             ' a search string in quotes is a literal search
-            If strtoken1 = """" And strtoken2 = """" Then
+            If strFirstChar = """" And strLastChar = """" Then
                 ' A quoted string is a literal search only when miParent is 1. Otherwise the
                 ' user gets a message and the mode chosen above stays.
                 If cWebInfo.miParent = mintWinParentValue Then
@@ -879,13 +879,13 @@ Err_Handler:
         Dim iCount As Integer
         Dim oFSO As Interop.Scripting.FileSystemObject
         Dim oHitHighlight As CHitHighlight
-        Dim various As KB_Utilities.cWebInfo
-        Dim WinSysinfo As KB_Utilities.CSystemInfo
+        Dim objWebInfo As KB_Utilities.cWebInfo
+        Dim objSystemInfo As KB_Utilities.CSystemInfo
         Dim objWordRetriever As KB_WordRetriever.clsWordRetriever
         Dim bookmark As String
         Dim sPath As String
         Dim sCopyPath() As String
-        Dim strbookmark As String
+        Dim strTempFolder As String
         Dim strSearchWord As String
 
         Try
@@ -893,8 +893,8 @@ Err_Handler:
             ' -1, so the first pick in new results always runs.
             If mlngPrevIndex <> CHitListView1.lstResultView.SelectedItems(0).Index Then
                 oFSO = New Interop.Scripting.FileSystemObject
-                various = New KB_Utilities.cWebInfo
-                WinSysinfo = New KB_Utilities.CSystemInfo
+                objWebInfo = New KB_Utilities.cWebInfo
+                objSystemInfo = New KB_Utilities.CSystemInfo
                 objWordRetriever = New KB_WordRetriever.clsWordRetriever
 
                 sPath = CHitListView1.SelectedHitResult
@@ -910,21 +910,21 @@ Err_Handler:
                             End If
 
                             ' copy the document to the Temp folder beside the user's documents folder
-                            sCopyPath = Split(WinSysinfo.MyDocsLocation, "\")
+                            sCopyPath = Split(objSystemInfo.MyDocsLocation, "\")
                             For iCount = 0 To UBound(sCopyPath) - 1
-                                strbookmark = strbookmark & sCopyPath(iCount) & "\"
+                                strTempFolder = strTempFolder & sCopyPath(iCount) & "\"
                             Next
-                            strbookmark = strbookmark & "Local Settings\Temp\"
+                            strTempFolder = strTempFolder & "Local Settings\Temp\"
 
                             mstrFilePath = sPath
                             ' Highlighting is applied to a copy, overwriting any earlier copy
                             ' of that name, so the file in the knowledge base is not edited.
                             ' mstrFilePath keeps the source path.
-                            oFSO.CopyFile(sPath, strbookmark & sFileName, True)
-                            File.SetAttributes(strbookmark & sFileName, FileAttributes.Temporary)
-                            If various.CheckFileExists(strbookmark & sFileName) Then
+                            oFSO.CopyFile(sPath, strTempFolder & sFileName, True)
+                            File.SetAttributes(strTempFolder & sFileName, FileAttributes.Temporary)
+                            If objWebInfo.CheckFileExists(strTempFolder & sFileName) Then
 
-                                sPath = strbookmark & sFileName
+                                sPath = strTempFolder & sFileName
                             End If
 
                             oHitHighlight = New CHitHighlight
@@ -960,9 +960,9 @@ Err_Handler:
                     Delay(DateTime.FromOADate(1))
 
                     oFSO = New Interop.Scripting.FileSystemObject
-                    various = New KB_Utilities.cWebInfo
+                    objWebInfo = New KB_Utilities.cWebInfo
 
-                    If various.CheckFileExists(sPath) Then
+                    If objWebInfo.CheckFileExists(sPath) Then
                         If StrComp(Microsoft.VisualBasic.Right(sPath, 4), ".XML", vbTextCompare) = 0 Or _
                         StrComp(Microsoft.VisualBasic.Right(sPath, 4), ".htm", vbTextCompare) = 0 Or _
                         StrComp(Microsoft.VisualBasic.Right(sPath, 5), ".html", vbTextCompare) = 0 Or _
@@ -1002,7 +1002,7 @@ Err_Handler:
             If Not mobjSearchManager Is Nothing Then
                 ' WM_KEYDOWN messages only, removed from the queue
                 If KB_WinAPI.PeekMessage(msgx, 0, &H100, &H100, 1) = 1 Then
-                    If msgx.message = &H100 And msgx.wParam = 27 Then
+                    If msgx.message = &H100 And msgx.wParam = Keys.Escape Then
                         mobjSearchManager.StopSearch = True
                         CHitListView1.StopShowResult = True
                     End If
@@ -1036,22 +1036,19 @@ Err_Handler:
     ' changes the text colour of the search combo box
     Private Sub SetInvalidColor(ByVal bInvalidKeyword As Boolean)
         Try
-            Dim objCmbBox As ComboBox
-            objCmbBox = ComboSearch
             ' False from SetSearchString shows the text in the invalid colour and True in
             ' normal window text. When the back colour is itself that red, a grey is used so
             ' the text stays visible.
             If bInvalidKeyword = False Then
                 ' avoid the same fore and back colour
-                If System.Drawing.ColorTranslator.ToOle(objCmbBox.BackColor) = miINV_KEYWORD_COLOR Then
-                    objCmbBox.ForeColor = System.Drawing.SystemColors.InactiveCaptionText
+                If System.Drawing.ColorTranslator.ToOle(ComboSearch.BackColor) = miINV_KEYWORD_COLOR Then
+                    ComboSearch.ForeColor = System.Drawing.SystemColors.InactiveCaptionText
                 Else
-                    objCmbBox.ForeColor = System.Drawing.ColorTranslator.FromOle(miINV_KEYWORD_COLOR)
+                    ComboSearch.ForeColor = System.Drawing.ColorTranslator.FromOle(miINV_KEYWORD_COLOR)
                 End If
             Else
-                objCmbBox.ForeColor = System.Drawing.SystemColors.WindowText
+                ComboSearch.ForeColor = System.Drawing.SystemColors.WindowText
             End If
-            objCmbBox = Nothing
         Catch ex As Exception
             MessageBox.Show(ex.Message, System.Reflection.MethodBase.GetCurrentMethod.Name)
         End Try
@@ -1060,24 +1057,21 @@ Err_Handler:
     ' keywords are searched as the user types
     Private Sub ComboSearch_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ComboSearch.TextChanged
         Try
-            Dim objCmbSearch As ComboBox
             If mbUpdateProgressBar Then
                 lblProgressBar.Text = GNGetResString(gIDS_READY)
                 lblProgressBar.Visible = True
                 ProgressBar1.Visible = False
                 ProgressBar1.Value = 0
-                objCmbSearch = ComboSearch
-                If Len(Trim(objCmbSearch.Text)) > 0 Then
+                If Len(Trim(ComboSearch.Text)) > 0 Then
                     btnSearch.Enabled = True
                     ' search keywords that match that string
-                    mbInvalidKeyword = kwvKeywords.SetSearchString(objCmbSearch.Text, MatchCase)
+                    mbInvalidKeyword = kwvKeywords.SetSearchString(ComboSearch.Text, MatchCase)
                     SetInvalidColor(mbInvalidKeyword)
 
                 Else
                     btnSearch.Enabled = False
                 End If
 
-                objCmbSearch = Nothing
                 CKeywordsView1.addtoListView()
                 SelectKeyword()
 
@@ -1187,10 +1181,9 @@ Err_Handler:
                     mbMatchCase = bData
                     GNSaveRegistry(gsPROP_MATCHCASE, mbMatchCase)
                 End If
-                ' 1 is Checked and 0 is Unchecked. Changing the state fires
-                ' chkMatchCase_CheckStateChanged, which calls back into this setter with the
-                ' same value. That call saves nothing and ends the cycle.
-                chkMatchCase.CheckState = IIf(mbMatchCase, 1, 0)
+                ' Changing the state fires chkMatchCase_CheckStateChanged, which calls back into
+                ' this setter with the same value. That call saves nothing and ends the cycle.
+                chkMatchCase.CheckState = IIf(mbMatchCase, CheckState.Checked, CheckState.Unchecked)
             Catch ex As Exception
                 GNShowErrorMessage(gERR_SET_MATCH_CASE, System.Reflection.MethodBase.GetCurrentMethod.Name, vbExclamation)
             End Try
@@ -1668,13 +1661,13 @@ Err_Handler:
 
     Private Sub KB_SearchOCX_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim i As Integer
-        Dim cre As CRegistry
+        Dim objRegistry As CRegistry
         Dim objSearchCtrl As CSearch
         Dim avCategory() As String
         Dim strKBInstalPath As String
 
         Try
-            cre = New CRegistry
+            objRegistry = New CRegistry
             objSearchCtrl = New CSearch
             ' A value of -1 means the panel was launched through the Internet, where exact
             ' phrase search is not offered.
@@ -1695,7 +1688,7 @@ Err_Handler:
             If Not objSearchCtrl.ShowAdvance Then
                 ToolTip1.SetToolTip(btnSearch, KB_General.objResource.getString("str" & gID_SEARCH_FOR_ANY))
             End If
-            strKBInstalPath = cre.GetKBServer()
+            strKBInstalPath = objRegistry.GetKBServer()
             ' Get all the categories of all the products
             avCategory = GetAllCategory(strKBInstalPath)
 
@@ -1766,14 +1759,14 @@ Err_Handler:
     Private Sub SelectKeyword()
         On Error Resume Next
         ' backspace and delete leave the text as typed
-        If miKeyValue = 8 Or miKeyValue = 46 Then Exit Sub
+        If miKeyValue = Keys.Back Or miKeyValue = Keys.Delete Then Exit Sub
         If Len(Me.ComboSearch.Text) <> 0 And CKeywordsView1.lstKeywords.Items.Count > 0 Then
             ' The typed text must match the start of the first keyword in the list, compared
             ' without case.
             If UCase(Mid$(ComboSearch.Text, 1)) = UCase(Mid$(CKeywordsView1.lstKeywords.Items.Item(0).Text, 1, Len(ComboSearch.Text))) Then
-                Dim arr_len As Integer
-                arr_len = Len(ComboSearch.Text) - Len(ComboSearch.SelectedText)
-                ComboSearch.SelectionStart = arr_len
+                Dim iSelectionStart As Integer
+                iSelectionStart = Len(ComboSearch.Text) - Len(ComboSearch.SelectedText)
+                ComboSearch.SelectionStart = iSelectionStart
                 ComboSearch.SelectionLength = Len(ComboSearch.Text)
             End If
         End If
@@ -1846,9 +1839,9 @@ Err_Handler:
                 objFSO = New Interop.Scripting.FileSystemObject
                 objSAXAttributes = New Interop.MSXML2.SAXAttributes
                 mxWriter = New Interop.MSXML2.MXXMLWriter
-                ' The -1 (True) overwrites any existing file. False writes ASCII, which is why
-                ' the declaration can say UTF-8 for plain text.
-                oFileStream = objFSO.CreateTextFile(strFilePath, -1, False)
+                ' True overwrites any existing file. False writes ASCII, which is why the
+                ' declaration can say UTF-8 for plain text.
+                oFileStream = objFSO.CreateTextFile(strFilePath, True, False)
                 oFileStream.WriteLine("<?xml version=""1.0"" encoding=""UTF-8""?>")
                 oFileStream.WriteLine("<!-- Honeywell International, ACS, Industry Solutions-->")
                 oFileStream.WriteLine("<!-- Experion PKS - Knowledge Builder Tools-->")
@@ -1953,15 +1946,15 @@ Err_Handler:
         Dim oXmlList As System.Xml.XmlNodeList
         Dim avCategoryNm(0) As String
         Dim oProColl As Collection
-        Dim oConNamespace As CKBContentRepositories
+        Dim oContentRepositories As CKBContentRepositories
         Dim i As Integer
         Dim j As Integer
 
         Try
             oXmlDoc = New System.Xml.XmlDocument
             oXmlDoc.XmlResolver = Nothing
-            oConNamespace = New CKBContentRepositories
-            oProColl = oConNamespace.GetAvailableProducts
+            oContentRepositories = New CKBContentRepositories
+            oProColl = oContentRepositories.GetAvailableProducts
 
             For j = 1 To oProColl.Count
                 ' strServerPath must end with a backslash for this path to be valid.
