@@ -302,34 +302,17 @@ ErrHandler:
                 If Not Me.DesignMode And Not mbDesignMode_Init Then
                     mbDesignMode_Init = True
                 End If
-                Dim PF As System.Windows.Forms.Button
-                Dim PE As System.Windows.Forms.GroupBox
-                Dim PD As AxMSFlexGridLib.AxMSFlexGrid
-                PE = Frame1
-                With PE
-                    PE.Left = TwipsToPixelsX(50)
-                    PE.Width = TwipsToPixelsX(PixelsToTwipsX((Width)) - 100)
-                End With
-                PE = Nothing
-                PD = flgKBS
-                With PD
-                    'UPGRADE_NOTE: AxMSFlexGridLib.AxMSFlexGrid property flgKBS.Left was upgraded to flgKBS.PixelLeft.
-                    PD.Left = TwipsToPixelsX(50)
-                    'UPGRADE_NOTE: AxMSFlexGridLib.AxMSFlexGrid property flgKBS.Width was upgraded to flgKBS.PixelWidth.
-                    PD.Width = TwipsToPixelsX(PixelsToTwipsX((Frame1.Width)) - 100)
-                End With
-                PD = Nothing
-                PE = frmSearchTab
-                With PE
-                    PE.Left = TwipsToPixelsX(50)
-                    PE.Width = TwipsToPixelsX(PixelsToTwipsX((Width)) - 100)
-                End With
-                PE = Nothing
-                PF = btnSaveSetting
+                Frame1.Left = TwipsToPixelsX(50)
+                Frame1.Width = TwipsToPixelsX(PixelsToTwipsX((Width)) - 100)
+                'UPGRADE_NOTE: AxMSFlexGridLib.AxMSFlexGrid property flgKBS.Left was upgraded to flgKBS.PixelLeft.
+                flgKBS.Left = TwipsToPixelsX(50)
+                'UPGRADE_NOTE: AxMSFlexGridLib.AxMSFlexGrid property flgKBS.Width was upgraded to flgKBS.PixelWidth.
+                flgKBS.Width = TwipsToPixelsX(PixelsToTwipsX((Frame1.Width)) - 100)
+                frmSearchTab.Left = TwipsToPixelsX(50)
+                frmSearchTab.Width = TwipsToPixelsX(PixelsToTwipsX((Width)) - 100)
                 ' Right-aligns the save button with a 100-twip gap from the right edge of the
                 ' control.
-                PF.Left = TwipsToPixelsX(PixelsToTwipsX((Width)) - PixelsToTwipsX((btnSaveSetting.Width)) - 100)
-                PF = Nothing
+                btnSaveSetting.Left = TwipsToPixelsX(PixelsToTwipsX((Width)) - PixelsToTwipsX((btnSaveSetting.Width)) - 100)
 
             End If
         Catch ex As Exception
@@ -384,8 +367,7 @@ ErrHandler:
         End Get
         Set(ByVal Value As Boolean)
             Try
-                ' 1 and 0 convert to Checked and Unchecked.
-                chkShowSearchHits.CheckState = CInt((IIf(Value = True, 1, 0)))
+                chkShowSearchHits.CheckState = IIf(Value, CheckState.Checked, CheckState.Unchecked)
                 ' Setting the state fires the change handler, which enables Save. Disabling here,
                 ' after the assignment, makes values loaded by ReadProperties count as unmodified.
                 btnSaveSetting.Enabled = False
@@ -404,10 +386,10 @@ ErrHandler:
         Get
             Dim lLoop As Integer
             Dim Products As Collection
-            Dim DLLResults As KB_Utilities.CKBContentRepositories
+            Dim objContentRepositories As KB_Utilities.CKBContentRepositories
             Try
-                DLLResults = New KB_Utilities.CKBContentRepositories
-                Products = DLLResults.GetAvailableProducts()
+                objContentRepositories = New KB_Utilities.CKBContentRepositories
+                Products = objContentRepositories.GetAvailableProducts()
                 HideSearchAreas = Nothing
                 Dim sHideArea As String = Nothing
                 For lLoop = 0 To mlUBound - 1
@@ -425,9 +407,9 @@ ErrHandler:
         Set(ByVal Value As String)
             Try
                 Dim Products As Collection
-                Dim DLLResults As KB_Utilities.CKBContentRepositories
-                DLLResults = New KB_Utilities.CKBContentRepositories
-                Products = DLLResults.GetAvailableProducts()
+                Dim objContentRepositories As KB_Utilities.CKBContentRepositories
+                objContentRepositories = New KB_Utilities.CKBContentRepositories
+                Products = objContentRepositories.GetAvailableProducts()
 
                 Dim sValue() As String 'Products to hide, separated by ";"
                 'TAR 358556
@@ -474,10 +456,10 @@ ErrHandler:
         Get
             Dim lLoop As Integer
             Dim Products As Collection
-            Dim DLLResults As KB_Utilities.CKBContentRepositories
+            Dim objContentRepositories As KB_Utilities.CKBContentRepositories
             Try
-                DLLResults = New KB_Utilities.CKBContentRepositories
-                Products = DLLResults.GetAvailableProducts()
+                objContentRepositories = New KB_Utilities.CKBContentRepositories
+                Products = objContentRepositories.GetAvailableProducts()
                 Dim sHideArea As String = Nothing
                 For lLoop = 0 To mlUBound - 1
                     If chkContent(lLoop).CheckState = System.Windows.Forms.CheckState.Unchecked Then
@@ -495,10 +477,10 @@ ErrHandler:
         Set(ByVal Value As String)
             Try
                 Dim Products As Collection
-                Dim DLLResults As KB_Utilities.CKBContentRepositories
+                Dim objContentRepositories As KB_Utilities.CKBContentRepositories
 
-                DLLResults = New KB_Utilities.CKBContentRepositories
-                Products = DLLResults.GetAvailableProducts()
+                objContentRepositories = New KB_Utilities.CKBContentRepositories
+                Products = objContentRepositories.GetAvailableProducts()
 
                 Dim sValue() As String 'Products to hide, separated by ";"
                 'TAR 358556
@@ -564,7 +546,7 @@ ErrHandler:
         End Get
         Set(ByVal Value As Boolean)
             Try
-                chkShowResultGrid.CheckState = CInt((IIf(Value = True, 1, 0)))
+                chkShowResultGrid.CheckState = IIf(Value, CheckState.Checked, CheckState.Unchecked)
                 btnSaveSetting.Enabled = False
             Catch ex As Exception
                 MessageBox.Show(ex.Message, System.Reflection.MethodInfo.GetCurrentMethod.Name)
@@ -585,7 +567,7 @@ ErrHandler:
         End Get
         Set(ByVal Value As Boolean)
             Try
-                chkShowKeywordGrid.CheckState = CInt((IIf(Value = True, 1, 0)))
+                chkShowKeywordGrid.CheckState = IIf(Value, CheckState.Checked, CheckState.Unchecked)
                 btnSaveSetting.Enabled = False
             Catch ex As Exception
                 MessageBox.Show(ex.Message, System.Reflection.MethodInfo.GetCurrentMethod.Name)
@@ -1051,10 +1033,10 @@ ErrHandler:
 
         Dim Products As Collection
         Dim lLoop, iWidth As Integer
-        Dim DLLResults As KB_Utilities.CKBContentRepositories
-        DLLResults = New KB_Utilities.CKBContentRepositories
+        Dim objContentRepositories As KB_Utilities.CKBContentRepositories
+        objContentRepositories = New KB_Utilities.CKBContentRepositories
 
-        Products = DLLResults.GetAvailableProducts()
+        Products = objContentRepositories.GetAvailableProducts()
         mlUBound = Products.Count
 
         For lLoop = 1 To mlUBound
@@ -1170,10 +1152,10 @@ ErrorHandler:
 
         Dim Products As Collection
         Dim lLoop As Integer
-        Dim DLLResults As KB_Utilities.CKBContentRepositories
+        Dim objContentRepositories As KB_Utilities.CKBContentRepositories
         Try
-            DLLResults = New KB_Utilities.CKBContentRepositories
-            Products = DLLResults.GetAvailableProducts()
+            objContentRepositories = New KB_Utilities.CKBContentRepositories
+            Products = objContentRepositories.GetAvailableProducts()
             With flgKBS
                 .Col = 1 'flgKBS. rest range set properties
                 For lLoop = 1 To mlUBound
