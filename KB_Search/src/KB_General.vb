@@ -1223,7 +1223,7 @@ Module KB_General
             sCurrentText = Nothing
             sInputText = sText
 
-            Do Until 0 = 1
+            Do
                 lPosition = InStr(sInputText, "\")
 
                 '//If Inputtext contains the string `\' at aposition > 0
