@@ -189,7 +189,7 @@ Public Class CDynHelp
 				xmlActualDoc.Load(strKBSelectionPath)
 			Catch ex As Exception
 				'Error if the KB.Selection.list.xml cannot be loaded
-				Err.Raise(vbObjectError + 1650, "CDynHelp::GetLatestKB()", GetResString(1650) & ": " & strKBSelectionPath)
+				Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CDynHelp::GetLatestKB()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strKBSelectionPath)
 			End Try
 
 			Dim xmlKBsNode As System.Xml.XmlNode = xmlActualDoc.SelectSingleNode("KB_Selection_List/KBs")
@@ -279,7 +279,7 @@ Public Class CDynHelp
 						wShellReturn = Utilities.ShellExecute(0, "Open", "iexplore.exe", sFileName, "", 1)
 						' ShellExecute returns 32 or less when it fails.
 						If wShellReturn <= 32 Then
-							MsgBox(GetResString(4503), MsgBoxStyle.Exclamation, "KB_Utilities - CDynHelp::Launch()")
+							MsgBox(GetResString(gMSG_CONTACT_ADMIN), MsgBoxStyle.Exclamation, "KB_Utilities - CDynHelp::Launch()")
 						End If
 
 					End If
@@ -287,13 +287,13 @@ Public Class CDynHelp
 
 			Else
 
-				MsgBox(GetResString(9501), MsgBoxStyle.Information Or MsgBoxStyle.OkOnly, "KB_Utilities - CDynHelp::Launch()")
+				MsgBox(GetResString(gERR_SERVER_LOCATION), MsgBoxStyle.Information Or MsgBoxStyle.OkOnly, "KB_Utilities - CDynHelp::Launch()")
 			End If
 
 		Catch ex As Exception
 			glngErrorNumber = Err.Number
 			gstrErrorMessage = Err.Description
-			gstrMsg = GetResString(4501) & " " & glngErrorNumber
+			gstrMsg = GetResString(gMSG_LAUNCH_KB) & " " & glngErrorNumber
 			gstrMsg = gstrMsg & ": " & gstrErrorMessage
 			MsgBox(gstrMsg, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "KB_Utilities - CDynHelp::Launch()")
 		End Try
@@ -345,7 +345,7 @@ Public Class CDynHelp
 		Catch ex As Exception
 			glngErrorNumber = Err.Number
 			gstrErrorMessage = Err.Description
-			gstrMsg = GetResString(4501) & " " & glngErrorNumber
+			gstrMsg = GetResString(gMSG_LAUNCH_KB) & " " & glngErrorNumber
 			gstrMsg = gstrMsg & ": " & gstrErrorMessage
 			MsgBox(gstrMsg, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "KB_Utilities - CDynHelp::Launch()")
 		End Try
@@ -366,7 +366,7 @@ Public Class CDynHelp
 		Catch ex As Exception
 			glngErrorNumber = Err.Number
 			gstrErrorMessage = Err.Description
-			gstrMsg = GetResString(4501) & " " & glngErrorNumber
+			gstrMsg = GetResString(gMSG_LAUNCH_KB) & " " & glngErrorNumber
 			gstrMsg = gstrMsg & ": " & gstrErrorMessage
 			MsgBox(gstrMsg, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "KB_Utilities - CDynHelp::Launch()")
 		End Try
@@ -412,7 +412,7 @@ Public Class CDynHelp
 				' Without a QuickNav file for the latest KB, the user is told and general content
 				' opens instead.
 				If Not objWebInfo.CheckFileExists(strFileName) Then
-					MsgBox(GetResString(4604) & strKB, MsgBoxStyle.Information, "KB_Utilites - CDynHelp::QN()")
+					MsgBox(GetResString(gERR_QUICKNAV_NOTEXISTS) & strKB, MsgBoxStyle.Information, "KB_Utilites - CDynHelp::QN()")
 					Launch("Content")
 					Exit Sub
 				End If
@@ -422,7 +422,7 @@ Public Class CDynHelp
 				Try
 					xmlDoc.Load(strFileName)
 				Catch ex As Exception
-					Err.Raise(vbObjectError + 1650, "CDynHelp::QN()", GetResString(1650) & ": " & strFileName)
+					Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CDynHelp::QN()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strFileName)
 				End Try
 
 				' If no heading matches, parent and grandparent stay empty and the link gets empty
@@ -462,7 +462,7 @@ Public Class CDynHelp
 		Catch ex As Exception
 			glngErrorNumber = Err.Number
 			gstrErrorMessage = Err.Description
-			gstrMsg = GetResString(4501) & " " & glngErrorNumber
+			gstrMsg = GetResString(gMSG_LAUNCH_KB) & " " & glngErrorNumber
 			gstrMsg = gstrMsg & ": " & gstrErrorMessage
 			MsgBox(gstrMsg, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "KB_Utilities - CDynHelp::QN()")
 		End Try
@@ -482,7 +482,7 @@ Public Class CDynHelp
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1968) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_GET_HKCU) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "KB Utilities - CDynHelp::Get DynCall()")
 			End Try
@@ -496,7 +496,7 @@ Public Class CDynHelp
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1967) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_SET_HKCU) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "KB Utilities - CDynHelp::Let DynCall()")
 			End Try
@@ -514,7 +514,7 @@ Public Class CDynHelp
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1968) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_GET_HKCU) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "KB Utilities - CDynHelp::Get DynCallInfo()")
 			End Try
@@ -529,7 +529,7 @@ Public Class CDynHelp
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1967) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_SET_HKCU) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "KB Utilities - CDynHelp::Let DynCallInfo()")
 			End Try
@@ -545,7 +545,7 @@ Public Class CDynHelp
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1968) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_GET_HKCU) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "KB Utilities - CDynHelp::Get DynCall()")
 			End Try
@@ -559,7 +559,7 @@ Public Class CDynHelp
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1967) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_SET_HKCU) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "KB Utilities - CDynHelp::Let LoadTree()")
 			End Try
@@ -676,7 +676,7 @@ Public Class CDynHelp
 				strFileName = strServerPath & "Docs\" & strKB & "\QuickNav\QuickNav_TOC.xml"
 				objWebInfo = New cWebInfo
 				If Not objWebInfo.CheckFileExists(strFileName) Then
-					MsgBox(GetResString(4604) & strKB, MsgBoxStyle.Information, "KB_Utilites - CDynHelp::QN()")
+					MsgBox(GetResString(gERR_QUICKNAV_NOTEXISTS) & strKB, MsgBoxStyle.Information, "KB_Utilites - CDynHelp::QN()")
 					Exit Function
 				End If
 
@@ -685,7 +685,7 @@ Public Class CDynHelp
 				Try
 					xmlDoc.Load(strFileName)
 				Catch ex As Exception
-					Err.Raise(vbObjectError + 1650, "CDynHelp::QN()", GetResString(1650) & ": " & strFileName)
+					Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CDynHelp::QN()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strFileName)
 				End Try
 
 				xmlNode = xmlDoc.SelectSingleNode(strQNTOC)
@@ -711,7 +711,7 @@ Public Class CDynHelp
 		Catch ex As Exception
 			glngErrorNumber = Err.Number
 			gstrErrorMessage = Err.Description
-			gstrMsg = GetResString(4501) & " " & glngErrorNumber
+			gstrMsg = GetResString(gMSG_LAUNCH_KB) & " " & glngErrorNumber
 			gstrMsg = gstrMsg & ": " & gstrErrorMessage
 			MsgBox(gstrMsg, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "KB_Utilities - CDynHelp::QN()")
 		End Try

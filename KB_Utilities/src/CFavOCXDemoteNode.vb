@@ -60,8 +60,8 @@ Public Class CFavOCXDemoteNode
             Try
                 lobjXMLDOMDoc.Load(lstrKBTOCFilePath)
             Catch excp As Exception
-                Err.Raise(-2147219854, "CFavOCXDemoteNode::DemoteKBNode()", _
-                    GetResString(1650) & ": " & lstrKBTOCFilePath)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXDemoteNode::DemoteKBNode()", _
+                    GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & lstrKBTOCFilePath)
             End Try
 
             'If we are demoting a Book node then go do this logic and comeback. 
@@ -106,7 +106,7 @@ Public Class CFavOCXDemoteNode
             ' followed by the exception message, and False is returned.
             glngErrorNumber = Err.Number
             gstrErrorMessage = excp.Message
-            gstrMsg = GetResString(3251)
+            gstrMsg = GetResString(gMSG_DEMOTE_NODE)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "KB_Utilities - CFavOCXDemoteNode::DemoteKBNode()")
         End Try
@@ -141,7 +141,7 @@ Public Class CFavOCXDemoteNode
 
             ' A depth of 3 is an H3, the deepest level, so the user is told and no file is loaded.
             If lintNumBooks = 3 Then
-                MsgBox(GetResString(3251), MsgBoxStyle.Information, "KB Utilities - CFavOCXDemoteNode::DemoteNode()")
+                MsgBox(GetResString(gMSG_DEMOTE_NODE), MsgBoxStyle.Information, "KB Utilities - CFavOCXDemoteNode::DemoteNode()")
                 DemoteNode = False
                 Exit Function
             End If
@@ -151,8 +151,8 @@ Public Class CFavOCXDemoteNode
             Try
                 lobjXMLDOMDoc.Load(lstrSourceFileLocation)
             Catch excp As Exception
-                Err.Raise(-2147219854, "CFavOCXDemoteNode::DemoteNode()", _
-                    GetResString(1650) & ": " & lstrSourceFileLocation)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXDemoteNode::DemoteNode()", _
+                    GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & lstrSourceFileLocation)
             End Try
 
             ' Only depths 1 and 2 build a path. For "BOOK@kb@A@kb@B" the query is
@@ -214,7 +214,7 @@ Public Class CFavOCXDemoteNode
                     lobjImportedNewDemotedNode = lobjXMLDOMDoc.ImportNode(lobjSourceNode, True)
                     lobjXMLPrevSiblingNode.AppendChild(lobjImportedNewDemotedNode)
                 Else
-                    MsgBox(GetResString(3251), MsgBoxStyle.Information, "KB Utilities - CFavOCXDemoteNode::DemoteNode()")
+                    MsgBox(GetResString(gMSG_DEMOTE_NODE), MsgBoxStyle.Information, "KB Utilities - CFavOCXDemoteNode::DemoteNode()")
                 End If
 
                 ' The file is saved and True returned only when a node was removed above. Every
@@ -247,7 +247,7 @@ Public Class CFavOCXDemoteNode
         Catch excp As Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = excp.Message
-            gstrMsg = GetResString(3251)
+            gstrMsg = GetResString(gMSG_DEMOTE_NODE)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "KB_Utilities - CFavOCXDemoteNode::DemoteNode()")
             DemoteNode = False
@@ -312,8 +312,8 @@ Public Class CFavOCXDemoteNode
                 Try
                     lobjTargetXMLDOMDoc.Load(sBookFilePath)
                 Catch excp As Exception
-                    Err.Raise(-2147219854, "CFavOCXDemoteNode::DemoteKBNode()", _
-                        GetResString(1650) & ": " & sBookFilePath)
+                    Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXDemoteNode::DemoteKBNode()", _
+                        GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sBookFilePath)
                 End Try
 
                 'Ensure that the Heading hierarchy inside the KB ACRO file does not contain
@@ -400,8 +400,8 @@ Public Class CFavOCXDemoteNode
                 Try
                     lobjTargetACROXMLDOMDoc.Load(lstrTargetACROFilePath)
                 Catch excp As Exception
-                    Err.Raise(-2147219854, "CFavOCXDemoteNode::DemoteKBNode()", _
-                        GetResString(1650) & ": " & lstrTargetACROFilePath)
+                    Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXDemoteNode::DemoteKBNode()", _
+                        GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & lstrTargetACROFilePath)
                 End Try
 
                 ' Ensure that the target book does not have the same name as
@@ -433,7 +433,7 @@ Public Class CFavOCXDemoteNode
                 lobjTargetParentNode.RemoveChild(lobjKBTOCTargetSourceFileNode)
                 robjKBTOCDocument.Save(lstrXMLDOMDocPath)
             Else
-                MsgBox(GetResString(3303), MsgBoxStyle.Information, "KB Utilities - CFavOCXDemoteNode::DemoteBookWithChild()")
+                MsgBox(GetResString(gERRNUM_PREVIOUS_SIBLING), MsgBoxStyle.Information, "KB Utilities - CFavOCXDemoteNode::DemoteBookWithChild()")
             End If
 
             DemoteBookWithChild = True
@@ -530,8 +530,8 @@ Public Class CFavOCXDemoteNode
                 Try
                     lobjKBTOCDoc.Load(lstrACROFilePath)
                 Catch excp As Exception
-                    Err.Raise(-2147219854, "CFavOCXDemoteNode::DemoteKBNode()", _
-                        GetResString(1650) & ": " & lstrACROFilePath)
+                    Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXDemoteNode::DemoteKBNode()", _
+                        GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & lstrACROFilePath)
                 End Try
 
                 lstrXMLNodePathInXML = "Book_Master/Book_Headings"
@@ -560,8 +560,8 @@ Public Class CFavOCXDemoteNode
                     lobjFermionNodeInMaster = lobjKBTOCDoc.SelectSingleNode(lstrXMLNodePathInXML)
 
                     If lobjFermionNodeInMaster Is Nothing = False Then
-                        Err.Raise(-2147218200, _
-                            "CFavOCXDemoteNode::DemoteBookWithOutChild()", GetResString(3304))
+                        Err.Raise(vbObjectError + gERRNUM_DUPLICATE_NODES, _
+                            "CFavOCXDemoteNode::DemoteBookWithOutChild()", GetResString(gERRNUM_DUPLICATE_NODES))
                     Else
                         lobjACROParentNode.AppendChild(lobjImportedHeadingNode)
                     End If
@@ -579,7 +579,7 @@ Public Class CFavOCXDemoteNode
                 'If we have reached here, then we have hit the root node
                 'The rule is that root nodes cannot be demoted.That is, you can never make
                 'a book the only sub node of the root
-                MsgBox(GetResString(3303), MsgBoxStyle.Information, "KB Utilities - CFavOCXDemoteNode::DemoteBookWithOutChild()")
+                MsgBox(GetResString(gERRNUM_PREVIOUS_SIBLING), MsgBoxStyle.Information, "KB Utilities - CFavOCXDemoteNode::DemoteBookWithOutChild()")
             End If
             ' This is also True when the first book was refused above.
             DemoteBookWithOutChild = True
@@ -654,8 +654,8 @@ Public Class CFavOCXDemoteNode
                 ' A child heading carrying this heading's own name would end up beside it once the
                 ' children are lifted out of the new H3.
                 If lstrThisH2Node.Equals(lobjH2Node.FirstChild.InnerText) Then
-                    Err.Raise(-2147218198, "KB_Utilities - CFavOCXDemoteNode::CheckH2Uniqueness()", _
-                        GetResString(3306))
+                    Err.Raise(vbObjectError + gERRNUM_H3DUPLICATE_NODES, "KB_Utilities - CFavOCXDemoteNode::CheckH2Uniqueness()", _
+                        GetResString(gERRNUM_H3DUPLICATE_NODES))
                 End If
             Next
 
@@ -668,8 +668,8 @@ Public Class CFavOCXDemoteNode
                 ' This heading becomes a child of the previous sibling, so its name must differ
                 ' from that sibling's existing children.
                 If lstrThisH2Node.Equals(lobjHeading.FirstChild.InnerText) Then
-                    Err.Raise(-2147218198, "KB_Utilities - CFavOCXDemoteNode::CheckH2Uniqueness()", _
-                        GetResString(3306))
+                    Err.Raise(vbObjectError + gERRNUM_H3DUPLICATE_NODES, "KB_Utilities - CFavOCXDemoteNode::CheckH2Uniqueness()", _
+                        GetResString(gERRNUM_H3DUPLICATE_NODES))
                 End If
             Next
 
@@ -680,8 +680,8 @@ Public Class CFavOCXDemoteNode
                     ' Its child headings move into the previous sibling as well, so they must not
                     ' match names already there.
                     If lobjH2Node.FirstChild.InnerText.Equals(lobjHeading.FirstChild.InnerText) Then
-                        Err.Raise(-2147218198, "KB_Utilities - CFavOCXDemoteNode::CheckH2Uniqueness()", _
-                            GetResString(3306))
+                        Err.Raise(vbObjectError + gERRNUM_H3DUPLICATE_NODES, "KB_Utilities - CFavOCXDemoteNode::CheckH2Uniqueness()", _
+                            GetResString(gERRNUM_H3DUPLICATE_NODES))
                     End If
                 Next
             Next
@@ -722,8 +722,8 @@ Public Class CFavOCXDemoteNode
                 ' The demoted H1 becomes a child of the previous H1, so its name must differ from
                 ' that node's children.
                 If lstrThisH1Node.Equals(lobjPrevH1ChildHeading.FirstChild.InnerText) Then
-                    Err.Raise(-2147218197, "KB_Utilities - CFavOCXDemoteNode::CheckH1Uniqueness()", _
-                        GetResString(3307))
+                    Err.Raise(vbObjectError + gERRNUM_H2DUPLICATE_NODES, "KB_Utilities - CFavOCXDemoteNode::CheckH1Uniqueness()", _
+                        GetResString(gERRNUM_H2DUPLICATE_NODES))
                 End If
             Next
 
@@ -737,8 +737,8 @@ Public Class CFavOCXDemoteNode
                     ' DemoteNodeLevel lifts the grandchildren to sit beside the children, so no
                     ' child may share a name with any grandchild.
                     If lobjThisH1ChildHeading.InnerText.Equals(lobjThisH1GrandChildHeading.InnerText) Then
-                        Err.Raise(-2147218198, "KB_Utilities - CFavOCXDemoteNode::CheckH1Uniqueness()", _
-                            GetResString(3306))
+                        Err.Raise(vbObjectError + gERRNUM_H3DUPLICATE_NODES, "KB_Utilities - CFavOCXDemoteNode::CheckH1Uniqueness()", _
+                            GetResString(gERRNUM_H3DUPLICATE_NODES))
                     End If
                 Next
             Next
@@ -751,8 +751,8 @@ Public Class CFavOCXDemoteNode
             For lintCurNode = 0 To lintTopNode - 1
                 For lintNodeCounter = lintCurNode + 1 To lintTopNode - 1
                     If lobjXMLThisH1NodeGrandChildHeadings.Item(lintCurNode).InnerText.Equals(lobjXMLThisH1NodeGrandChildHeadings.Item(lintNodeCounter).InnerText) Then
-                        Err.Raise(-2147218198, "KB_Utilities - CFavOCXDemoteNode::CheckH1Uniqueness()", _
-                            GetResString(3306))
+                        Err.Raise(vbObjectError + gERRNUM_H3DUPLICATE_NODES, "KB_Utilities - CFavOCXDemoteNode::CheckH1Uniqueness()", _
+                            GetResString(gERRNUM_H3DUPLICATE_NODES))
                     End If
                 Next
             Next
@@ -777,8 +777,8 @@ Public Class CFavOCXDemoteNode
             lobjNode = robjPrevSiblingBookDoc.SelectSingleNode(lstrXMLNodePathInNewXML)
 
             If lobjNode Is Nothing = False Then
-                Err.Raise(-2147218196, "KB_Utilities - CFavOCXDemoteNode::CheckBookUniqueness()", _
-                    GetResString(3308))
+                Err.Raise(vbObjectError + gERRNUM_H1DUPLICATE_NODES, "KB_Utilities - CFavOCXDemoteNode::CheckBookUniqueness()", _
+                    GetResString(gERRNUM_H1DUPLICATE_NODES))
             End If
 
             CheckBookUniqueness = True
@@ -812,8 +812,8 @@ Public Class CFavOCXDemoteNode
                     ' UCase makes this comparison case-insensitive, while the pairwise check below
                     ' uses exact case.
                     If UCase(lobjChildHeading.InnerText) = UCase(lobjGrandChildHeading.InnerText) Then
-                        Err.Raise(-2147218198, "KB_Utilities - CFavOCXDemoteNode::CheckBooksH2AndH3Uniqueness()", _
-                            GetResString(3306))
+                        Err.Raise(vbObjectError + gERRNUM_H3DUPLICATE_NODES, "KB_Utilities - CFavOCXDemoteNode::CheckBooksH2AndH3Uniqueness()", _
+                            GetResString(gERRNUM_H3DUPLICATE_NODES))
                     End If
                 Next
             Next
@@ -821,8 +821,8 @@ Public Class CFavOCXDemoteNode
             For lintCurNode = 0 To lintTopNode - 1
                 For lintNodeCounter = lintCurNode + 1 To lintTopNode - 1
                     If lobjXMLGrandChildHeadings.Item(lintCurNode).InnerText = lobjXMLGrandChildHeadings.Item(lintNodeCounter).InnerText Then
-                        Err.Raise(-2147218198, "KB_Utilities - CFavOCXDemoteNode::CheckBooksH2AndH3Uniqueness()", _
-                            GetResString(3306))
+                        Err.Raise(vbObjectError + gERRNUM_H3DUPLICATE_NODES, "KB_Utilities - CFavOCXDemoteNode::CheckBooksH2AndH3Uniqueness()", _
+                            GetResString(gERRNUM_H3DUPLICATE_NODES))
                     End If
                 Next
             Next

@@ -31,7 +31,7 @@ Public Class CFavOCXRepository
             gstrErrorMessage = Err.Description
             gstrMsg = CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
-            MsgBox(gstrMsg, 48, "KB Utilities - CFavOCXRepository::New()")
+            MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavOCXRepository::New()")
         End Try
     End Sub
     '***************************************************************
@@ -79,10 +79,10 @@ Public Class CFavOCXRepository
             AddNewUser = False
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = CStr(GetResString(3256)) & " " & glngErrorNumber
+            gstrMsg = CStr(GetResString(gMSG_ADD_NEWUSER)) & " " & glngErrorNumber
 
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
-            MsgBox(gstrMsg, 48, "KB Utilities - CFavOCXRepository::AddNewUser()")
+            MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavOCXRepository::AddNewUser()")
         End Try
     End Function
     '***************************************************************
@@ -117,7 +117,7 @@ Public Class CFavOCXRepository
             Try
                 objKBMasterDOM.load(sKB_TOC_Path)
             Catch ex As Exception
-                Err.Raise(-2147219854, "CFavOCXRepository::DeleteNode()", GetResString(1650) & ": " & sKB_TOC_Path)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::DeleteNode()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sKB_TOC_Path)
             End Try
             'After namespace revamp (definition of delete)
             'Delete ACTUAL FILE
@@ -151,7 +151,7 @@ Public Class CFavOCXRepository
                         If Not oXMLDOMDel.load(sFavTOCLocation) Then Throw New System.IO.IOException(sFavTOCLocation)
                     End If
                 Catch ex As Exception
-                    Err.Raise(-2147219854, "CFavOCXRepository::DeleteNode()", GetResString(1650) & ": " & sFavTOCLocation)
+                    Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::DeleteNode()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sFavTOCLocation)
                 End Try
                 ' Execute the Xpath and find the nodes
                 nodeCollectionBook = oXMLDOMDel.selectNodes(sBookAcro)
@@ -205,7 +205,7 @@ Public Class CFavOCXRepository
                     Try
                         oXMLDOMDel.load(sFavTOCLocation)
                     Catch ex As Exception
-                        Err.Raise(-2147219854, "CFavOCXRepository::DeleteNode()", GetResString(1650) & ": " & sFavTOCLocation)
+                        Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::DeleteNode()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sFavTOCLocation)
                     End Try
                     'DNN : DeleteNode
                     sBookAcro = "Book_Master/Book/Book_File" & " | " & "Book_Master/Book_Headings/Heading/HFile" & " | " & "Book_Master/Book_Headings/Heading/Heading/HFile" & " | " & "Book_Master/Book_Headings/Heading/Heading/Heading/HFile"
@@ -237,10 +237,10 @@ Public Class CFavOCXRepository
             DeleteNode = False
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = CStr(GetResString(3257)) & " " & glngErrorNumber
+            gstrMsg = CStr(GetResString(gMSG_DELETE_NODE)) & " " & glngErrorNumber
 
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
-            MsgBox(gstrMsg, 48, "KB Utilities - CFavOCXRepository::DeleteNode()")
+            MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavOCXRepository::DeleteNode()")
         End Try
 
     End Function
@@ -377,10 +377,10 @@ Public Class CFavOCXRepository
             AddBookFileToFav = False
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = CStr(GetResString(3259)) & " " & glngErrorNumber
+            gstrMsg = CStr(GetResString(gMSG_ADDING_NEW_BOOK)) & " " & glngErrorNumber
 
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
-            MsgBox(gstrMsg, 48, "KB Utilities - CFavOCXRepository::AddBookFileToFav()")
+            MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavOCXRepository::AddBookFileToFav()")
         End Try
     End Function
     '***************************************************************
@@ -429,7 +429,7 @@ Public Class CFavOCXRepository
             Try
                 objKBMasterDOM.load(sFavoTOC)
             Catch ex As Exception
-                Err.Raise(-2147219854, "CFavOCXRepository::AddFileAsH1ToBook()", GetResString(1650) & ": " & sFavoTOC)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::AddFileAsH1ToBook()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sFavoTOC)
             End Try
             sBookAcro = "KB_Master/KB_Books/Book[Book_Acro = '" & sFullLink & "']"
             'DNM : AFATB
@@ -477,7 +477,7 @@ Public Class CFavOCXRepository
             Try
                 oFavDOM.load(sFavLinkLocation)
             Catch ex As Exception
-                Err.Raise(-2147219854, "CFavOCXRepository::AddFileAsH1ToBook()", GetResString(1650) & ": " & sFavLinkLocation)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::AddFileAsH1ToBook()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sFavLinkLocation)
             End Try
 
             '4. build the Heading element.
@@ -592,7 +592,7 @@ Public Class CFavOCXRepository
                 Try
                     XMLDoc.Load(sFavTOCFilePath)
                 Catch ex As Exception
-                    Err.Raise(-2147219854, "CFavOCXRepository::GetNewAcro()", GetResString(1650) & ": " & sFavTOCFilePath)
+                    Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::GetNewAcro()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sFavTOCFilePath)
                 End Try
                 Dim strNodeName As System.Xml.XmlNode
                 strNodeName = XMLDoc.SelectSingleNode(sBookAcro)
@@ -621,7 +621,7 @@ Public Class CFavOCXRepository
                 Try
                     objKBMasterDOM.Load(sKB_TOC_Path)
                 Catch ex As Exception
-                    Err.Raise(-2147219854, "CFavOCXRepository::GetNewAcro()", GetResString(1650) & ": " & sKB_TOC_Path)
+                    Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::GetNewAcro()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sKB_TOC_Path)
                 End Try
                 sBookAcro = "KB_Master/KB_Books"
                 nodeKB_Master = objKBMasterDOM.SelectSingleNode(sBookAcro)
@@ -643,10 +643,10 @@ Public Class CFavOCXRepository
             AddFileToFavUnderBook = False
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = CStr(GetResString(3259)) & " " & glngErrorNumber
+            gstrMsg = CStr(GetResString(gMSG_ADDING_NEW_BOOK)) & " " & glngErrorNumber
 
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
-            MsgBox(gstrMsg, 48, "KB Utilities - CFavOCXRepository::AddFileToFavUnderBook()")
+            MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavOCXRepository::AddFileToFavUnderBook()")
         End Try
     End Function
     '***************************************************************
@@ -671,7 +671,7 @@ Public Class CFavOCXRepository
             AddNodeToFav = False
             Dim lngIdx As Short
             If Len(sFullLink) = 0 Then
-                MsgBox(GetResString(3258), 48, "KB_Utilities - CFavOCXRepository::AddNodeToFav()")
+                MsgBox(GetResString(gMSG_FULL_LINK_NOTNULL), MsgBoxStyle.Exclamation, "KB_Utilities - CFavOCXRepository::AddNodeToFav()")
                 Exit Function
             End If
             sFullLink = DataReposityConstants.GNReplaceSpecialCharacters(sFullLink)
@@ -681,7 +681,7 @@ Public Class CFavOCXRepository
             ' special-character replacement runs first, so the segments and XPath literals use the
             ' replaced form.
             If lngIdx < 1 Then
-                MsgBox(GetResString(3386), 48, "KB_Utilities - CFavOCXRepository::AddNodeToFav()")
+                MsgBox(GetResString(gERRNUM_NOT_PROPER_FULL_LINK), MsgBoxStyle.Exclamation, "KB_Utilities - CFavOCXRepository::AddNodeToFav()")
                 Exit Function
             End If
             Dim sKBName As String
@@ -723,7 +723,7 @@ Public Class CFavOCXRepository
                 Try
                     objKBMasterDOM.Load(sKBBookSubFolder1)
                 Catch ex As Exception
-                    Err.Raise(-2147219854, "CFavOCXRepository::AddNodeToFav()", GetResString(1650) & ": " & sKBBookSubFolder1)
+                    Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::AddNodeToFav()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sKBBookSubFolder1)
                 End Try
                 nodeBookName = objKBMasterDOM.SelectSingleNode(sBookAcro)
                 If Not (nodeBookName Is Nothing) Then
@@ -739,14 +739,14 @@ Public Class CFavOCXRepository
             Try
                 strXMLDOM.Load(sKB_TOC_Path)
             Catch ex As Exception
-                Err.Raise(-2147219854, "CFavOCXRepository::AddNodeToFav()", GetResString(1650) & ": " & sKB_TOC_Path)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::AddNodeToFav()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sKB_TOC_Path)
             End Try
             ' Book names must be unique in the favorites master TOC. A duplicate shows a message
             ' and returns False without saving.
             sBookAcro = "KB_Master/KB_Books/Book" & "[Book_Name='" & arrProductDetails(0) & "']"
             nodeBook = strXMLDOM.SelectSingleNode(sBookAcro)
             If Not (nodeBook Is Nothing) Then
-                MsgBox(GetResString(3385), 48, "KB_Utilities - CFavOCXRepository::AddNodeToFav()")
+                MsgBox(GetResString(gERRNUM_DUPLICATE_NAME), MsgBoxStyle.Exclamation, "KB_Utilities - CFavOCXRepository::AddNodeToFav()")
             Else
                 Dim nodeNewBook As System.Xml.XmlNode
                 nodeNewBook = DataReposityConstants.GenerateBookNode(strXMLDOM, arrProductDetails, True)
@@ -776,10 +776,10 @@ Public Class CFavOCXRepository
             AddNodeToFav = False
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = CStr(GetResString(3259)) & " " & glngErrorNumber
+            gstrMsg = CStr(GetResString(gMSG_ADDING_NEW_BOOK)) & " " & glngErrorNumber
 
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
-            MsgBox(gstrMsg, 48, "KB_Utilities - CFavOCXRepository::AddNodeToFav()")
+            MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB_Utilities - CFavOCXRepository::AddNodeToFav()")
         End Try
     End Function
     '***************************************************************
@@ -836,7 +836,7 @@ Public Class CFavOCXRepository
                 Try
                     XMLDoc.Load(sBookLocation)
                 Catch ex As Exception
-                    Err.Raise(-2147219854, "CFavOCXRepository::RenameNode()", GetResString(1650) & ": " & sBookLocation)
+                    Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::RenameNode()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sBookLocation)
                 End Try
                 Dim xmlnode As System.Xml.XmlNode
                 Dim xmlNodeExists As System.Xml.XmlNode
@@ -847,7 +847,7 @@ Public Class CFavOCXRepository
                         xmlnode.InnerText = sNewName
                         RenameNode = True
                     Else
-                        MsgBox(GetResString(3385), 48, "KB_Utilities - CFavOCXRepository::RenameNode()")
+                        MsgBox(GetResString(gERRNUM_DUPLICATE_NAME), MsgBoxStyle.Exclamation, "KB_Utilities - CFavOCXRepository::RenameNode()")
                     End If
                 End If
 
@@ -868,7 +868,7 @@ Public Class CFavOCXRepository
                 Try
                     oXMLDOM.Load(sKB_TOC_Path)
                 Catch ex As Exception
-                    Err.Raise(-2147219854, "CFavOCXRepository::RenameNode()", GetResString(1650) & ": " & sKB_TOC_Path)
+                    Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::RenameNode()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sKB_TOC_Path)
                 End Try
                 'Select the XMLSourceElement <Book_Name>
                 strNodeName = oXMLDOM.SelectSingleNode(sBookAcro)
@@ -882,7 +882,7 @@ Public Class CFavOCXRepository
                         oXMLDOM.Save(sKB_TOC_Path)
                     Else
                         RenameNode = False
-                        MsgBox(GetResString(3385), 48, "KB_Utilities - CFavOCXRepository::RenameNode()")
+                        MsgBox(GetResString(gERRNUM_DUPLICATE_NAME), MsgBoxStyle.Exclamation, "KB_Utilities - CFavOCXRepository::RenameNode()")
                     End If
                 End If
                 'The functinality should change the KBName and all the bookname, once the KB_TOC entry is renamed
@@ -891,7 +891,7 @@ Public Class CFavOCXRepository
                     Try
                         XMLDoc1.Load(sBookLocation)
                     Catch ex As Exception
-                        Err.Raise(-2147219854, "CFavOCXRepository::RenameNode()", GetResString(1650) & ": " & sBookLocation)
+                        Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::RenameNode()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sBookLocation)
                     End Try
 
                     sBookAcro = "Book_Master/Book/Book_Name"
@@ -907,10 +907,10 @@ Public Class CFavOCXRepository
             RenameNode = False
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = CStr(GetResString(3259)) & " " & glngErrorNumber
+            gstrMsg = CStr(GetResString(gMSG_ADDING_NEW_BOOK)) & " " & glngErrorNumber
 
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
-            MsgBox(gstrMsg, 48, "KB_Utilities - CFavOCXRepository::RenameNode()")
+            MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB_Utilities - CFavOCXRepository::RenameNode()")
         End Try
     End Function
     '***************************************************************
@@ -958,7 +958,7 @@ Public Class CFavOCXRepository
             intLoop = UBound(arrLocation)
             ' At least "KB@kb@Book" is required.
             If intLoop <= 0 Then
-                MsgBox(GetResString(3386), 48, "KB_Utilities - CFavOCXRepository::GetCompleteFilePath()")
+                MsgBox(GetResString(gERRNUM_NOT_PROPER_FULL_LINK), MsgBoxStyle.Exclamation, "KB_Utilities - CFavOCXRepository::GetCompleteFilePath()")
                 Exit Function
             End If
             Dim sKBName As String
@@ -985,7 +985,7 @@ Public Class CFavOCXRepository
             Try
                 objKBMasterDOM.Load(sKBDetailsFilePath)
             Catch ex As Exception
-                Err.Raise(-2147219854, "CFavOCXRepository::GetCompleteFilePath()", GetResString(1650) & ": " & sKBDetailsFilePath)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::GetCompleteFilePath()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sKBDetailsFilePath)
             End Try
             Dim sChildNodeBookfileNodevalue As String
             Dim sChildNodeFoldervalue As String
@@ -1043,7 +1043,7 @@ Public Class CFavOCXRepository
                 Try
                     objbookXMLDOM.Load(strbookXMLFile)
                 Catch ex As Exception
-                    Err.Raise(-2147219854, "CFavOCXRepository::GetCompleteFilePath()", GetResString(1650) & ": " & strbookXMLFile)
+                    Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::GetCompleteFilePath()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strbookXMLFile)
                 End Try
             Else
                 GetCompleteFilePath = strbookXMLFile
@@ -1162,10 +1162,10 @@ Public Class CFavOCXRepository
         Catch ex As System.Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = CStr(GetResString(3255)) & " " & glngErrorNumber
+            gstrMsg = CStr(GetResString(gMSG_COMPLETE_PATH_OF_FULL_LINK)) & " " & glngErrorNumber
 
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
-            MsgBox(gstrMsg, 48, "KB_Utilities - CFavOCXRepository::GetCompleteFilePath()")
+            MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB_Utilities - CFavOCXRepository::GetCompleteFilePath()")
         End Try
     End Function
     '***************************************************************
@@ -1196,7 +1196,7 @@ Public Class CFavOCXRepository
             Try
                 objDOMTest.Load(sKBselelctionListPath)
             Catch ex As Exception
-                Err.Raise(-2147219854, "CFavOCXRepository::GetKBfromKBAcro()", GetResString(1650) & ": " & sKBselelctionListPath)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::GetKBfromKBAcro()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sKBselelctionListPath)
             End Try
 
             sQuery1 = "KB_Selection_List/KBs/KB" & "[KB_Acro='" & sProductAcro & "']/KB_Name"
@@ -1215,7 +1215,7 @@ Public Class CFavOCXRepository
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
             gstrMsg = glngErrorNumber & gstrMsg & ": " & gstrErrorMessage
-            MsgBox(gstrMsg, 48, "KB_Utilities - CFavOCXRepository::GetKBfromKBAcro()")
+            MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB_Utilities - CFavOCXRepository::GetKBfromKBAcro()")
             Exit Function
         End Try
     End Function

@@ -46,7 +46,7 @@ Public Class CFavorites
                 gstrErrorMessage = Err.Description
                 ' Resource 1959 prefixes read failures and 1958 prefixes write failures. The error
                 ' is shown and cleared, so the caller gets the default value and no exception.
-                gstrMsg = GetResString(1959) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_GET_FAVORITES) & " " & glngErrorNumber
 
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavorites::Get HideIcons()")
@@ -75,7 +75,7 @@ Public Class CFavorites
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
                 ' A failed write is only reported in the message box, and the caller is not told.
-                gstrMsg = GetResString(1958) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_SET_FAVORITES) & " " & glngErrorNumber
 
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavorites::Let HideIcons()")
@@ -107,7 +107,7 @@ Public Class CFavorites
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1959) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_GET_FAVORITES) & " " & glngErrorNumber
 
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavorites::Get HideFavorites()")
@@ -133,7 +133,7 @@ Public Class CFavorites
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1958) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_SET_FAVORITES) & " " & glngErrorNumber
 
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavorites::Let HideFavorites()")
@@ -156,7 +156,7 @@ Public Class CFavorites
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1959) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_GET_FAVORITES) & " " & glngErrorNumber
 
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavorites::Get Location()")
@@ -173,7 +173,7 @@ Public Class CFavorites
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1958) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_SET_FAVORITES) & " " & glngErrorNumber
 
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavorites::Let Location()")

@@ -28,7 +28,7 @@ Public Class CHKLMKBuilder
 				Dim webInfo As New cWebInfo
 				' The registry "Client" value is used only when miParent is 1. Otherwise the path
 				' comes from the web server name, e.g. "kbhost" gives "kbhost/KB_Client".
-				If cWebInfo.miParent = 1 Then
+				If cWebInfo.miParent = mintWinParentValue Then
 					ClientPath = oReg.vGetValueName(HKEY_LOCAL_MACHINE, gHKLM_KB_KEY, "Client")
 				Else
 					ClientPath = webInfo.GetWebServerName & "/KB_Client"
@@ -40,7 +40,7 @@ Public Class CHKLMKBuilder
 				gstrErrorMessage = Err.Description
 				' Read failures use resource 1961 and write failures use 1960. The same pattern
 				' repeats in the other accessors except TreeKBLink.
-				gstrMsg = GetResString(1961) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_GET_HKLM) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Get ClientPath()")
 			End Try
@@ -54,7 +54,7 @@ Public Class CHKLMKBuilder
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1960) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_SET_HKLM) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Let ClientPath()")
 			End Try
@@ -71,7 +71,7 @@ Public Class CHKLMKBuilder
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1961) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_GET_HKLM) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Get PDFPath()")
 			End Try
@@ -83,7 +83,7 @@ Public Class CHKLMKBuilder
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1960) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_SET_HKLM) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Let PDFPath()")
 			End Try
@@ -108,7 +108,7 @@ Public Class CHKLMKBuilder
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1961) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_GET_HKLM) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Get UseType()")
 			End Try
@@ -120,7 +120,7 @@ Public Class CHKLMKBuilder
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1960) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_SET_HKLM) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Let UseType()")
 			End Try
@@ -136,7 +136,7 @@ Public Class CHKLMKBuilder
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1961) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_GET_HKLM) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Get Language()")
 			End Try
@@ -148,7 +148,7 @@ Public Class CHKLMKBuilder
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1960) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_SET_HKLM) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Let Language()")
 			End Try
@@ -167,7 +167,7 @@ Public Class CHKLMKBuilder
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
 				' It has its own message resources, 1968 for reads and 1967 for writes.
-				gstrMsg = GetResString(1968) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_GET_HKCU) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Get TreeKBLink()")
 			End Try
@@ -179,7 +179,7 @@ Public Class CHKLMKBuilder
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1967) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_SET_HKCU) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Let Language()")
 			End Try
@@ -198,7 +198,7 @@ Public Class CHKLMKBuilder
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1961) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_GET_HKLM) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Get DefaultClientKey()")
 			End Try
@@ -210,7 +210,7 @@ Public Class CHKLMKBuilder
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1960) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_SET_HKLM) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Let DefaultClientKey()")
 			End Try
@@ -227,7 +227,7 @@ Public Class CHKLMKBuilder
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1961) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_GET_HKLM) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Get DefaultAdminkey()")
 			End Try
@@ -239,7 +239,7 @@ Public Class CHKLMKBuilder
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1960) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_SET_HKLM) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Let DefaultAdminkey()")
 			End Try
@@ -256,7 +256,7 @@ Public Class CHKLMKBuilder
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1961) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_GET_HKLM) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Get DefaultClientPassword()")
 			End Try
@@ -268,7 +268,7 @@ Public Class CHKLMKBuilder
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1960) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_SET_HKLM) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Let DefaultClientPassword()")
 			End Try
@@ -285,7 +285,7 @@ Public Class CHKLMKBuilder
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1961) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_GET_HKLM) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Get DefaultAdminPassword()")
 			End Try
@@ -297,7 +297,7 @@ Public Class CHKLMKBuilder
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
-				gstrMsg = GetResString(1960) & " " & glngErrorNumber
+				gstrMsg = GetResString(gERRNUM_SET_HKLM) & " " & glngErrorNumber
 				gstrMsg = gstrMsg & ": " & gstrErrorMessage
 				MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::Let DefaultAdminPassword()()")
 			End Try
@@ -328,11 +328,11 @@ Public Class CHKLMKBuilder
 				' The drive-type text is compared with resource strings, so GetDriveTypeForName
 				' and resources 6002 to 6004 must produce the same wording.
 				sTempInstallType = oSysInfo.GetDriveTypeForName(sTemp2) ' Get the drive type for the drive name returned
-				If sTempInstallType = GetResString(6002) Then
+				If sTempInstallType = GetResString(gDESC_FIXED_DRIVE) Then
 					GetInstallType = "Full"
-				ElseIf sTempInstallType = GetResString(6003) Then
+				ElseIf sTempInstallType = GetResString(gDESC_REMOTE_DRIVE) Then
 					GetInstallType = "Client"
-				ElseIf sTempInstallType = GetResString(6004) Then
+				ElseIf sTempInstallType = GetResString(gDESC_CDROM) Then
 					GetInstallType = "CD"
 				Else  'something wrong
 					' Any other drive type text ends up here.
@@ -344,7 +344,7 @@ Public Class CHKLMKBuilder
 			' On failure the function returns Nothing after the message box.
 			glngErrorNumber = Err.Number
 			gstrErrorMessage = Err.Description
-			gstrMsg = GetResString(1961) & " " & glngErrorNumber
+			gstrMsg = GetResString(gERRNUM_GET_HKLM) & " " & glngErrorNumber
 			gstrMsg = gstrMsg & ": " & gstrErrorMessage
 			MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CHKLMKBuilder::GetInstallType()")
 		End Try

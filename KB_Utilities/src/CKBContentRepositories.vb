@@ -63,7 +63,7 @@ Public Class CKBContentRepositories
             Try
                 iXMLDoc.Load(strFilepath)
             Catch ex As Exception
-                Err.Raise(vbObjectError + 1650, "CKBContentRepositories::GetAvailableProducts ()", ResourceIds.GetResString(1650) & ": " & strFilepath)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CKBContentRepositories::GetAvailableProducts ()", ResourceIds.GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strFilepath)
             End Try
 
             'Start the processing ot the listing of the KB products
@@ -189,7 +189,7 @@ Public Class CKBContentRepositories
         Catch ex As System.Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = ResourceIds.GetResString(1952) & " " & CStr(glngErrorNumber)
+            gstrMsg = ResourceIds.GetResString(gERRNUM_GET_KB_SELECTION) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Critical, "KB Utilities - CKBContentRepositories::GetAvailableProducts()")
             GetAvailableProducts = Nothing
@@ -210,7 +210,7 @@ Public Class CKBContentRepositories
             Try
                 iXMLDoc.Load(strFilepath)
             Catch ex As Exception
-                Err.Raise(vbObjectError + 1650, "CKBContentRepositories::GetKBSelectionAddDate ()", ResourceIds.GetResString(1650) & ": " & strFilepath)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CKBContentRepositories::GetKBSelectionAddDate ()", ResourceIds.GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strFilepath)
             End Try
 
             strXpath = "KB_Selection_List/KBs/KB/KB_Name" & "[. = '" & strProdName & "']/@AddDate"
@@ -224,7 +224,7 @@ Public Class CKBContentRepositories
         Catch ex As System.Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = ResourceIds.GetResString(1952) & " " & CStr(glngErrorNumber)
+            gstrMsg = ResourceIds.GetResString(gERRNUM_GET_KB_SELECTION) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CKBContentRepositories::GetKBSelectionAddDate()")
             GetKBSelectionAddDate = Nothing
@@ -245,7 +245,7 @@ Public Class CKBContentRepositories
             Try
                 iXMLDoc.Load(strFilepath)
             Catch ex As Exception
-                Err.Raise(vbObjectError + 1650, "CKBContentRepositories::GetKBSelectionData ()", ResourceIds.GetResString(1650) & ": " & strFilepath)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CKBContentRepositories::GetKBSelectionData ()", ResourceIds.GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strFilepath)
             End Try
 
             colData = New Collection
@@ -264,7 +264,7 @@ Public Class CKBContentRepositories
         Catch ex As System.Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = ResourceIds.GetResString(1952) & " " & CStr(glngErrorNumber)
+            gstrMsg = ResourceIds.GetResString(gERRNUM_GET_KB_SELECTION) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CKBContentRepositories::GetKBSelectionData()")
             GetKBSelectionData = Nothing
@@ -297,7 +297,7 @@ Public Class CKBContentRepositories
                 Try
                     iXMLDoc.Load(strFilepath)
                 Catch ex As Exception
-                    Err.Raise(vbObjectError + 1650, "CKBContentRepositories::GetKBLocationPath()", ResourceIds.GetResString(1650) & ": " & strFilepath)
+                    Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CKBContentRepositories::GetKBLocationPath()", ResourceIds.GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strFilepath)
                 End Try
 
                 strXpath = "KB_Selection_List/KBs/KB/KB_Name" & "[. = '" & sProductName & "']"
@@ -324,13 +324,13 @@ Public Class CKBContentRepositories
                 Else
                     ' A missing product raises 1653, which the catch below turns into a message
                     ' box, so the caller gets no path rather than an error.
-                    Err.Raise(vbObjectError + 1653, "CKBContentRepositories::GetKBLocationPath()", sProductName & " KB Doesnot exists ")
+                    Err.Raise(vbObjectError + gERRNUM_KB_NOT_FOUND, "CKBContentRepositories::GetKBLocationPath()", sProductName & " KB Doesnot exists ")
                 End If
             End If
         Catch ex As System.Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = ResourceIds.GetResString(1952) & " " & CStr(glngErrorNumber)
+            gstrMsg = ResourceIds.GetResString(gERRNUM_GET_KB_SELECTION) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Critical, "KB Utilities - CKBContentRepositories::GetKBLocationPath()")
         End Try
@@ -353,7 +353,7 @@ Public Class CKBContentRepositories
             Try
                 iXMLDoc.Load(strFilepath)
             Catch ex As Exception
-                Err.Raise(vbObjectError + 1650, "CKBContentRepositories::UpdateKBSelectionData ()", ResourceIds.GetResString(1650) & ": " & strFilepath)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CKBContentRepositories::UpdateKBSelectionData ()", ResourceIds.GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strFilepath)
             End Try
 
 
@@ -380,7 +380,7 @@ Public Class CKBContentRepositories
         Catch ex As System.Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = ResourceIds.GetResString(1953) & " " & CStr(glngErrorNumber)
+            gstrMsg = ResourceIds.GetResString(gERRNUM_SET_KB_SELECTION) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Critical, "KB Utilities - CKBContentRepositories::UpdateKBSelectionData()")
         End Try
@@ -406,7 +406,7 @@ Public Class CKBContentRepositories
             Try
                 iXMLDoc.Load(strFilepath)
             Catch ex As Exception
-                Err.Raise(vbObjectError + 1650, "CKBContentRepositories::UpdateKBSelectionAddDate ()", ResourceIds.GetResString(1650) & ": " & strFilepath)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CKBContentRepositories::UpdateKBSelectionAddDate ()", ResourceIds.GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strFilepath)
             End Try
 
             xNodeToUpdate = iXMLDoc.SelectSingleNode("KB_Selection_List/KBs/KB[KB_Name = '" & sProdName & "']")
@@ -428,7 +428,7 @@ Public Class CKBContentRepositories
         Catch ex As System.Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = ResourceIds.GetResString(1953) & " " & CStr(glngErrorNumber)
+            gstrMsg = ResourceIds.GetResString(gERRNUM_SET_KB_SELECTION) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Critical, "KB Utilities - CKBContentRepositories::UpdateKBSelectionAddDate()")
         End Try
@@ -460,7 +460,7 @@ Public Class CKBContentRepositories
             Try
                 iXMLDoc.Load(strFilepath)
             Catch ex As Exception
-                Err.Raise(vbObjectError + 1650, "CKBContentRepositories::AddKBSelectionData()", ResourceIds.GetResString(1650) & ": " & strFilepath)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CKBContentRepositories::AddKBSelectionData()", ResourceIds.GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strFilepath)
             End Try
 
             ' Nothing checks for an existing KB of the same name. A second add creates another
@@ -488,7 +488,7 @@ Public Class CKBContentRepositories
         Catch ex As System.Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = ResourceIds.GetResString(1953) & " " & CStr(glngErrorNumber)
+            gstrMsg = ResourceIds.GetResString(gERRNUM_SET_KB_SELECTION) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Critical, "KB Utilities - CKBContentRepositories::AddKBSelectionData()")
         End Try
@@ -507,7 +507,7 @@ Public Class CKBContentRepositories
             Try
                 iXMLDoc.Load(strFilepath)
             Catch ex As Exception
-                Err.Raise(vbObjectError + 1650, "CKBContentRepositories::RemoveKBData()", ResourceIds.GetResString(1650) & ": " & strFilepath)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CKBContentRepositories::RemoveKBData()", ResourceIds.GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strFilepath)
             End Try
 
             ' Only the first KB with this name is removed, and nothing is saved when none matches.
@@ -521,7 +521,7 @@ Public Class CKBContentRepositories
         Catch ex As System.Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = ResourceIds.GetResString(1953) & " " & CStr(glngErrorNumber)
+            gstrMsg = ResourceIds.GetResString(gERRNUM_SET_KB_SELECTION) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Critical, "KB Utilities - CKBContentRepositories::RemoveKBData()")
         End Try
@@ -615,7 +615,7 @@ Public Class CKBContentRepositories
             Try
                 iXMLDoc.Load(strFilepath)
             Catch ex As Exception
-                Err.Raise(vbObjectError + 1650, "CKBContentRepositories::GetAllKBAcros()", ResourceIds.GetResString(1650) & ": " & strFilepath)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CKBContentRepositories::GetAllKBAcros()", ResourceIds.GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strFilepath)
             End Try
 
             xList = iXMLDoc.GetElementsByTagName("KB_Acro")
@@ -631,7 +631,7 @@ Public Class CKBContentRepositories
         Catch ex As System.Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = ResourceIds.GetResString(1952) & " " & CStr(glngErrorNumber)
+            gstrMsg = ResourceIds.GetResString(gERRNUM_GET_KB_SELECTION) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Critical, "KB Utilities - CKBContentRepositories::GetAllKBAcros()")
         End Try
@@ -661,7 +661,7 @@ Public Class CKBContentRepositories
             Try
                 xmlDoc.Load(strFilepath)
             Catch ex As Exception
-                Err.Raise(vbObjectError + 1650, "CKBContentRepositories::GetBookSetNameForAcro ()", ResourceIds.GetResString(1650) & ": " & strFilepath)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CKBContentRepositories::GetBookSetNameForAcro ()", ResourceIds.GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strFilepath)
             End Try
 
             strXPath = "KB_Selection_List/KBs/KB[KB_Acro = '" & strKBAcro & "']/KB_Name"
@@ -706,7 +706,7 @@ Public Class CKBContentRepositories
         Catch ex As System.Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = ResourceIds.GetResString(1952) & " " & CStr(glngErrorNumber)
+            gstrMsg = ResourceIds.GetResString(gERRNUM_GET_KB_SELECTION) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CKBContentRepositories::GetBookSetNameForAcro()")
         End Try
@@ -759,7 +759,7 @@ Public Class CKBContentRepositories
             Try
                 xmlDoc.Load(strFilepath)
             Catch ex As Exception
-                Err.Raise(vbObjectError + 1650, "CKBContentRepositories::GetAcroNameForBookSet ()", ResourceIds.GetResString(1650) & ": " & strFilepath)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CKBContentRepositories::GetAcroNameForBookSet ()", ResourceIds.GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strFilepath)
             End Try
             'End of code changes inKB4.0
 
@@ -777,7 +777,7 @@ Public Class CKBContentRepositories
         Catch ex As System.Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = ResourceIds.GetResString(1952) & " " & CStr(glngErrorNumber)
+            gstrMsg = ResourceIds.GetResString(gERRNUM_GET_KB_SELECTION) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CKBContentRepositories::GetAcroNameForBookSet()")
         End Try
@@ -802,7 +802,7 @@ Public Class CKBContentRepositories
             Try
                 iXMLDoc.Load(strFilepath)
             Catch ex As Exception
-                Err.Raise(vbObjectError + 1650, "CKBContentRepositories::UpdateProjectRank ()", ResourceIds.GetResString(1650) & ": " & strFilepath)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CKBContentRepositories::UpdateProjectRank ()", ResourceIds.GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strFilepath)
             End Try
 
             'get the proper project node.
@@ -841,7 +841,7 @@ Public Class CKBContentRepositories
         Catch ex As Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = ResourceIds.GetResString(1953) & " " & CStr(glngErrorNumber)
+            gstrMsg = ResourceIds.GetResString(gERRNUM_SET_KB_SELECTION) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CKBContentRepositories::UpdateProjectRank()")
 
@@ -866,7 +866,7 @@ Public Class CKBContentRepositories
             Try
                 iXMLDoc.Load(strFilepath)
             Catch ex As Exception
-                Err.Raise(vbObjectError + 1650, "CKBContentRepositories::GetProjectRank()", ResourceIds.GetResString(1650) & ": " & strFilepath)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CKBContentRepositories::GetProjectRank()", ResourceIds.GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strFilepath)
             End Try
 
             'Get the project's node
@@ -902,7 +902,7 @@ Public Class CKBContentRepositories
         Catch ex As System.Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = ResourceIds.GetResString(1952) & " " & CStr(glngErrorNumber)
+            gstrMsg = ResourceIds.GetResString(gERRNUM_GET_KB_SELECTION) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CKBContentRepositories::GetProjectRank()")
 

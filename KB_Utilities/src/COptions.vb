@@ -33,9 +33,9 @@ Public Class COptions
             Dim strTemp As String
             Try
                 objRegistry = New CRegistry
-                ' &H80000001 is the HKEY_CURRENT_USER root, so every setting here is per user.
+                ' Every setting here is per user.
                 ' Theme shares gHKCU_Option_Key with FrameSize.
-                strTemp = objRegistry.vGetValueName(&H80000001, gHKCU_Option_Key, "Theme")
+                strTemp = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Option_Key, "Theme")
                 ' The match is exact and case-sensitive. A missing value or any other text, such
                 ' as "true" or "1", takes neither branch and leaves Theme False.
                 If strTemp = "True" Then
@@ -46,7 +46,7 @@ Public Class COptions
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1963) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_GET_OPTION) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - COptions::Get Theme()")
             End Try
@@ -66,11 +66,11 @@ Public Class COptions
                 End If
                 ' Stored as the text "True" or "False" so that the getter's exact comparison reads
                 ' it back.
-                objRegistry.SetValueName(&H80000001, gHKCU_Option_Key, "Theme", strTemp)
+                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Option_Key, "Theme", strTemp)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1962) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_SET_OPTION) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - COptions::Let Theme()")
             End Try
@@ -87,11 +87,11 @@ Public Class COptions
                 ' Under Option Strict Off the returned value is converted to Integer implicitly. A
                 ' stored value that will not convert, such as non-numeric text, raises an error
                 ' that the Catch reports, and the getter returns 0.
-                BackgroundColor = objRegistry.vGetValueName(&H80000001, gHKCU_BgColor_Key, "Color")
+                BackgroundColor = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_BgColor_Key, "Color")
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1963) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_GET_OPTION) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - COptions::Get BackgroundColor()")
             End Try
@@ -102,11 +102,11 @@ Public Class COptions
                 Dim objRegistry As CRegistry = New CRegistry
                 ' This "Color" value lives under gHKCU_BgColor_Key. FontColor writes a value of
                 ' the same name under gHKCU_Font_Key, so the two never overwrite each other.
-                objRegistry.SetValueName(&H80000001, gHKCU_BgColor_Key, "Color", Value)
+                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_BgColor_Key, "Color", Value)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1962) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_SET_OPTION) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - COptions::Let BackgroundColor()")
             End Try
@@ -121,11 +121,11 @@ Public Class COptions
             Try
                 Dim objRegistry As CRegistry = New CRegistry
                 ' Size, Type, Color and Style are four value names under the one font key.
-                FontSize = objRegistry.vGetValueName(&H80000001, gHKCU_Font_Key, "Size")
+                FontSize = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, "Size")
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1963) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_GET_OPTION) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - COptions::Get FontSize()")
             End Try
@@ -134,11 +134,11 @@ Public Class COptions
 
             Try
                 Dim objRegistry As CRegistry = New CRegistry
-                objRegistry.SetValueName(&H80000001, gHKCU_Font_Key, "Size", Value)
+                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, "Size", Value)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1962) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_SET_OPTION) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - COptions::Let FontSize()")
             End Try
@@ -155,11 +155,11 @@ Public Class COptions
                 ' Nothing.
                 FontType = vbNullString
                 Dim objRegistry As CRegistry = New CRegistry
-                FontType = objRegistry.vGetValueName(&H80000001, gHKCU_Font_Key, "Type")
+                FontType = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, "Type")
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1963) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_GET_OPTION) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - COptions::Get FontType()")
             End Try
@@ -167,11 +167,11 @@ Public Class COptions
         Set(ByVal Value As String)
             Try
                 Dim objRegistry As CRegistry = New CRegistry
-                objRegistry.SetValueName(&H80000001, gHKCU_Font_Key, "Type", Value)
+                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, "Type", Value)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1962) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_SET_OPTION) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - COptions::Let FontType()")
             End Try
@@ -185,11 +185,11 @@ Public Class COptions
 
             Try
                 Dim objRegistry As CRegistry = New CRegistry
-                FontColor = objRegistry.vGetValueName(&H80000001, gHKCU_Font_Key, "Color")
+                FontColor = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, "Color")
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1963) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_GET_OPTION) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - COptions::Get FontColor()")
             End Try
@@ -198,11 +198,11 @@ Public Class COptions
 
             Try
                 Dim objRegistry As CRegistry = New CRegistry
-                objRegistry.SetValueName(&H80000001, gHKCU_Font_Key, "Color", Value)
+                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, "Color", Value)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1962) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_SET_OPTION) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - COptions::Let FontColor()")
             End Try
@@ -217,11 +217,11 @@ Public Class COptions
             Try
                 Dim objRegistry As CRegistry = New CRegistry
                 ' FrameSize is kept under the options key with Theme, not under the font key.
-                FrameSize = objRegistry.vGetValueName(&H80000001, gHKCU_Option_Key, "FrameSize")
+                FrameSize = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Option_Key, "FrameSize")
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1963) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_GET_OPTION) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - COptions::Get FrameSize()")
             End Try
@@ -230,11 +230,11 @@ Public Class COptions
 
             Try
                 Dim objRegistry As CRegistry = New CRegistry
-                objRegistry.SetValueName(&H80000001, gHKCU_Option_Key, "FrameSize", Value)
+                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Option_Key, "FrameSize", Value)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1962) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_SET_OPTION) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - COptions::Let FrameSize()")
             End Try
@@ -250,11 +250,11 @@ Public Class COptions
                 Dim objRegistry As CRegistry = New CRegistry
                 ' Same implicit Integer conversion as BackgroundColor; a stored value that does
                 ' not convert yields 0 after the warning.
-                FontStyle = objRegistry.vGetValueName(&H80000001, gHKCU_Font_Key, "Style")
+                FontStyle = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, "Style")
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1963) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_GET_OPTION) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - COptions::Get FontStyle()")
             End Try
@@ -263,11 +263,11 @@ Public Class COptions
 
             Try
                 Dim objRegistry As CRegistry = New CRegistry
-                objRegistry.SetValueName(&H80000001, gHKCU_Font_Key, "Style", Value)
+                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, "Style", Value)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1962) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_SET_OPTION) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - COptions::Let FontStyle()")
             End Try

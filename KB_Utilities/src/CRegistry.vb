@@ -42,10 +42,10 @@ Public Class CRegistry
             ' The two values are the predefined HKEY_LOCAL_MACHINE and HKEY_CURRENT_USER handles
             ' read as signed 32-bit integers. Any other value maps to an empty string.
             Select Case vlngKey
-                Case -2147483646 ' HKEY_LOCAL_MACHINE
-                    GetKeyName = "HKEY_LOCAL_MACHINE"
-                Case -2147483647 ' HKEY_CURRENT_USER
-                    GetKeyName = "HKEY_CURRENT_USER"
+                Case gHKEY_LOCAL_MACHINE
+                    GetKeyName = gHKLM_NAME
+                Case gHKEY_CURRENT_USER
+                    GetKeyName = gHKCU_NAME
                 Case Else
                     GetKeyName = ""
             End Select
@@ -72,12 +72,12 @@ Public Class CRegistry
             ' True is returned.
             Select Case vlngHKey
 
-                Case -2147483647 ' HKEY_CURRENT_USER
+                Case gHKEY_CURRENT_USER
                     ' DeleteSubKeyTree removes the key together with all its subkeys and values. A
                     ' key that does not exist throws, so the catch shows a message and returns
                     ' False.
                     Registry.CurrentUser.DeleteSubKeyTree(vsKeyPath)
-                Case -2147483646 ' HKEY_LOCAL_MACHINE
+                Case gHKEY_LOCAL_MACHINE
                     Registry.LocalMachine.DeleteSubKeyTree(vsKeyPath)
             End Select
             bDeleteKey = True
@@ -85,7 +85,7 @@ Public Class CRegistry
         Catch
             ResourceIds.glngErrorNumber = Err.Number
             ResourceIds.gstrErrorMessage = Err.Description
-            ResourceIds.gstrMsg = ResourceIds.GetResString(1503) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
+            ResourceIds.gstrMsg = ResourceIds.GetResString(gERRNUM_DELETE_REG_KEY) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
             MsgBox(ResourceIds.gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CRegistry::bDeleteKey()")
             bDeleteKey = False
             Exit Function
@@ -105,10 +105,10 @@ Public Class CRegistry
         Dim vSubKey As RegistryKey
         Try
             Select Case vlngHKey
-                Case -2147483647 ' HKEY_CURRENT_USER
+                Case gHKEY_CURRENT_USER
                     ' Opened writable because the value is deleted through this handle.
                     vSubKey = Registry.CurrentUser.OpenSubKey(vsKeyPath, True)
-                Case -2147483646 ' HKEY_LOCAL_MACHINE
+                Case gHKEY_LOCAL_MACHINE
                     vSubKey = Registry.LocalMachine.OpenSubKey(vsKeyPath, True)
             End Select
             ' A missing key, or a key holding no values, returns False without a message.
@@ -125,7 +125,7 @@ Public Class CRegistry
             ' The section exists, so we specifically want to return false
             ResourceIds.glngErrorNumber = Err.Number
             ResourceIds.gstrErrorMessage = Err.Description
-            ResourceIds.gstrMsg = ResourceIds.GetResString(1504) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
+            ResourceIds.gstrMsg = ResourceIds.GetResString(gERRNUM_DELETE_REG_KEY_VALUE_NAME) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
             MsgBox(ResourceIds.gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CRegistry::bDeleteValueName()")
             bDeleteValueName = False
             Exit Function
@@ -154,11 +154,11 @@ Public Class CRegistry
             ' A root value other than the two listed leaves vSubKey as Nothing, so nothing is read
             ' or written.
             Select Case vlngKey
-                Case -2147483647 ' HKEY_CURRENT_USER
+                Case gHKEY_CURRENT_USER
                     ' Opened writable so that a missing value can be written back with its
                     ' default.
                     vSubKey = Registry.CurrentUser.OpenSubKey(vsKeyPath, True)
-                Case -2147483646 ' HKEY_LOCAL_MACHINE
+                Case gHKEY_LOCAL_MACHINE
                     vSubKey = Registry.LocalMachine.OpenSubKey(vsKeyPath, False)
             End Select
 
@@ -175,14 +175,14 @@ Public Class CRegistry
                     ' receives Nothing and later reads find a stored value instead of seeding it
                     ' again. Callers must trim to treat the space as empty.
                     If Len(vValue) = 0 Then vValue = " "
-                    If vlngKey = -2147483647 Then vSubKey.SetValue(vsValueName, vValue)
+                    If vlngKey = gHKEY_CURRENT_USER Then vSubKey.SetValue(vsValueName, vValue)
                 End If
                 vSubKey.Close()
                 Return vValue
             Else
                 ' Only the current-user branch is created when missing. A missing machine key
                 ' returns Nothing and writes nothing.
-                If vlngKey = -2147483647 Then  ' if HKCU does not exist create the value with the default KB value
+                If vlngKey = gHKEY_CURRENT_USER Then  ' if HKCU does not exist create the value with the default KB value
                     vValue = GetDefaultData(vsKeyPath, vsValueName)
                     If Len(vValue) = 0 Then vValue = " "
                     SetValueName(vlngKey, vsKeyPath, vsValueName, vValue)
@@ -192,7 +192,7 @@ Public Class CRegistry
         Catch
             ResourceIds.glngErrorNumber = Err.Number
             ResourceIds.gstrErrorMessage = Err.Description
-            ResourceIds.gstrMsg = ResourceIds.GetResString(1950) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
+            ResourceIds.gstrMsg = ResourceIds.GetResString(gERRNUM_GET_VALUENAME) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
             MsgBox(ResourceIds.gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CRegistry::vGetValueName()")
             vGetValueName = Nothing
             Exit Function
@@ -218,27 +218,27 @@ Public Class CRegistry
                             ' Convert.ToString.
                             GetDefaultData = "False"
                         Case "FrameSize"
-                            GetDefaultData = 309
+                            GetDefaultData = gHKCU_FRAME_SIZE_DEFAULT
                         Case Else
                             GetDefaultData = Nothing
                     End Select
                 Case Utilities.gHKCU_BgColor_Key
                     Select Case sValueName
                         Case "Color"
-                            GetDefaultData = 13554133
+                            GetDefaultData = gHKCU_BGCOLOR_DEFAULT
                         Case Else
                             GetDefaultData = Nothing
                     End Select
                 Case Utilities.gHKCU_Font_Key
                     Select Case sValueName
                         Case "Type"
-                            GetDefaultData = "Tahoma"
+                            GetDefaultData = gHKCU_FONT_TYPE_DEFAULT
                         Case "Size"
-                            GetDefaultData = 8
+                            GetDefaultData = gHKCU_FONT_SIZE_DEFAULT
                         Case "Color"
-                            GetDefaultData = 10
+                            GetDefaultData = gHKCU_FONT_COLOR_DEFAULT
                         Case "Style"
-                            GetDefaultData = 0  ' no font style
+                            GetDefaultData = gHKCU_FONT_STYLE_DEFAULT  ' no font style
                         Case Else
                             GetDefaultData = Nothing
                     End Select
@@ -255,15 +255,15 @@ Public Class CRegistry
                         Case "ShowResultGrid"
                             GetDefaultData = "True"
                         Case "Fuzzy Level"
-                            GetDefaultData = 10
+                            GetDefaultData = gHKCU_SEARCH_FUZZYLEVEL_DEFAULT
                         Case "HitHilightColor"
                             GetDefaultData = Utilities.gHKCU_SEARCH_HIGHLIGHT_DEFAULT
                         Case "MultiWordSearch"
-                            GetDefaultData = 1
+                            GetDefaultData = gHKCU_SEARCH_MULTIWORD_DEFAULT
                         Case "HitColumnWidth", "HitCountColumnWidth"
-                            GetDefaultData = 0
+                            GetDefaultData = gHKCU_SEARCH_HIT_DEFAULT
                         Case "SearchResultLength"
-                            GetDefaultData = 4000
+                            GetDefaultData = gHKCU_SEARCH_SEARCH_RESULT_LENGTH_DEFAULT
                         Case Else
                             GetDefaultData = Nothing
                     End Select
@@ -316,9 +316,9 @@ Public Class CRegistry
         Try
             'Need to check if the key is null since the function strips spaces
             Select Case vlngHKey
-                Case -2147483647 ' HKEY_CURRENT_USER
+                Case gHKEY_CURRENT_USER
                     SubKey = Registry.CurrentUser.OpenSubKey(vsKeyPath, True)
-                Case -2147483646 ' HKEY_LOCAL_MACHINE
+                Case gHKEY_LOCAL_MACHINE
                     SubKey = Registry.LocalMachine.OpenSubKey(vsKeyPath, True)
             End Select
             ' In VB, Len of Nothing is 0, so both Nothing and "" are stored as a single space.
@@ -329,10 +329,10 @@ Public Class CRegistry
                 SubKey.SetValue(vsKeyName, vvarValueData)
                 SubKey.Close()
             Else
-                If vlngHKey = -2147483647 Then
+                If vlngHKey = gHKEY_CURRENT_USER Then
                     ' CreateSubKey also creates any missing parent keys along the path.
                     SubKey = Registry.CurrentUser.CreateSubKey(vsKeyPath)
-                ElseIf vlngHKey = -2147483646 Then
+                ElseIf vlngHKey = gHKEY_LOCAL_MACHINE Then
                     SubKey = Registry.LocalMachine.CreateSubKey(vsKeyPath)
                 End If
                 SubKey.SetValue(vsKeyName, vvarValueData)
@@ -341,7 +341,7 @@ Public Class CRegistry
         Catch
             ResourceIds.glngErrorNumber = Err.Number
             ResourceIds.gstrErrorMessage = Err.Description
-            ResourceIds.gstrMsg = ResourceIds.GetResString(1951) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
+            ResourceIds.gstrMsg = ResourceIds.GetResString(gERRNUM_SET_VALUENAME) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
             MsgBox(ResourceIds.gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CRegistry::SetValueName()")
         Finally
             SubKey = Nothing
@@ -356,16 +356,16 @@ Public Class CRegistry
             Dim sPath As String
             ' Only when cWebInfo.miParent is 1 is the path read from the machine branch. Otherwise
             ' a fixed path is returned.
-            If cWebInfo.miParent = 1 Then
+            If cWebInfo.miParent = mintWinParentValue Then
                 ' Convert.ToString turns Nothing into an empty string, so a missing key reaches
                 ' the empty check below.
-                sPath = Convert.ToString(vGetValueName(-2147483646, "SOFTWARE\PST_Locater", ""))
+                sPath = Convert.ToString(vGetValueName(gHKEY_LOCAL_MACHINE, "SOFTWARE\PST_Locater", ""))
             Else
                 sPath = "Software\Honeywell\"
             End If
             ' The message is shown, but the empty path is still returned to the caller.
             If sPath = vbNullString Then
-                ResourceIds.gstrMsg = ResourceIds.GetResString(1508)
+                ResourceIds.gstrMsg = ResourceIds.GetResString(gERRNUM_GET_PST_LOCATER)
                 MsgBox(ResourceIds.gstrMsg, MsgBoxStyle.Critical, "KB Utilities - CRegistry::sGetPSTLocator()")
             End If
             Return sPath
@@ -373,7 +373,7 @@ Public Class CRegistry
         Catch
             ResourceIds.glngErrorNumber = Err.Number
             ResourceIds.gstrErrorMessage = Err.Description
-            ResourceIds.gstrMsg = ResourceIds.GetResString(1950) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
+            ResourceIds.gstrMsg = ResourceIds.GetResString(gERRNUM_GET_VALUENAME) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
             MsgBox(ResourceIds.gstrMsg, MsgBoxStyle.Critical, "KB Utilities - CRegistry::sGetPSTLocator()")
             Return Nothing
         End Try
@@ -385,10 +385,10 @@ Public Class CRegistry
     ' //////////////////////////////////////////////////////////////////////////////////////////////////////////////////
     Public Function SetPSTLocator(ByVal sNewData As String) As Boolean
         Try
-            If cWebInfo.miParent = 1 Then
+            If cWebInfo.miParent = mintWinParentValue Then
                 ' This writes the key's default value. When miParent is not 1, nothing is written
                 ' but True is still returned.
-                SetValueName(-2147483646, "SOFTWARE\PST_Locater", "", sNewData)
+                SetValueName(gHKEY_LOCAL_MACHINE, "SOFTWARE\PST_Locater", "", sNewData)
             End If
             ' SetValueName shows its own errors and does not rethrow, so True only means that no
             ' exception escaped.
@@ -396,7 +396,7 @@ Public Class CRegistry
         Catch
             ResourceIds.glngErrorNumber = Err.Number
             ResourceIds.gstrErrorMessage = Err.Description
-            ResourceIds.gstrMsg = ResourceIds.GetResString(1951) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
+            ResourceIds.gstrMsg = ResourceIds.GetResString(gERRNUM_SET_VALUENAME) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
             MsgBox(ResourceIds.gstrMsg, MsgBoxStyle.Critical, "KB Utilities - CRegistry::SetPSTLocator()")
             SetPSTLocator = False
         End Try
@@ -410,18 +410,18 @@ Public Class CRegistry
         Try
             Dim vWebInfo As New cWebInfo
             Dim sServer As String
-            If cWebInfo.miParent = 1 Then
+            If cWebInfo.miParent = mintWinParentValue Then
                 Dim sUsrSrv As String
                 ' The "User Server" flag is always read per user. It decides which branch supplies
                 ' UNC and Server.
-                sUsrSrv = CStr(vGetValueName(-2147483647, Utilities.gHK_Server_Key, "User Server"))
+                sUsrSrv = CStr(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, "User Server"))
                 Dim sUNC As String
                 If sUsrSrv = "True" Then
-                    sUNC = CStr(vGetValueName(-2147483647, Utilities.gHK_Server_Key, "UNC"))
-                    sServer = CStr(vGetValueName(-2147483647, Utilities.gHK_Server_Key, "Server"))
+                    sUNC = CStr(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, "UNC"))
+                    sServer = CStr(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, "Server"))
                 Else
-                    sUNC = CStr(vGetValueName(-2147483646, Utilities.gHK_Server_Key, "UNC"))
-                    sServer = CStr(vGetValueName(-2147483646, Utilities.gHK_Server_Key, "Server"))
+                    sUNC = CStr(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "UNC"))
+                    sServer = CStr(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "Server"))
                 End If
                 ' A UNC stored as a single space trims to empty, so only the server is returned.
                 ' Otherwise the two parts are joined, for example "\\host\KBDocs\" and "site" give
@@ -446,7 +446,7 @@ Public Class CRegistry
         Catch
             ResourceIds.glngErrorNumber = Err.Number
             ResourceIds.gstrErrorMessage = Err.Description
-            ResourceIds.gstrMsg = ResourceIds.GetResString(1950) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
+            ResourceIds.gstrMsg = ResourceIds.GetResString(gERRNUM_GET_VALUENAME) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
             MsgBox(ResourceIds.gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CRegistry::GetKBServer()")
             Return Nothing
         End Try
@@ -494,19 +494,19 @@ Public Class CRegistry
             If bUserServer Then
                 ' For input that is not a UNC path, sUNC is Nothing and is stored as a single
                 ' space.
-                SetValueName(-2147483647, Utilities.gHK_Server_Key, "UNC", sUNC)
-                SetValueName(-2147483647, Utilities.gHK_Server_Key, "Server", sUrl)
-                SetValueName(-2147483647, Utilities.gHK_Server_Key, "User Server", "True")
+                SetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, "UNC", sUNC)
+                SetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, "Server", sUrl)
+                SetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, "User Server", "True")
             Else
-                SetValueName(-2147483646, Utilities.gHK_Server_Key, "UNC", sUNC)
-                SetValueName(-2147483646, Utilities.gHK_Server_Key, "Server", sUrl)
-                SetValueName(-2147483647, Utilities.gHK_Server_Key, "User Server", "False")
+                SetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "UNC", sUNC)
+                SetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "Server", sUrl)
+                SetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, "User Server", "False")
             End If
 
         Catch
             ResourceIds.glngErrorNumber = Err.Number
             ResourceIds.gstrErrorMessage = Err.Description
-            ResourceIds.gstrMsg = ResourceIds.GetResString(1951) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
+            ResourceIds.gstrMsg = ResourceIds.GetResString(gERRNUM_SET_VALUENAME) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
             MsgBox(ResourceIds.gstrMsg, MsgBoxStyle.Critical, "KB Utilities - CRegistry::SetKBServer()")
         End Try
     End Sub
@@ -517,9 +517,9 @@ Public Class CRegistry
     Public Function GetKBDefaultServer() As String
         Try
             Dim sUNC As String
-            sUNC = Convert.ToString(vGetValueName(-2147483646, Utilities.gHK_Server_Key, "UNC"))
+            sUNC = Convert.ToString(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "UNC"))
             Dim sServer As String
-            sServer = Convert.ToString(vGetValueName(-2147483646, Utilities.gHK_Server_Key, "Server"))
+            sServer = Convert.ToString(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "Server"))
             Utilities.AppendBackSlash(sUNC)
             ' A UNC stored as a single space trims to empty, so only the server is returned.
             If Len(Trim(sUNC)) = 0 Then
@@ -531,7 +531,7 @@ Public Class CRegistry
         Catch
             ResourceIds.glngErrorNumber = Err.Number
             ResourceIds.gstrErrorMessage = Err.Description
-            ResourceIds.gstrMsg = ResourceIds.GetResString(1950) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
+            ResourceIds.gstrMsg = ResourceIds.GetResString(gERRNUM_GET_VALUENAME) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
             MsgBox(ResourceIds.gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CRegistry::GetKBDefaultServer()")
         End Try
     End Function
@@ -543,9 +543,9 @@ Public Class CRegistry
         Dim vSubKey As RegistryKey
         Try
             Select Case vlngKey
-                Case -2147483647 ' HKEY_CURRENT_USER
+                Case gHKEY_CURRENT_USER
                     vSubKey = Registry.CurrentUser.OpenSubKey(vsKeyPath, False)
-                Case -2147483646 ' HKEY_LOCAL_MACHINE
+                Case gHKEY_LOCAL_MACHINE
                     vSubKey = Registry.LocalMachine.OpenSubKey(vsKeyPath, False)
             End Select
             ' The key is opened read-only and only tested for existence. A root value other than
@@ -567,9 +567,9 @@ Public Class CRegistry
     Public Function GetHKLMKBServer() As String
         Try
             Dim sUNC As String
-            sUNC = Convert.ToString(vGetValueName(-2147483646, Utilities.gHK_Server_Key, "UNC"))
+            sUNC = Convert.ToString(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "UNC"))
             Dim sServer As String
-            sServer = Convert.ToString(vGetValueName(-2147483646, Utilities.gHK_Server_Key, "Server"))
+            sServer = Convert.ToString(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "Server"))
             If Len(Trim(sUNC)) = 0 Then
                 Return Trim(sServer)
             Else
@@ -578,7 +578,7 @@ Public Class CRegistry
         Catch
             ResourceIds.glngErrorNumber = Err.Number
             ResourceIds.gstrErrorMessage = Err.Description
-            ResourceIds.gstrMsg = ResourceIds.GetResString(1950) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
+            ResourceIds.gstrMsg = ResourceIds.GetResString(gERRNUM_GET_VALUENAME) & " " & ResourceIds.glngErrorNumber & ": " & ResourceIds.gstrErrorMessage
             MsgBox(ResourceIds.gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CRegistry::GetHKLMKBServer()")
         End Try
     End Function
@@ -612,12 +612,12 @@ Public Class CRegistry
                 ' IMPORTANT NOTE: sFormSizeLoc reflects the window NORMAL coordinates/dimensions, MINIMUM on or offscreen 
                 ' maximized/minimized coordinates will be -31999.  
 
-                tFormSize.iWidth = Val(vGetValueName(-2147483647, Utilities.gHKLM_KB_KEY, "FormWidth"))
-                tFormSize.iHeight = Val(vGetValueName(-2147483647, Utilities.gHKLM_KB_KEY, "FormHeight"))
-                tFormSize.iXCoordinate = Val(vGetValueName(-2147483647, Utilities.gHKLM_KB_KEY, "FormXCoordinate"))
+                tFormSize.iWidth = Val(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, "FormWidth"))
+                tFormSize.iHeight = Val(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, "FormHeight"))
+                tFormSize.iXCoordinate = Val(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, "FormXCoordinate"))
                 ' Registry value names are not case-sensitive, so "FormyCoordinate" matches the
                 ' name the setter writes.
-                tFormSize.iYCoordinate = Val(vGetValueName(-2147483647, Utilities.gHKLM_KB_KEY, "FormyCoordinate"))
+                tFormSize.iYCoordinate = Val(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, "FormyCoordinate"))
                 Return tFormSize
 
             Catch ex As System.Exception
@@ -629,13 +629,13 @@ Public Class CRegistry
         Set(ByVal Value As FormSizeLocation)
             Try
                 ' Set Width...
-                SetValueName(-2147483647, Utilities.gHKLM_KB_KEY, "FormWidth", Value.iWidth)
+                SetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, "FormWidth", Value.iWidth)
                 ' Set Height...
-                SetValueName(-2147483647, Utilities.gHKLM_KB_KEY, "FormHeight", Value.iHeight)
+                SetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, "FormHeight", Value.iHeight)
                 ' Set Xcoordinate...
-                SetValueName(-2147483647, Utilities.gHKLM_KB_KEY, "FormXCoordinate", Value.iXCoordinate)
+                SetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, "FormXCoordinate", Value.iXCoordinate)
                 ' Set YCoordinate...
-                SetValueName(-2147483647, Utilities.gHKLM_KB_KEY, "FormyCoordinate", Value.iYCoordinate)
+                SetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, "FormyCoordinate", Value.iYCoordinate)
             Catch ex As System.Exception
                 MsgBox(ex.Message, MsgBoxStyle.OkOnly, System.Reflection.MethodBase.GetCurrentMethod.Name)
             End Try
@@ -657,7 +657,7 @@ Public Class CRegistry
             Dim oReg As KB_Utilities.CRegistry
             oReg = New KB_Utilities.CRegistry
             ' Val of a blank or non-numeric value gives 0.
-            intInstallType = Val(vGetValueName(-2147483646, Utilities.gHK_Server_Key, "MinVersion"))
+            intInstallType = Val(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "MinVersion"))
             Return intInstallType
 
         Catch ex As System.Exception
@@ -679,11 +679,11 @@ Public Class CRegistry
             oReg = New KB_Utilities.CRegistry
 
             ' Reading through vGetValueName seeds the value as a single space when it is missing.
-            intKillWithoutPrompt = Val(vGetValueName(-2147483647, "Software\Adobe\Acrobat Reader\6.0\AVAlert\cCheckbox\", "iexitWithExternalDocsOpen"))
+            intKillWithoutPrompt = Val(vGetValueName(gHKEY_CURRENT_USER, "Software\Adobe\Acrobat Reader\6.0\AVAlert\cCheckbox\", "iexitWithExternalDocsOpen"))
             ' Only a stored 0, or a value that was missing and seeded as a space, is changed to 1.
             ' Any other value is left as it is.
             If (intKillWithoutPrompt = 0) Then
-                SetValueName(-2147483647, "Software\Adobe\Acrobat Reader\6.0\AVAlert\cCheckbox\", "iexitWithExternalDocsOpen", 1)
+                SetValueName(gHKEY_CURRENT_USER, "Software\Adobe\Acrobat Reader\6.0\AVAlert\cCheckbox\", "iexitWithExternalDocsOpen", 1)
             End If
 
         Catch ex As System.Exception
@@ -698,7 +698,7 @@ Public Class CRegistry
         Try
             ' vGetValueName catches its own errors. An exception here comes only from converting
             ' the result to Integer, and that case falls back to 96.
-            pixels = vGetValueName(-2147483646, "SOFTWARE\Microsoft\Windows NT\CurrentVersion\FontDPI", "LogPixels")
+            pixels = vGetValueName(gHKEY_LOCAL_MACHINE, "SOFTWARE\Microsoft\Windows NT\CurrentVersion\FontDPI", "LogPixels")
             ' A missing FontDPI key reads as Nothing, which is 0 here.
             If pixels = 0 Then pixels = 96
             Return pixels

@@ -147,7 +147,7 @@ Public Class CRepositoryStructure
                 ' The load error is replaced by resource text 1650 plus the path. It is caught by
                 ' the outer Catch, so the user sees one message box and the function returns
                 ' Nothing.
-                Err.Raise(vbObjectError + 1650, "CRepositoryStructure::GetBookCategories()", GetResString(1650) & ": " & sKBTOCFile)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CRepositoryStructure::GetBookCategories()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sKBTOCFile)
             End Try
 
             ' The acronym is placed between single quotes, so it must not contain an apostrophe.
@@ -174,7 +174,7 @@ Public Class CRepositoryStructure
         Catch excp As Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = excp.Message
-            gstrMsg = GetResString(1954) & " " & CStr(glngErrorNumber)
+            gstrMsg = GetResString(gERRNUM_GET_KB_TOC) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.OKOnly + MsgBoxStyle.Exclamation, "KB Utilities - CRepositoryStructure::GetBookCategories()")
         End Try
@@ -211,7 +211,7 @@ Public Class CRepositoryStructure
             Try
                 objDOMDocument.Load(sKBTOCFile)
             Catch excp As Exception
-                Err.Raise(vbObjectError + 1650, "CRepositoryStructure::GetAllBookNames ()", GetResString(1650) & ": " & sKBTOCFile)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CRepositoryStructure::GetAllBookNames ()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sKBTOCFile)
             End Try
 
             ' GetElementsByTagName collects every Book_Name in the document, in document order,
@@ -236,7 +236,7 @@ Public Class CRepositoryStructure
         Catch excp As Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = excp.Message
-            gstrMsg = GetResString(1954) & " " & CStr(glngErrorNumber)
+            gstrMsg = GetResString(gERRNUM_GET_KB_TOC) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Critical Or MsgBoxStyle.OKOnly, "KB Utilities - CRepositoryStructure::GetAllBookNames()")
         End Try
@@ -274,7 +274,7 @@ Public Class CRepositoryStructure
             Try
                 objDOMDocument.Load(sKBTOCFile)
             Catch excp As Exception
-                Err.Raise(vbObjectError + 1650, "CRepositoryStructure::GetKBTOCData ()", GetResString(1650) & ": " & sKBTOCFile)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CRepositoryStructure::GetKBTOCData ()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sKBTOCFile)
             End Try
 
 
@@ -309,7 +309,7 @@ Public Class CRepositoryStructure
         Catch excp As Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = GetResString(1954) & " " & CStr(glngErrorNumber)
+            gstrMsg = GetResString(gERRNUM_GET_KB_TOC) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.OKOnly + MsgBoxStyle.Exclamation, "KB Utilities - CRepositoryStructure::GetKBTOCData()")
         End Try
@@ -347,7 +347,7 @@ Public Class CRepositoryStructure
                 Try
                     objDOMDocument.Load(sBookFile)
                 Catch excp As Exception
-                    Err.Raise(vbObjectError + 1650, "CRepositoryStructure::GetBookData ()", GetResString(1650) & ": " & sBookFile)
+                    Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CRepositoryStructure::GetBookData ()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sBookFile)
                 End Try
 
                 ' sXPath is evaluated from the book file's root, and only the first match is read.
@@ -366,7 +366,7 @@ Public Class CRepositoryStructure
 
         Catch excp As Exception
             gstrErrorMessage = excp.Message
-            gstrMsg = GetResString(1956)
+            gstrMsg = GetResString(gERRNUM_GET_BOOK_ACRO)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Critical Or MsgBoxStyle.OKOnly, "KB Utilities - CRepositoryStructure::GetBookData()")
         End Try
@@ -409,7 +409,7 @@ Public Class CRepositoryStructure
             Try
                 objDOMDocument.Load(sKBTOCFile)
             Catch excp As Exception
-                Err.Raise(vbObjectError + 1650, "CRepositoryStructure::UpdateKBTOCData()", GetResString(1650) & ": " & sKBTOCFile)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CRepositoryStructure::UpdateKBTOCData()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sKBTOCFile)
             End Try
 
             sTemp = "KB_Master/KB_Books/Book[Book_Acro='" & sBookAcro & "']"
@@ -451,7 +451,7 @@ Public Class CRepositoryStructure
         Catch excp As Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = GetResString(1955) & " " & CStr(glngErrorNumber)
+            gstrMsg = GetResString(gERRNUM_SET_KB_TOC) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.OKOnly + MsgBoxStyle.Critical, "KB Utilities - CRepositoryStructure::UpdateKBTOCData()")
             'M004 warning level changed to error
@@ -485,7 +485,7 @@ Public Class CRepositoryStructure
             Try
                 objDOMDocument.Load(sKBTOCFile)
             Catch excp As Exception
-                Err.Raise(vbObjectError + 1650, "CRepositoryStructure::AddBookUnderCategory()", GetResString(1650) & ": " & sKBTOCFile)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CRepositoryStructure::AddBookUnderCategory()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sKBTOCFile)
             End Try
 
             ' The category is added to the master list under KB_Master/KB first, so every book
@@ -527,7 +527,7 @@ Public Class CRepositoryStructure
         Catch excp As Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = GetResString(1955) & " " & CStr(glngErrorNumber)
+            gstrMsg = GetResString(gERRNUM_SET_KB_TOC) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.OKOnly + MsgBoxStyle.Critical, "KB Utilities - CRepositoryStructure::AddBookUnderCategory()")
             'M004 warning level changed to error
@@ -562,7 +562,7 @@ Public Class CRepositoryStructure
             Try
                 objDOMDocument.Load(sKBTOCFile)
             Catch excp As Exception
-                Err.Raise(vbObjectError + 1650, "CRepositoryStructure::DeleteBookFromCategory()", GetResString(1650) & ": " & sKBTOCFile)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CRepositoryStructure::DeleteBookFromCategory()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sKBTOCFile)
             End Try
 
             sTmp = "KB_Master/KB_Books/Book[Book_Acro='" & sBookAcro & "']" & "/" & "Book_Categories"
@@ -598,7 +598,7 @@ Public Class CRepositoryStructure
         Catch excp As Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = GetResString(1955) & " " & CStr(glngErrorNumber)
+            gstrMsg = GetResString(gERRNUM_SET_KB_TOC) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.OKOnly + MsgBoxStyle.Critical, "KB Utilities - CRepositoryStructure::DeleteBookFromCategory()")
             'M004 warning level changed to error
@@ -633,7 +633,7 @@ Public Class CRepositoryStructure
         Catch excp As Exception
             ' This Try has no enclosing handler, so a load failure reaches the caller as an error.
             ' Lookup failures below are shown in a message box instead.
-            Err.Raise(vbObjectError + 1650, "CRepositoryStructure::GetBookRank()", GetResString(1650) & ": " & sKBTOCFile)
+            Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CRepositoryStructure::GetBookRank()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sKBTOCFile)
         End Try
 
         Try

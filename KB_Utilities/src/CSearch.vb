@@ -82,7 +82,7 @@ Public Class CSearch
                 gstrErrorMessage = Err.Description
                 ' Resource 1965 prefixes every failed read in this class and 1964 every failed
                 ' write.
-                gstrMsg = GetResString(1965) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 ' The box is modal, so a failing read holds up the caller until it is dismissed.
                 ' The getter then returns Nothing.
@@ -122,7 +122,7 @@ Public Class CSearch
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
                 ' On a failed write the registry keeps whatever list it held before.
-                gstrMsg = GetResString(1964) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_SET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Let HideKB()")
 
@@ -156,7 +156,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1965) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Get InAnyOrder()")
 
@@ -185,7 +185,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1964) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_SET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Let InAnyOrder()")
 
@@ -219,7 +219,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1965) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Get ShowAdvance()")
 
@@ -246,7 +246,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1964) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_SET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Let ShowAdvance()")
 
@@ -280,7 +280,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1965) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Get MatchCase()")
 
@@ -307,7 +307,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1964) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_SET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Let MatchCase()")
 
@@ -341,7 +341,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1965) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Get AnyPart()")
 
@@ -367,7 +367,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1964) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_SET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Let AnyPart()")
 
@@ -400,7 +400,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1965) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Get FuzzySearch()")
 
@@ -427,7 +427,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1964) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_SET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Let FuzzySearch()")
 
@@ -453,7 +453,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1965) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Get FuzzyLevel()")
 
@@ -473,7 +473,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1964) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_SET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Let FuzzyLevel()")
 
@@ -507,7 +507,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1965) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Get ByRelease()")
 
@@ -534,7 +534,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1964) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_SET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Let ByRelease()")
 
@@ -561,7 +561,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1965) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Get HitHighlightColor()")
 
@@ -580,7 +580,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1964) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_SET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Let HitHighlightColor()")
 
@@ -607,7 +607,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1965) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Get MultiWord()")
 
@@ -626,7 +626,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1964) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_SET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Let MultiWord()")
 
@@ -661,7 +661,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1965) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Get ShowResultGrid()")
 
@@ -688,7 +688,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1964) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_SET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Let ShowResultGrid()")
 
@@ -721,7 +721,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1965) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Get ShowKeywordIndexGrid()")
 
@@ -748,7 +748,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1964) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_SET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Let ShowKeywordIndexGrid()")
 
@@ -775,7 +775,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1965) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Get HitColumnWidth()")
 
@@ -794,7 +794,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1964) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_SET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Let HitColumnWidth()")
 
@@ -819,7 +819,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1965) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Get HitCountColumnWidth()")
 
@@ -837,7 +837,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1964) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_SET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Let HitCountColumnWidth()")
 
@@ -870,7 +870,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1965) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Get ExactPhrase()")
 
@@ -896,7 +896,7 @@ Public Class CSearch
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1964) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_SET_SEARCH) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::Let ExactPhrase()")
 
@@ -944,7 +944,7 @@ Public Class CSearch
             ' Set the error information into variables.
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = GetResString(1965) & " " & CStr(glngErrorNumber)
+            gstrMsg = GetResString(gERRNUM_GET_SEARCH) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CSearch::checkBookSetHidden")
 

@@ -31,7 +31,7 @@ Public Class CSystemInfo
             gstrErrorMessage = Err.Description
             ' The message reads as the resource 1966 text, a space, the error number, a colon and
             ' the description.
-            gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+            gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, vbExclamation + vbOKOnly, "KB Utilities - CSystemInfo::Class_Initialize()")
         End Try
@@ -50,7 +50,7 @@ Public Class CSystemInfo
         Catch ex As Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+            gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, vbExclamation + vbOKOnly, "KB Utilities - CSystemInfo::Class_Terminate()")
         End Try
@@ -80,7 +80,7 @@ Public Class CSystemInfo
                     ' assigned, so the caller gets Nothing.
                     If retval = 0 Then
                         'there is no user currently logged on to the client computer
-                        Err.Raise(vbObjectError + 1561, "CSystemInfo::Get UserName()", GetResString(1561))
+                        Err.Raise(vbObjectError + gERRNUM_GET_USERNAME, "CSystemInfo::Get UserName()", GetResString(gERRNUM_GET_USERNAME))
                     End If
                     ' The API writes a null-terminated name into the space-padded buffer. Cutting
                     ' at the first null drops both the terminator and the padding. For example,
@@ -94,7 +94,7 @@ Public Class CSystemInfo
                 ' -2147221504). So error 1561 appears as -2147219943.
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, vbExclamation + vbOKOnly, "KB Utilities - CSystemInfo::Get UserName()")
             End Try
@@ -127,7 +127,7 @@ Public Class CSystemInfo
                 ' rather than Nothing, both when the lookup is skipped and when the raise below
                 ' jumps to the Catch.
                 MasterOCXVersion = vbNullString
-                If cWebInfo.miParent = 1 Then
+                If cWebInfo.miParent = mintWinParentValue Then
                     strClientPath = strClientPath & "Bin\KB_Master.dll"
                     FSO = New Interop.Scripting.FileSystemObject
                     objWebInfo = New cWebInfo
@@ -138,15 +138,15 @@ Public Class CSystemInfo
                         MasterOCXVersion = FSO.GetFileVersion(strClientPath)
                     Else
                         'we are unable to locate the file at location retrieved from the registry
-                        Err.Raise(vbObjectError + 1565, "CSystemInfo::Get MasterOCXVersion()", _
-                                       GetResString(1565) & " " & strClientPath)
+                        Err.Raise(vbObjectError + gERRNUM_MASTER_OCX, "CSystemInfo::Get MasterOCXVersion()", _
+                                       GetResString(gERRNUM_MASTER_OCX) & " " & strClientPath)
                     End If
                 End If
                 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, vbExclamation + vbOKOnly, "KB Utilities - CSystemInfo::Get MasterOCXVersion()")
             End Try
@@ -181,14 +181,14 @@ Public Class CSystemInfo
                     TreeOCXVersion = FSO.GetFileVersion(strClientPath)
                 Else
                     'we are unable to locate the file at location retrieved from the registry
-                    Err.Raise(vbObjectError + 1566, "CSystemInfo::Get TreeOCXVersion()", _
-                                   GetResString(1566) & " " & strClientPath)
+                    Err.Raise(vbObjectError + gERRNUM_TREE_OCX, "CSystemInfo::Get TreeOCXVersion()", _
+                                   GetResString(gERRNUM_TREE_OCX) & " " & strClientPath)
                 End If
                 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, vbExclamation + vbOKOnly, "KB Utilities - CSystemInfo::Get TreeOCXVersion()")
             End Try
@@ -221,14 +221,14 @@ Public Class CSystemInfo
                     SearchOCXVersion = FSO.GetFileVersion(strClientPath)
                 Else
                     'we are unable to locate the file at location retrieved from the registry
-                    Err.Raise(vbObjectError + 1567, "CSystemInfo::Get SearchOCXVersion()", _
-                                   GetResString(1567) & " " & strClientPath)
+                    Err.Raise(vbObjectError + gERRNUM_SEARCH_OCX, "CSystemInfo::Get SearchOCXVersion()", _
+                                   GetResString(gERRNUM_SEARCH_OCX) & " " & strClientPath)
                 End If
                 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, vbCritical + vbOKOnly, "KB Utilities - CSystemInfo::Get SearchOCXVersion()")
             End Try
@@ -261,14 +261,14 @@ Public Class CSystemInfo
                     FavoritesOCXVersion = FSO.GetFileVersion(strClientPath)
                 Else
                     'we are unable to locate the file at location retrieved from the registry
-                    Err.Raise(vbObjectError + 1568, "CSystemInfo::Get FavoritesOCXVersion()", _
-                                   GetResString(1568) & " " & strClientPath)
+                    Err.Raise(vbObjectError + gERRNUM_FAVORITES_OCX, "CSystemInfo::Get FavoritesOCXVersion()", _
+                                   GetResString(gERRNUM_FAVORITES_OCX) & " " & strClientPath)
                 End If
                 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, vbCritical + vbOKOnly, "KB Utilities - CSystemInfo::Get FavoritesOCXVersion()")
             End Try
@@ -303,14 +303,14 @@ Public Class CSystemInfo
                     OptionsOCXVersion = FSO.GetFileVersion(strClientPath)
                 Else
                     'we are unable to locate the file at location retrieved from the registry
-                    Err.Raise(vbObjectError + 1569, "CSystemInfo::Get FavoritesOCXVersion()", _
-                                   GetResString(1569) & " " & strClientPath)
+                    Err.Raise(vbObjectError + gERRNUM_OPTIONS_OCX, "CSystemInfo::Get FavoritesOCXVersion()", _
+                                   GetResString(gERRNUM_OPTIONS_OCX) & " " & strClientPath)
                 End If
                 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, vbCritical + vbOKOnly, "KB Utilities - CSystemInfo::Get OptionsOCXVersion()")
             End Try
@@ -340,13 +340,13 @@ Public Class CSystemInfo
                 ' raised no error.
                 If Len(MyDocsLocation) = 0 Then
                     'unable to locate my document's location in the registry
-                    Err.Raise(vbObjectError + 1570, "KB Utilities - CSystemInfo::Get MyDocsLocation()", GetResString(1570))
+                    Err.Raise(vbObjectError + gERRNUM_GET_MYDOCS, "KB Utilities - CSystemInfo::Get MyDocsLocation()", GetResString(gERRNUM_GET_MYDOCS))
                 End If
                 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, vbCritical + vbOKOnly, "KB Utilities - CSystemInfo::Get MyDocsLocation()")
             End Try
@@ -372,7 +372,7 @@ Public Class CSystemInfo
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, vbExclamation + vbOKOnly, "KB Utilities - CSystemInfo::Get AllUsersPath()")
             End Try
@@ -399,7 +399,7 @@ Public Class CSystemInfo
                 ' This uses the same miParent gate as MasterOCXVersion. When the gate is not met,
                 ' the result is empty with no message. File existence is tested with
                 ' FSO.FileExists rather than cWebInfo.CheckFileExists.
-                If cWebInfo.miParent = 1 Then
+                If cWebInfo.miParent = mintWinParentValue Then
                     strClientPath = strClientPath & "Bin\KB_Developer.exe"
                     FSO = New Interop.Scripting.FileSystemObject
                     If FSO.FileExists(strClientPath) Then
@@ -407,15 +407,15 @@ Public Class CSystemInfo
                         KBDeveloperVersion = FSO.GetFileVersion(strClientPath)
                     Else
                         'we are unable to locate the file at location retrieved from the registry
-                        Err.Raise(vbObjectError + 1565, "CSystemInfo::Get KB_WordRetriever.dll()", _
-                                       GetResString(1565) & " " & strClientPath)
+                        Err.Raise(vbObjectError + gERRNUM_MASTER_OCX, "CSystemInfo::Get KB_WordRetriever.dll()", _
+                                       GetResString(gERRNUM_MASTER_OCX) & " " & strClientPath)
                     End If
                 End If
                 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, vbExclamation + vbOKOnly, "KB Utilities - CSystemInfo::Get KBDeveloperVersion()")
             End Try
@@ -441,7 +441,7 @@ Public Class CSystemInfo
                 KBSystemAdminVersion = vbNullString
                 ' This uses the same miParent gate, and the same FSO.FileExists test, as
                 ' KBDeveloperVersion.
-                If cWebInfo.miParent = 1 Then
+                If cWebInfo.miParent = mintWinParentValue Then
                     strClientPath = strClientPath & "Bin\KB_AUClientOCX.ocx"
                     FSO = New Interop.Scripting.FileSystemObject
                     If FSO.FileExists(strClientPath) Then
@@ -449,15 +449,15 @@ Public Class CSystemInfo
                         KBSystemAdminVersion = FSO.GetFileVersion(strClientPath)
                     Else
                         'we are unable to locate the file at location retrieved from the registry
-                        Err.Raise(vbObjectError + 1565, "CSystemInfo::Get KB_WordRetriever.dll()", _
-                                       GetResString(1565) & " " & strClientPath)
+                        Err.Raise(vbObjectError + gERRNUM_MASTER_OCX, "CSystemInfo::Get KB_WordRetriever.dll()", _
+                                       GetResString(gERRNUM_MASTER_OCX) & " " & strClientPath)
                     End If
                 End If
                 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, vbExclamation + vbOKOnly, "KB Utilities - CSystemInfo::Get KBSystemAdminVersion()")
             End Try
@@ -493,7 +493,7 @@ Public Class CSystemInfo
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+                gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, vbExclamation + vbOKOnly, "KB Utilities - CSystemInfo::Get KBBRUVersion()")
             End Try
@@ -513,13 +513,13 @@ Public Class CSystemInfo
             rlngXAxes = GetSystemMetrics(SM_CXSCREEN) ' Get screen width.
             rlngYAxes = GetSystemMetrics(SM_CYSCREEN) ' Get screen height.
             If rlngYAxes = 0 Then
-                Err.Raise(vbObjectError + 1562, "CSystemInfo::GetDisplayResolution()", GetResString(1562))
+                Err.Raise(vbObjectError + gERRNUM_GET_RESOLUTION, "CSystemInfo::GetDisplayResolution()", GetResString(gERRNUM_GET_RESOLUTION))
             End If
             
         Catch ex As Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+            gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, vbExclamation + vbOKOnly, "KB Utilities - CSystemInfo::GetDisplayResolution()")
         End Try
@@ -547,8 +547,8 @@ Public Class CSystemInfo
             If lngRetVal = 0 Then
                 'error is raised if there is is unable to locate the desired return value for
                 'system default language
-                Err.Raise(vbObjectError + 1563, "CSystemInfo::GetSystemDefaultLanguage()", _
-                   GetResString(1563))
+                Err.Raise(vbObjectError + gERRNUM_GET_LANGUAGE, "CSystemInfo::GetSystemDefaultLanguage()", _
+                   GetResString(gERRNUM_GET_LANGUAGE))
             End If
             ' Only the text before the first null is returned. For example, if 8 characters are
             ' written, InStr finds the null at 8 and Left keeps 7.
@@ -557,7 +557,7 @@ Public Class CSystemInfo
         Catch ex As Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+            gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, vbExclamation + vbOKOnly, "KB Utilities - CSystemInfo::GetSystemDefaultLanguage()")
         End Try
@@ -581,28 +581,28 @@ Public Class CSystemInfo
             
             Select Case lngRetVal
                 Case DRIVE_REMOVABLE        'The media can be removed from the drive.
-                    GetDriveTypeForName = GetResString(6001)       '"removable"
+                    GetDriveTypeForName = GetResString(gDESC_REMOVABLE_DRIVE)       '"removable"
                 Case DRIVE_FIXED            'The media cannot be removed from the drive.
-                    GetDriveTypeForName = GetResString(6002)       '"fixed"
+                    GetDriveTypeForName = GetResString(gDESC_FIXED_DRIVE)       '"fixed"
                 Case DRIVE_REMOTE           'This is a network drive that has been connected to a drive letter.
-                    GetDriveTypeForName = GetResString(6003)       '"remote"
+                    GetDriveTypeForName = GetResString(gDESC_REMOTE_DRIVE)       '"remote"
                 Case DRIVE_CDROM            'The drive is a CD-ROM drive.
-                    GetDriveTypeForName = GetResString(6004)       '"CD-ROM"
+                    GetDriveTypeForName = GetResString(gDESC_CDROM)       '"CD-ROM"
                 Case DRIVE_RAMDISK          'The drive is a block of random access memory (RAM) that is formatted and accessed as if it were a hard drive.
-                    GetDriveTypeForName = GetResString(6005)       '"RAMDisk"
+                    GetDriveTypeForName = GetResString(gDESC_RAM)       '"RAMDisk"
                 ' Any return value not listed above, including codes beyond the ones named here,
                 ' maps to resource 6006.
                 Case Else
                     'this means that the determination of the drive type is determined -
                     '1. DRIVE_UNKNOWN    'The drive type cannot be determined.
                     '2. DRIVE_NO_ROOT_DIR    'The root directory does not exist.
-                    GetDriveTypeForName = GetResString(6006)
+                    GetDriveTypeForName = GetResString(gDESC_NOT_DRIVE)
             End Select
             
         Catch ex As Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+            gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, vbExclamation + vbOKOnly, "KB Utilities - CSystemInfo::GetDriveType()")
         End Try
@@ -657,7 +657,7 @@ Public Class CSystemInfo
             ' gstrErrorMessage unchanged. The global therefore still holds the text from an
             ' earlier failure.
             glngErrorNumber = Err.Number
-            gstrMsg = GetResString(1966) & " " & CStr(glngErrorNumber)
+            gstrMsg = GetResString(gERRNUM_GET_SYSTEMINFO) & " " & CStr(glngErrorNumber)
             gstrMsg = gstrMsg & ": " & ex.Message
             MsgBox(gstrMsg, vbExclamation + vbOKOnly, "KB Utilities - CSystemInfo::FileVersion()")
         End Try

@@ -147,7 +147,7 @@ Public Class CContent
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1620) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_GET_CONTENT) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CContent::Get HideKB()")
             End Try
@@ -171,7 +171,7 @@ Public Class CContent
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1619) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_SET_CONTENT) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CContent::Let HideKB()")
             End Try
@@ -200,7 +200,7 @@ Public Class CContent
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1620) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_GET_CONTENT) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CContent::Get HideTopics()")
             End Try
@@ -221,7 +221,7 @@ Public Class CContent
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1619) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_SET_CONTENT) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CContent::Let HideTopics()")
             End Try
@@ -247,7 +247,7 @@ Public Class CContent
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1620) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_GET_CONTENT) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CContent::Get HideIcons()")
             End Try
@@ -268,7 +268,7 @@ Public Class CContent
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1619) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_SET_CONTENT) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CContent::Let HideIcons()")
             End Try
@@ -293,7 +293,7 @@ Public Class CContent
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1620) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_GET_CONTENT) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CContent::Get HideFavorites()")
             End Try
@@ -314,7 +314,7 @@ Public Class CContent
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
-                gstrMsg = GetResString(1619) & " " & glngErrorNumber
+                gstrMsg = GetResString(gERRNUM_SET_CONTENT) & " " & glngErrorNumber
                 gstrMsg = gstrMsg & ": " & gstrErrorMessage
                 MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CContent::Let HideFavorites()")
             End Try
@@ -341,7 +341,7 @@ Public Class CContent
         Catch ex As Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = GetResString(1620) & " " & glngErrorNumber
+            gstrMsg = GetResString(gERRNUM_GET_CONTENT) & " " & glngErrorNumber
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "KB Utilities - CContent::checkBookSetHidden")
 

@@ -318,7 +318,7 @@ Module DataReposityConstants
             Catch excError As Exception
                 ' A load failure is raised with this number and the path. The outer handler
                 ' re-raises it with the same number and description.
-                Err.Raise(&H80040672, "CFavOCXRepository::GetLocation()", ResourceIds.GetResString(1650) & ": " & strFullPath)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::GetLocation()", ResourceIds.GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & strFullPath)
             End Try
 
             'Make the query to look for location through book node
@@ -368,7 +368,7 @@ Module DataReposityConstants
             Try
                 GNobjOurData.Load(sFav_KB_TOC_Location)
             Catch excError As Exception
-                Err.Raise(&H80040672, "CFavOCXRepository::GetNewAcro()", ResourceIds.GetResString(1650) & ": " & sFav_KB_TOC_Location)
+                Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::GetNewAcro()", ResourceIds.GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sFav_KB_TOC_Location)
             End Try
 
             GNobjNodeSet = GNobjOurData.SelectNodes("KB_Master/KB_Books/Book/Book_Acro")

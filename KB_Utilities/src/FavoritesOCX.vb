@@ -102,7 +102,7 @@ Public Class CFavOCXPromoteNode
 			Catch excep As Exception
 
 				' Raise error to the caller
-				Err.Raise(vbObjectError + 1650, "CFavOCXDemoteNode::DemoteKBNode()", GetResString(1650) & ": " & sTOCFile)
+				Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXDemoteNode::DemoteKBNode()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sTOCFile)
 
 
 			End Try
@@ -120,7 +120,7 @@ Public Class CFavOCXPromoteNode
 			Catch excep As Exception
 
 				' Raise error to the caller
-				Err.Raise(vbObjectError + 1650, "CFavOCXPromoteNode::PromoteKBNode()", GetResString(1650) & ": " & sBookFile)
+				Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXPromoteNode::PromoteKBNode()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sBookFile)
 
 
 			End Try
@@ -162,7 +162,7 @@ Public Class CFavOCXPromoteNode
 			gstrErrorMessage = Err.Description
 
 			' Message
-			gstrMsg = GetResString(3254) & " " & CStr(glngErrorNumber)
+			gstrMsg = GetResString(gMSG_PROMOTE_NODE) & " " & CStr(glngErrorNumber)
 			gstrMsg = gstrMsg & ": " & gstrErrorMessage
 			MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavOCXPromoteNode::PromoteKBNode()")
 
@@ -212,7 +212,7 @@ Public Class CFavOCXPromoteNode
 			Catch excep As Exception
 
 				' Raise error to the caller
-				Err.Raise(vbObjectError + 1650, "CFavOCXPromoteNode::PromoteOtherNode()", GetResString(1650) & ": " & sBookFile)
+				Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXPromoteNode::PromoteOtherNode()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sBookFile)
 
 			End Try
 
@@ -302,7 +302,7 @@ Public Class CFavOCXPromoteNode
 			gstrErrorMessage = Err.Description
 
 			' Message
-			gstrMsg = GetResString(3254) & " " & CStr(glngErrorNumber)
+			gstrMsg = GetResString(gMSG_PROMOTE_NODE) & " " & CStr(glngErrorNumber)
 			gstrMsg = gstrMsg & ": " & gstrErrorMessage
 			MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavOCXPromoteNode::PromoteOtherNode()")
 
@@ -366,7 +366,7 @@ Public Class CFavOCXPromoteNode
 			Catch excep As Exception
 
 				' Raise error to the caller
-				Err.Raise(vbObjectError + 1650, "CFavOCXDemoteNode::DemoteKBNode()", GetResString(1650) & ": " & sBookFilePath)
+				Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXDemoteNode::DemoteKBNode()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sBookFilePath)
 
 			End Try
 
@@ -419,7 +419,7 @@ Public Class CFavOCXPromoteNode
 				Catch excep As Exception
 
 					' Raise error to the caller
-					Err.Raise(vbObjectError + 1650, "CFavOCXDemoteNode::DemoteKBNode()", GetResString(1650) & ": " & sBookACFilePath)
+					Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXDemoteNode::DemoteKBNode()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sBookACFilePath)
 
 				End Try
 
@@ -586,7 +586,7 @@ Public Class CFavOCXPromoteNode
 			gstrErrorMessage = Err.Description
 
 			' Message
-			gstrMsg = GetResString(3254) & " " & CStr(glngErrorNumber)
+			gstrMsg = GetResString(gMSG_PROMOTE_NODE) & " " & CStr(glngErrorNumber)
 			gstrMsg = gstrMsg & ": " & gstrErrorMessage
 			MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavOCXPromoteNode::PromoteH1Node()")
 
@@ -674,7 +674,7 @@ Public Class CFavOCXNodes
 				Catch excep As Exception
 
 					' Raise error to the caller
-					Err.Raise(vbObjectError + 1650, "CFavOCXNodes::moveUPKBNode()", GetResString(1650) & ": " & sTOCFile)
+					Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXNodes::moveUPKBNode()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sTOCFile)
 
 				End Try
 
@@ -710,7 +710,7 @@ Public Class CFavOCXNodes
 				Catch excep As Exception
 
 					' Raise error to the caller
-					Err.Raise(vbObjectError + 1650, "CFavOCXRepository::moveUPKBNode()", GetResString(1650) & ": " & sBookFilePath)
+					Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::moveUPKBNode()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sBookFilePath)
 
 				End Try
 
@@ -761,7 +761,7 @@ Public Class CFavOCXNodes
 			gstrErrorMessage = Err.Description
 
 			' Message
-			gstrMsg = GetResString(3252) & " " & CStr(glngErrorNumber)
+			gstrMsg = GetResString(gMSG_MOVE_UP) & " " & CStr(glngErrorNumber)
 			gstrMsg = gstrMsg & ": " & gstrErrorMessage
 			MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavOCXNodes::moveUPKBNode()")
 
@@ -826,7 +826,7 @@ Public Class CFavOCXNodes
 				Catch excep As Exception
 
 					' Raise error to the caller
-					Err.Raise(vbObjectError + 1650, "CFavOCXDemoteNode::moveUPKBNode()", GetResString(1650) & ": " & sTOCFile)
+					Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXDemoteNode::moveUPKBNode()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sTOCFile)
 
 				End Try
 
@@ -862,7 +862,7 @@ Public Class CFavOCXNodes
 				Catch excep As Exception
 
 					' Raise error to the caller
-					Err.Raise(vbObjectError + 1650, "CFavOCXRepository::moveDownKBNode()", GetResString(1650) & ": " & sBookFilePath)
+					Err.Raise(vbObjectError + gERRNUM_FILE_NOT_FOUND, "CFavOCXRepository::moveDownKBNode()", GetResString(gERRNUM_FILE_NOT_FOUND) & ": " & sBookFilePath)
 
 				End Try
 
@@ -911,7 +911,7 @@ Public Class CFavOCXNodes
 			gstrErrorMessage = Err.Description
 
 			' Message
-			gstrMsg = GetResString(3253) & " " & CStr(glngErrorNumber)
+			gstrMsg = GetResString(gMSG_MOVE_DOWN) & " " & CStr(glngErrorNumber)
 			gstrMsg = gstrMsg & ": " & gstrErrorMessage
 			MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavOCXNodes::moveDownKBNode()")
 

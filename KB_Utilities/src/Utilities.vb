@@ -392,7 +392,7 @@ Module Utilities
                 ' Only a parent value of 1, the same as mintWinParentValue, reads the prefix from
                 ' HKLM. The web value (-1), the default (0) or any other value uses the fixed
                 ' prefix.
-                If objParent.miParent = 1 Then
+                If objParent.miParent = mintWinParentValue Then
                     regkey = Registry.LocalMachine.OpenSubKey(gPSTLOCATER_KEY, False)
                     ' OpenSubKey returns Nothing when the key is absent, so GetValue then throws
                     ' and the Catch below shows the error. The Object result becomes a String only

@@ -558,9 +558,7 @@ Public Class CHKRegistry
 			
 			sMasterKeyPath = msLocater & "\" & vsKeyPath
 			
-			' &H80000001 is the HKEY_CURRENT_USER root handle. The HKLM methods use &H80000002 for
-			' HKEY_LOCAL_MACHINE.
-			Call objRegistry.SetValueName(&H80000001, sMasterKeyPath, vsKeyName, vvarValueData)
+			Call objRegistry.SetValueName(gHKEY_CURRENT_USER, sMasterKeyPath, vsKeyName, vvarValueData)
 			
 		Catch excep As Exception
 			
@@ -596,7 +594,7 @@ Public Class CHKRegistry
 			
 			' The returned type follows the stored registry type. If an error occurs, the function
 			' returns Nothing.
-			vVal = objRegistry.vGetValueName(&H80000001, sMasterKeyPath, vsValueName)
+			vVal = objRegistry.vGetValueName(gHKEY_CURRENT_USER, sMasterKeyPath, vsValueName)
 			
 			vGetHKCUValueName = vVal
 			
@@ -633,7 +631,7 @@ Public Class CHKRegistry
 			
 			' Returns False whenever an error is caught, because the result is never assigned on
 			' that path.
-			bDeleteHKCUKey = objRegistry.bDeleteKey(&H80000001, sMasterKeyPath)
+			bDeleteHKCUKey = objRegistry.bDeleteKey(gHKEY_CURRENT_USER, sMasterKeyPath)
 			
 		Catch excep As Exception
 			
@@ -664,7 +662,7 @@ Public Class CHKRegistry
 			sMasterKeyPath = msLocater & "\" & vsKeyPath
 			
 			' Only the named value is removed. The key and any other values under it remain.
-			bDeleteHKCUValueName = objRegistry.bDeleteValueName(&H80000001, sMasterKeyPath, vsValueName)
+			bDeleteHKCUValueName = objRegistry.bDeleteValueName(gHKEY_CURRENT_USER, sMasterKeyPath, vsValueName)
 			
 		Catch excep As Exception
 			
@@ -697,7 +695,7 @@ Public Class CHKRegistry
 			
 			' Writing under HKEY_LOCAL_MACHINE normally needs elevated rights. Any error CRegistry
 			' raises is reported by message box and not passed to the caller.
-			Call objRegistry.SetValueName(&H80000002, sMasterKeyPath, vsKeyName, vvarValueData)
+			Call objRegistry.SetValueName(gHKEY_LOCAL_MACHINE, sMasterKeyPath, vsKeyName, vvarValueData)
 			
 		Catch excep As Exception
 			
@@ -732,7 +730,7 @@ Public Class CHKRegistry
 			
 			' The value is read from the same msLocater-based path that SetHKLMValueName writes
 			' to.
-			vVal = objRegistry.vGetValueName(&H80000002, sMasterKeyPath, vsValueName)
+			vVal = objRegistry.vGetValueName(gHKEY_LOCAL_MACHINE, sMasterKeyPath, vsValueName)
 			
 			vGetHKLMValueName = vVal
 			
@@ -764,7 +762,7 @@ Public Class CHKRegistry
 			sMasterKeyPath = msLocater & "\" & vsKeyPath
 			
 			' Returns False whenever an error is caught, the same as bDeleteHKCUKey.
-			bDeleteHKLMKey = objRegistry.bDeleteKey(&H80000002, sMasterKeyPath)
+			bDeleteHKLMKey = objRegistry.bDeleteKey(gHKEY_LOCAL_MACHINE, sMasterKeyPath)
 			
 		Catch excep As Exception
 			
@@ -794,7 +792,7 @@ Public Class CHKRegistry
 			
 			sMasterKeyPath = msLocater & "\" & vsKeyPath
 			
-			bDeleteHKLMValueName = objRegistry.bDeleteValueName(&H80000002, sMasterKeyPath, vsValueName)
+			bDeleteHKLMValueName = objRegistry.bDeleteValueName(gHKEY_LOCAL_MACHINE, sMasterKeyPath, vsValueName)
 			
 		Catch excep As Exception
 			

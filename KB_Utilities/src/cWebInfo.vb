@@ -9,11 +9,11 @@ Public Class cWebInfo
     ''' <summary>
     ''' This is shared by every instance. Nothing here sets it back to 1 after it becomes -1.
     ''' </summary>
-    Public Shared miParent As Integer = 1
+    Public Shared miParent As Integer = mintWinParentValue
     Public Sub SetKBParent(ByVal intValue As Integer)
         Try
             If intValue = -1 Then
-                miParent = -1
+                miParent = mintWebParentValue
             End If
             Call CheckWinParentInstance()
         Catch ex As Exception
@@ -81,7 +81,7 @@ Public Class cWebInfo
             Dim objCRegistry As New CRegistry
             Dim strAssemblyLocation As String = Nothing
 
-            strAssemblyLocation = CType(objCRegistry.vGetValueName(-2147483647, "Software\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Local AppData"), String)
+            strAssemblyLocation = CType(objCRegistry.vGetValueName(gHKEY_CURRENT_USER, "Software\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Local AppData"), String)
             strAssemblyLocation = strAssemblyLocation & "\assembly\dl2"
             Return strAssemblyLocation
 
@@ -124,7 +124,7 @@ Public Class cWebInfo
             Dim myfso As New Interop.Scripting.FileSystemObject
 
             'Return 1 only when called from Parent
-            If miParent = 1 Then
+            If miParent = mintWinParentValue Then
                 If myfso.FileExists(vstrFilename) = True Then
                     CheckFileExists = True
                 Else
@@ -150,7 +150,7 @@ Public Class cWebInfo
 
             'Return 1 only when called from Parent
 
-            If miParent = 1 Then
+            If miParent = mintWinParentValue Then
                 If myfso.FolderExists(vstrFoldername) = True Then
                     CheckFolderExists = True
                 Else
