@@ -267,7 +267,7 @@ Public Class CDynAddHelp
             frmDynHelp.DefInstance.pbStatus.Value = 7
             ' An open Knowledge Builder browser window means the user must restart it to see the
             ' new device.
-            If lobjDynHelp.checkWindowExists("Knowledge Builder - Microsoft Internet Explorer") Or lobjDynHelp.checkWindowExists("Knowledge Builder - Microsoft Internet Explorer provided by Honeywell, Inc.") Then
+            If lobjDynHelp.checkWindowExists(gsKBWINDOWNAME) Or lobjDynHelp.checkWindowExists(gsKBWINDOWNAME_HONEYWELL) Then
                 MsgBox(lobjResource.GetResString(4590) & lstrType & vbCrLf & "Restart Knowledge Builder to see added device help.", MsgBoxStyle.Information, "Knowledge Builder")
             Else
                 MsgBox(lobjResource.GetResString(4590) & lstrType, MsgBoxStyle.Information, "Knowledge Builder")

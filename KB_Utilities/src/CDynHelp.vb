@@ -269,11 +269,11 @@ Public Class CDynHelp
 			If Len(sFileName) Then
 				' An open help window is only brought forward and maximized, not reloaded. The new
 				' targets reach it only through the registry values written above.
-				If checkWindowExists("Knowledge Builder - Microsoft Internet Explorer") Then
-					maximizeWindow("Knowledge Builder - Microsoft Internet Explorer")
+				If checkWindowExists(gsKBWINDOWNAME) Then
+					maximizeWindow(gsKBWINDOWNAME)
 				Else
-					If checkWindowExists("Knowledge Builder - Microsoft Internet Explorer provided by Honeywell, Inc.") Then
-						maximizeWindow("Knowledge Builder - Microsoft Internet Explorer provided by Honeywell, Inc.")
+					If checkWindowExists(gsKBWINDOWNAME_HONEYWELL) Then
+						maximizeWindow(gsKBWINDOWNAME_HONEYWELL)
 					Else
 
 						wShellReturn = Utilities.ShellExecute(0, "Open", "iexplore.exe", sFileName, "", 1)
@@ -332,11 +332,11 @@ Public Class CDynHelp
 
 			DynCall = "Content"
 			Me.DynCallInfo = strCategoryTopic
-			If checkWindowExists("Knowledge Builder - Microsoft Internet Explorer") Then
-				maximizeWindow("Knowledge Builder - Microsoft Internet Explorer")
+			If checkWindowExists(gsKBWINDOWNAME) Then
+				maximizeWindow(gsKBWINDOWNAME)
 			Else
-				If checkWindowExists("Knowledge Builder - Microsoft Internet Explorer provided by Honeywell, Inc.") Then
-					maximizeWindow("Knowledge Builder - Microsoft Internet Explorer provided by Honeywell, Inc.")
+				If checkWindowExists(gsKBWINDOWNAME_HONEYWELL) Then
+					maximizeWindow(gsKBWINDOWNAME_HONEYWELL)
 				Else
 					wShellReturn = Utilities.ShellExecute(0, "Open", "iexplore.exe", sFileName, "", 1)
 				End If
@@ -477,7 +477,7 @@ Public Class CDynHelp
 				Dim objReg As New CRegistry
 				' Values live under HKEY_CURRENT_USER and are trimmed on read. On failure the
 				' error is shown and the getter returns an empty value.
-				DynCall = Trim(CStr(objReg.vGetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, "Call")))
+				DynCall = Trim(CStr(objReg.vGetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, gHKLM_KB_CALL_VALUENAME)))
 
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
@@ -491,7 +491,7 @@ Public Class CDynHelp
 		Set(ByVal value As String)
 			Try
 				Dim objReg As New CRegistry
-				objReg.SetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, "Call", value)
+				objReg.SetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, gHKLM_KB_CALL_VALUENAME, value)
 
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
@@ -509,7 +509,7 @@ Public Class CDynHelp
 			Try
 				DynCallInfo = vbNullString
 				Dim objReg As New CRegistry
-				DynCallInfo = Trim(CStr(objReg.vGetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, "CallInfo")))
+				DynCallInfo = Trim(CStr(objReg.vGetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, gHKLM_KB_CALLINFO_VALUENAME)))
 
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
@@ -524,7 +524,7 @@ Public Class CDynHelp
 		Set(ByVal value As String)
 			Try
 				Dim objReg As New CRegistry
-				objReg.SetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, "CallInfo", value)
+				objReg.SetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, gHKLM_KB_CALLINFO_VALUENAME, value)
 
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
@@ -540,7 +540,7 @@ Public Class CDynHelp
 		Get
 			Try
 				Dim objReg As New CRegistry
-				LoadTree = Trim(CStr(objReg.vGetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, "LoadTree")))
+				LoadTree = Trim(CStr(objReg.vGetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, gLOADTREE)))
 
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
@@ -554,7 +554,7 @@ Public Class CDynHelp
 		Set(ByVal value As String)
 			Try
 				Dim objReg As New CRegistry
-				objReg.SetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, "LoadTree", value)
+				objReg.SetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, gLOADTREE, value)
 
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
@@ -594,7 +594,7 @@ Public Class CDynHelp
 			lngHwnd = FindWindowPartial(Trim(strTaskName))
 			SetForegroundWindow(lngHwnd)
 			' Both help window titles contain this text, so either one is maximized.
-			If InStr(1, strTaskName, "Knowledge Builder - Microsoft Internet Explorer", CompareMethod.Text) > 0 Then
+			If InStr(1, strTaskName, gsKBWINDOWNAME, CompareMethod.Text) > 0 Then
 				ShowWindow(lngHwnd, SW_SHOWMAXIMIZED)
 			Else
 				ShowWindow(lngHwnd, SW_SHOWDEFAULT)

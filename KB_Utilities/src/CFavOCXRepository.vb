@@ -79,7 +79,7 @@ Public Class CFavOCXRepository
             AddNewUser = False
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = CStr(GetResString(gMSG_ADD_NEWUSER)) & " " & glngErrorNumber
+            gstrMsg = GetResString(gMSG_ADD_NEWUSER) & " " & glngErrorNumber
 
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavOCXRepository::AddNewUser()")
@@ -237,7 +237,7 @@ Public Class CFavOCXRepository
             DeleteNode = False
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = CStr(GetResString(gMSG_DELETE_NODE)) & " " & glngErrorNumber
+            gstrMsg = GetResString(gMSG_DELETE_NODE) & " " & glngErrorNumber
 
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavOCXRepository::DeleteNode()")
@@ -377,7 +377,7 @@ Public Class CFavOCXRepository
             AddBookFileToFav = False
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = CStr(GetResString(gMSG_ADDING_NEW_BOOK)) & " " & glngErrorNumber
+            gstrMsg = GetResString(gMSG_ADDING_NEW_BOOK) & " " & glngErrorNumber
 
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavOCXRepository::AddBookFileToFav()")
@@ -643,7 +643,7 @@ Public Class CFavOCXRepository
             AddFileToFavUnderBook = False
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = CStr(GetResString(gMSG_ADDING_NEW_BOOK)) & " " & glngErrorNumber
+            gstrMsg = GetResString(gMSG_ADDING_NEW_BOOK) & " " & glngErrorNumber
 
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB Utilities - CFavOCXRepository::AddFileToFavUnderBook()")
@@ -776,7 +776,7 @@ Public Class CFavOCXRepository
             AddNodeToFav = False
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = CStr(GetResString(gMSG_ADDING_NEW_BOOK)) & " " & glngErrorNumber
+            gstrMsg = GetResString(gMSG_ADDING_NEW_BOOK) & " " & glngErrorNumber
 
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB_Utilities - CFavOCXRepository::AddNodeToFav()")
@@ -907,7 +907,7 @@ Public Class CFavOCXRepository
             RenameNode = False
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = CStr(GetResString(gMSG_ADDING_NEW_BOOK)) & " " & glngErrorNumber
+            gstrMsg = GetResString(gMSG_ADDING_NEW_BOOK) & " " & glngErrorNumber
 
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB_Utilities - CFavOCXRepository::RenameNode()")
@@ -1162,7 +1162,7 @@ Public Class CFavOCXRepository
         Catch ex As System.Exception
             glngErrorNumber = Err.Number
             gstrErrorMessage = Err.Description
-            gstrMsg = CStr(GetResString(gMSG_COMPLETE_PATH_OF_FULL_LINK)) & " " & glngErrorNumber
+            gstrMsg = GetResString(gMSG_COMPLETE_PATH_OF_FULL_LINK) & " " & glngErrorNumber
 
             gstrMsg = gstrMsg & ": " & gstrErrorMessage
             MsgBox(gstrMsg, MsgBoxStyle.Exclamation, "KB_Utilities - CFavOCXRepository::GetCompleteFilePath()")

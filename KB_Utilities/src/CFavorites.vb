@@ -31,7 +31,7 @@ Public Class CFavorites
                 ' values between calls.
                 lobjRegistry = New CRegistry
 
-                lstrDataTmp = lobjRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Favorites_Key, "Hide Icons")
+                lstrDataTmp = lobjRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Favorites_Key, gHKCU_FAVORITES_ICONS_VALUENAME)
 
                 ' Only the exact strings "True" and "False" are recognized. A missing value or any
                 ' other text assigns nothing, so the getter returns False.
@@ -70,7 +70,7 @@ Public Class CFavorites
                     strBoolean = "False"
                 End If
 
-                Registry.SetValueName(HKEY_CURRENT_USER, gHKCU_Favorites_Key, "Hide Icons", strBoolean)
+                Registry.SetValueName(HKEY_CURRENT_USER, gHKCU_Favorites_Key, gHKCU_FAVORITES_ICONS_VALUENAME, strBoolean)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -94,7 +94,7 @@ Public Class CFavorites
             Try
                 lobjRegistry = New CRegistry
 
-                lstrDataTmp = lobjRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Favorites_Key, "Hide Favorites")
+                lstrDataTmp = lobjRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Favorites_Key, gHKCU_FAVORITES_FAVORITE_VALUENAME)
 
                 ' Same rule as HideIcons: anything other than "True" or "False" leaves the result
                 ' False.
@@ -129,7 +129,7 @@ Public Class CFavorites
                     strBoolean = "False"
                 End If
 
-                lobjRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Favorites_Key, "Hide Favorites", strBoolean)
+                lobjRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Favorites_Key, gHKCU_FAVORITES_FAVORITE_VALUENAME, strBoolean)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -151,7 +151,7 @@ Public Class CFavorites
 
                 ' The stored text is returned as it is, with no check on the path. If the read
                 ' fails, the result is Nothing.
-                Location = lobjRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Favorites_Key, "Location")
+                Location = lobjRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Favorites_Key, gHKCU_FAVORITES_LOCATION_VALUENAME)
 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
@@ -168,7 +168,7 @@ Public Class CFavorites
                 Dim Registry As CRegistry
                 Registry = New CRegistry
 
-                Registry.SetValueName(HKEY_CURRENT_USER, gHKCU_Favorites_Key, "Location", value)
+                Registry.SetValueName(HKEY_CURRENT_USER, gHKCU_Favorites_Key, gHKCU_FAVORITES_LOCATION_VALUENAME, value)
 
             Catch ex As Exception
                 glngErrorNumber = Err.Number

@@ -29,7 +29,7 @@ Public Class CHKLMKBuilder
 				' The registry "Client" value is used only when miParent is 1. Otherwise the path
 				' comes from the web server name, e.g. "kbhost" gives "kbhost/KB_Client".
 				If cWebInfo.miParent = mintWinParentValue Then
-					ClientPath = oReg.vGetValueName(HKEY_LOCAL_MACHINE, gHKLM_KB_KEY, "Client")
+					ClientPath = oReg.vGetValueName(HKEY_LOCAL_MACHINE, gHKLM_KB_KEY, gHKLM_KB_CLIENTPATH_VALUENAME)
 				Else
 					ClientPath = webInfo.GetWebServerName & "/KB_Client"
 					ClientPath = ClientPath
@@ -50,7 +50,7 @@ Public Class CHKLMKBuilder
 				Dim oReg As New CRegistry
 				' The value is written whatever miParent is, so the getter returns it only when
 				' miParent is 1.
-				oReg.SetValueName(HKEY_LOCAL_MACHINE, gHKLM_KB_KEY, "Client", Value)
+				oReg.SetValueName(HKEY_LOCAL_MACHINE, gHKLM_KB_KEY, gHKLM_KB_CLIENTPATH_VALUENAME, Value)
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
@@ -67,7 +67,7 @@ Public Class CHKLMKBuilder
 				Dim xReg As CRegistry
 				PDFPath = vbNullString
 				xReg = New CRegistry
-				PDFPath = xReg.vGetValueName(HKEY_LOCAL_MACHINE, gHKLM_KB_KEY, "PDF")
+				PDFPath = xReg.vGetValueName(HKEY_LOCAL_MACHINE, gHKLM_KB_KEY, gHKLM_KB_PDFPATH_VALUENAME)
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
@@ -79,7 +79,7 @@ Public Class CHKLMKBuilder
 		Set(ByVal Value As String)
 			Try
 				Dim oReg As New CRegistry
-				oReg.SetValueName(HKEY_LOCAL_MACHINE, gHKLM_KB_KEY, "PDF", Value)
+				oReg.SetValueName(HKEY_LOCAL_MACHINE, gHKLM_KB_KEY, gHKLM_KB_PDFPATH_VALUENAME, Value)
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
@@ -98,12 +98,12 @@ Public Class CHKLMKBuilder
 				xReg = New CRegistry
 				' Use_Type is read from the per-user hive under the same key path that the
 				' machine-wide settings use.
-				UseType = xReg.vGetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, "Use_Type")
+				UseType = xReg.vGetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, gHKLM_KB_USETYPE_VALUENAME)
 				' An empty value triggers detection. The result, including "Bad", is saved, so
 				' detection runs only while the stored value is empty.
 				If UseType = vbNullString Then
 					UseType = GetInstallType()
-					xReg.SetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, "Use_Type", UseType)
+					xReg.SetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, gHKLM_KB_USETYPE_VALUENAME, UseType)
 				End If
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
@@ -116,7 +116,7 @@ Public Class CHKLMKBuilder
 		Set(ByVal Value As String)
 			Try
 				Dim oReg As New CRegistry
-				oReg.SetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, "Use_Type", Value)
+				oReg.SetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, gHKLM_KB_USETYPE_VALUENAME, Value)
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
@@ -132,7 +132,7 @@ Public Class CHKLMKBuilder
 			Try
 				Language = vbNullString
 				Dim xReg As New CRegistry
-				Language = xReg.vGetValueName(HKEY_LOCAL_MACHINE, gHKLM_KB_KEY, "Language")
+				Language = xReg.vGetValueName(HKEY_LOCAL_MACHINE, gHKLM_KB_KEY, gHKLM_KB_LANGUAGE_VALUENAME)
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
@@ -144,7 +144,7 @@ Public Class CHKLMKBuilder
 		Set(ByVal Value As String)
 			Try
 				Dim oReg As New CRegistry
-				oReg.SetValueName(HKEY_LOCAL_MACHINE, gHKLM_KB_KEY, "Language", Value)
+				oReg.SetValueName(HKEY_LOCAL_MACHINE, gHKLM_KB_KEY, gHKLM_KB_LANGUAGE_VALUENAME, Value)
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
@@ -162,7 +162,7 @@ Public Class CHKLMKBuilder
 				TreeKBLink = vbNullString
 				xReg = New CRegistry
 				' This is per user, unlike Language and the paths.
-				TreeKBLink = xReg.vGetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, "Sync_TreeKBLink")
+				TreeKBLink = xReg.vGetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, gHKLM_KB_TREEKBLINK_VALUENAME)
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description
@@ -175,7 +175,7 @@ Public Class CHKLMKBuilder
 		Set(ByVal Value As String)
 			Try
 				Dim oReg As New CRegistry
-				oReg.SetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, "Sync_TreeKBLink", Value)
+				oReg.SetValueName(HKEY_CURRENT_USER, gHKLM_KB_KEY, gHKLM_KB_TREEKBLINK_VALUENAME, Value)
 			Catch ex As Exception
 				glngErrorNumber = Err.Number
 				gstrErrorMessage = Err.Description

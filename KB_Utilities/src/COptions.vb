@@ -35,7 +35,7 @@ Public Class COptions
                 objRegistry = New CRegistry
                 ' Every setting here is per user.
                 ' Theme shares gHKCU_Option_Key with FrameSize.
-                strTemp = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Option_Key, "Theme")
+                strTemp = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Option_Key, gHKCU_OPTION_THEME_VALUENAME)
                 ' The match is exact and case-sensitive. A missing value or any other text, such
                 ' as "true" or "1", takes neither branch and leaves Theme False.
                 If strTemp = "True" Then
@@ -66,7 +66,7 @@ Public Class COptions
                 End If
                 ' Stored as the text "True" or "False" so that the getter's exact comparison reads
                 ' it back.
-                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Option_Key, "Theme", strTemp)
+                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Option_Key, gHKCU_OPTION_THEME_VALUENAME, strTemp)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -87,7 +87,7 @@ Public Class COptions
                 ' Under Option Strict Off the returned value is converted to Integer implicitly. A
                 ' stored value that will not convert, such as non-numeric text, raises an error
                 ' that the Catch reports, and the getter returns 0.
-                BackgroundColor = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_BgColor_Key, "Color")
+                BackgroundColor = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_BgColor_Key, gHKCU_BGCOLOR_COLOR_VALUENAME)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -102,7 +102,7 @@ Public Class COptions
                 Dim objRegistry As CRegistry = New CRegistry
                 ' This "Color" value lives under gHKCU_BgColor_Key. FontColor writes a value of
                 ' the same name under gHKCU_Font_Key, so the two never overwrite each other.
-                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_BgColor_Key, "Color", Value)
+                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_BgColor_Key, gHKCU_BGCOLOR_COLOR_VALUENAME, Value)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -121,7 +121,7 @@ Public Class COptions
             Try
                 Dim objRegistry As CRegistry = New CRegistry
                 ' Size, Type, Color and Style are four value names under the one font key.
-                FontSize = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, "Size")
+                FontSize = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, gHKCU_FONT_SIZE_VALUENAME)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -134,7 +134,7 @@ Public Class COptions
 
             Try
                 Dim objRegistry As CRegistry = New CRegistry
-                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, "Size", Value)
+                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, gHKCU_FONT_SIZE_VALUENAME, Value)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -155,7 +155,7 @@ Public Class COptions
                 ' Nothing.
                 FontType = vbNullString
                 Dim objRegistry As CRegistry = New CRegistry
-                FontType = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, "Type")
+                FontType = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, gHKCU_FONT_TYPE_VALUENAME)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -167,7 +167,7 @@ Public Class COptions
         Set(ByVal Value As String)
             Try
                 Dim objRegistry As CRegistry = New CRegistry
-                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, "Type", Value)
+                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, gHKCU_FONT_TYPE_VALUENAME, Value)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -185,7 +185,7 @@ Public Class COptions
 
             Try
                 Dim objRegistry As CRegistry = New CRegistry
-                FontColor = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, "Color")
+                FontColor = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, gHKCU_FONT_COLOR_VALUENAME)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -198,7 +198,7 @@ Public Class COptions
 
             Try
                 Dim objRegistry As CRegistry = New CRegistry
-                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, "Color", Value)
+                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, gHKCU_FONT_COLOR_VALUENAME, Value)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -217,7 +217,7 @@ Public Class COptions
             Try
                 Dim objRegistry As CRegistry = New CRegistry
                 ' FrameSize is kept under the options key with Theme, not under the font key.
-                FrameSize = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Option_Key, "FrameSize")
+                FrameSize = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Option_Key, gHKCU_FRAME_SIZE_VALUENAME)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -230,7 +230,7 @@ Public Class COptions
 
             Try
                 Dim objRegistry As CRegistry = New CRegistry
-                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Option_Key, "FrameSize", Value)
+                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Option_Key, gHKCU_FRAME_SIZE_VALUENAME, Value)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -250,7 +250,7 @@ Public Class COptions
                 Dim objRegistry As CRegistry = New CRegistry
                 ' Same implicit Integer conversion as BackgroundColor; a stored value that does
                 ' not convert yields 0 after the warning.
-                FontStyle = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, "Style")
+                FontStyle = objRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, gHKCU_FONT_STYLE_VALUENAME)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -263,7 +263,7 @@ Public Class COptions
 
             Try
                 Dim objRegistry As CRegistry = New CRegistry
-                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, "Style", Value)
+                objRegistry.SetValueName(gHKEY_CURRENT_USER, gHKCU_Font_Key, gHKCU_FONT_STYLE_VALUENAME, Value)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description

@@ -212,73 +212,73 @@ Public Class CRegistry
             Select Case sKeyPath
                 Case Utilities.gHKCU_Option_Key
                     Select Case sValueName
-                        Case "Theme"
+                        Case gHKCU_OPTION_THEME_VALUENAME
                             ' Integer defaults end up as DWORD values and string defaults as
                             ' REG_SZ. Readers convert either kind with Val, CStr or
                             ' Convert.ToString.
                             GetDefaultData = "False"
-                        Case "FrameSize"
+                        Case gHKCU_FRAME_SIZE_VALUENAME
                             GetDefaultData = gHKCU_FRAME_SIZE_DEFAULT
                         Case Else
                             GetDefaultData = Nothing
                     End Select
                 Case Utilities.gHKCU_BgColor_Key
                     Select Case sValueName
-                        Case "Color"
+                        Case gHKCU_BGCOLOR_COLOR_VALUENAME
                             GetDefaultData = gHKCU_BGCOLOR_DEFAULT
                         Case Else
                             GetDefaultData = Nothing
                     End Select
                 Case Utilities.gHKCU_Font_Key
                     Select Case sValueName
-                        Case "Type"
+                        Case gHKCU_FONT_TYPE_VALUENAME
                             GetDefaultData = gHKCU_FONT_TYPE_DEFAULT
-                        Case "Size"
+                        Case gHKCU_FONT_SIZE_VALUENAME
                             GetDefaultData = gHKCU_FONT_SIZE_DEFAULT
-                        Case "Color"
+                        Case gHKCU_FONT_COLOR_VALUENAME
                             GetDefaultData = gHKCU_FONT_COLOR_DEFAULT
-                        Case "Style"
+                        Case gHKCU_FONT_STYLE_VALUENAME
                             GetDefaultData = gHKCU_FONT_STYLE_DEFAULT  ' no font style
                         Case Else
                             GetDefaultData = Nothing
                     End Select
                 Case Utilities.gHKCU_Search_Key
                     Select Case sValueName
-                        Case "Hide_KB"
+                        Case gHKCU_SEARCH_HIDEKB_VALUENAME
                             GetDefaultData = Nothing
-                        Case "In Any Order", "Show Advanced", "Match Case"
+                        Case gHKCU_SEARCH_INANYORDER_VALUENAME, gHKCU_SEARCH_SHOWADVANCED_VALUENAME, gHKCU_SEARCH_MATCHCASE_VALUENAME
                             GetDefaultData = "False"
-                        Case "Any Part", "Fuzzy Search", "By Release"
+                        Case gHKCU_SEARCH_ANYPART_VALUENAME, gHKCU_SEARCH_FUZZYSEARCH_VALUENAME, gHKCU_SEARCH_BYRELEASE_VALUENAME
                             GetDefaultData = "False"
-                        Case "ShowKeywordIndexGrid"
+                        Case gHKCU_SEARCH_KEYWORDINDEXGRID_VALUENAME
                             GetDefaultData = "False"
-                        Case "ShowResultGrid"
+                        Case gHKCU_SEARCH_RESULTGRID_VALUENAME
                             GetDefaultData = "True"
-                        Case "Fuzzy Level"
+                        Case gHKCU_SEARCH_FUZZYLEVEL_VALUENAME
                             GetDefaultData = gHKCU_SEARCH_FUZZYLEVEL_DEFAULT
-                        Case "HitHilightColor"
+                        Case gHKCU_SEARCH_HIGHLIGHT_VALUENAME
                             GetDefaultData = Utilities.gHKCU_SEARCH_HIGHLIGHT_DEFAULT
-                        Case "MultiWordSearch"
+                        Case gHKCU_SEARCH_MULTIWORD_VALUENAME
                             GetDefaultData = gHKCU_SEARCH_MULTIWORD_DEFAULT
-                        Case "HitColumnWidth", "HitCountColumnWidth"
+                        Case gHKCU_SEARCH_HIT_COLUMN_WIDTH, gHKCU_SEARCH_HIT_COUNT_COLUMN_WIDTH
                             GetDefaultData = gHKCU_SEARCH_HIT_DEFAULT
-                        Case "SearchResultLength"
+                        Case gHKCU_SEARCH_SEARCH_RESULT_LENGTH
                             GetDefaultData = gHKCU_SEARCH_SEARCH_RESULT_LENGTH_DEFAULT
                         Case Else
                             GetDefaultData = Nothing
                     End Select
                 Case Utilities.gHK_Server_Key
                     Select Case sValueName
-                        Case "UNC", "Server"
+                        Case gHK_SERVER_UNC_VALUENAME, gHK_SERVER_SERVER_VALUENAME
                             GetDefaultData = Nothing
-                        Case "User Server"
+                        Case gHK_SERVER_USERSERVER_VALUENAME
                             GetDefaultData = "False"
                         Case Else
                             GetDefaultData = Nothing
                     End Select
                 Case Utilities.gHKCU_Favorites_Key
                     Select Case sValueName
-                        Case "Hide Icons", "Hide Favorites", "Location"
+                        Case gHKCU_FAVORITES_ICONS_VALUENAME, gHKCU_FAVORITES_FAVORITE_VALUENAME, gHKCU_FAVORITES_LOCATION_VALUENAME
                             GetDefaultData = Nothing
                         Case Else
                             GetDefaultData = Nothing
@@ -286,9 +286,9 @@ Public Class CRegistry
                     End Select
                 Case Utilities.gHKCU_Content_Key
                     Select Case sValueName
-                        Case "Hide_KB", "Hide_Topic"
+                        Case gHKCU_CONTENT_HIDEKB_VALUENAME, gHKCU_CONTENT_HIDETOPIC_VALUENAME
                             GetDefaultData = Nothing
-                        Case "Hide_Icons", "Hide_Favorites"
+                        Case gHKCU_CONTENT_HIDEICONS_VALUENAME, gHKCU_CONTENT_HIDEFAVORITES_VALUENAME
                             GetDefaultData = "False"
                         Case Else
                             GetDefaultData = Nothing
@@ -359,7 +359,7 @@ Public Class CRegistry
             If cWebInfo.miParent = mintWinParentValue Then
                 ' Convert.ToString turns Nothing into an empty string, so a missing key reaches
                 ' the empty check below.
-                sPath = Convert.ToString(vGetValueName(gHKEY_LOCAL_MACHINE, "SOFTWARE\PST_Locater", ""))
+                sPath = Convert.ToString(vGetValueName(gHKEY_LOCAL_MACHINE, gPSTLOCATER_KEY, gPSTLOCATER_VALUENAME))
             Else
                 sPath = "Software\Honeywell\"
             End If
@@ -388,7 +388,7 @@ Public Class CRegistry
             If cWebInfo.miParent = mintWinParentValue Then
                 ' This writes the key's default value. When miParent is not 1, nothing is written
                 ' but True is still returned.
-                SetValueName(gHKEY_LOCAL_MACHINE, "SOFTWARE\PST_Locater", "", sNewData)
+                SetValueName(gHKEY_LOCAL_MACHINE, gPSTLOCATER_KEY, gPSTLOCATER_VALUENAME, sNewData)
             End If
             ' SetValueName shows its own errors and does not rethrow, so True only means that no
             ' exception escaped.
@@ -414,14 +414,14 @@ Public Class CRegistry
                 Dim sUsrSrv As String
                 ' The "User Server" flag is always read per user. It decides which branch supplies
                 ' UNC and Server.
-                sUsrSrv = CStr(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, "User Server"))
+                sUsrSrv = CStr(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, gHK_SERVER_USERSERVER_VALUENAME))
                 Dim sUNC As String
                 If sUsrSrv = "True" Then
-                    sUNC = CStr(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, "UNC"))
-                    sServer = CStr(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, "Server"))
+                    sUNC = CStr(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, gHK_SERVER_UNC_VALUENAME))
+                    sServer = CStr(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, gHK_SERVER_SERVER_VALUENAME))
                 Else
-                    sUNC = CStr(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "UNC"))
-                    sServer = CStr(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "Server"))
+                    sUNC = CStr(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, gHK_SERVER_UNC_VALUENAME))
+                    sServer = CStr(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, gHK_SERVER_SERVER_VALUENAME))
                 End If
                 ' A UNC stored as a single space trims to empty, so only the server is returned.
                 ' Otherwise the two parts are joined, for example "\\host\KBDocs\" and "site" give
@@ -494,13 +494,13 @@ Public Class CRegistry
             If bUserServer Then
                 ' For input that is not a UNC path, sUNC is Nothing and is stored as a single
                 ' space.
-                SetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, "UNC", sUNC)
-                SetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, "Server", sUrl)
-                SetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, "User Server", "True")
+                SetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, gHK_SERVER_UNC_VALUENAME, sUNC)
+                SetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, gHK_SERVER_SERVER_VALUENAME, sUrl)
+                SetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, gHK_SERVER_USERSERVER_VALUENAME, "True")
             Else
-                SetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "UNC", sUNC)
-                SetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "Server", sUrl)
-                SetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, "User Server", "False")
+                SetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, gHK_SERVER_UNC_VALUENAME, sUNC)
+                SetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, gHK_SERVER_SERVER_VALUENAME, sUrl)
+                SetValueName(gHKEY_CURRENT_USER, Utilities.gHK_Server_Key, gHK_SERVER_USERSERVER_VALUENAME, "False")
             End If
 
         Catch
@@ -517,9 +517,9 @@ Public Class CRegistry
     Public Function GetKBDefaultServer() As String
         Try
             Dim sUNC As String
-            sUNC = Convert.ToString(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "UNC"))
+            sUNC = Convert.ToString(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, gHK_SERVER_UNC_VALUENAME))
             Dim sServer As String
-            sServer = Convert.ToString(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "Server"))
+            sServer = Convert.ToString(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, gHK_SERVER_SERVER_VALUENAME))
             Utilities.AppendBackSlash(sUNC)
             ' A UNC stored as a single space trims to empty, so only the server is returned.
             If Len(Trim(sUNC)) = 0 Then
@@ -567,9 +567,9 @@ Public Class CRegistry
     Public Function GetHKLMKBServer() As String
         Try
             Dim sUNC As String
-            sUNC = Convert.ToString(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "UNC"))
+            sUNC = Convert.ToString(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, gHK_SERVER_UNC_VALUENAME))
             Dim sServer As String
-            sServer = Convert.ToString(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, "Server"))
+            sServer = Convert.ToString(vGetValueName(gHKEY_LOCAL_MACHINE, Utilities.gHK_Server_Key, gHK_SERVER_SERVER_VALUENAME))
             If Len(Trim(sUNC)) = 0 Then
                 Return Trim(sServer)
             Else
@@ -612,12 +612,12 @@ Public Class CRegistry
                 ' IMPORTANT NOTE: sFormSizeLoc reflects the window NORMAL coordinates/dimensions, MINIMUM on or offscreen 
                 ' maximized/minimized coordinates will be -31999.  
 
-                tFormSize.iWidth = Val(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, "FormWidth"))
-                tFormSize.iHeight = Val(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, "FormHeight"))
-                tFormSize.iXCoordinate = Val(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, "FormXCoordinate"))
+                tFormSize.iWidth = Val(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, gHKCU_KB_FORM_WIDTH))
+                tFormSize.iHeight = Val(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, gHKCU_KB_FORM_HEIGHT))
+                tFormSize.iXCoordinate = Val(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, gHKCU_KB_FORM_XCOORDINATE))
                 ' Registry value names are not case-sensitive, so "FormyCoordinate" matches the
                 ' name the setter writes.
-                tFormSize.iYCoordinate = Val(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, "FormyCoordinate"))
+                tFormSize.iYCoordinate = Val(vGetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, gHKCU_KB_FORM_YCOORDINATE))
                 Return tFormSize
 
             Catch ex As System.Exception
@@ -629,13 +629,13 @@ Public Class CRegistry
         Set(ByVal Value As FormSizeLocation)
             Try
                 ' Set Width...
-                SetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, "FormWidth", Value.iWidth)
+                SetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, gHKCU_KB_FORM_WIDTH, Value.iWidth)
                 ' Set Height...
-                SetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, "FormHeight", Value.iHeight)
+                SetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, gHKCU_KB_FORM_HEIGHT, Value.iHeight)
                 ' Set Xcoordinate...
-                SetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, "FormXCoordinate", Value.iXCoordinate)
+                SetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, gHKCU_KB_FORM_XCOORDINATE, Value.iXCoordinate)
                 ' Set YCoordinate...
-                SetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, "FormyCoordinate", Value.iYCoordinate)
+                SetValueName(gHKEY_CURRENT_USER, Utilities.gHKLM_KB_KEY, gHKCU_KB_FORM_YCOORDINATE, Value.iYCoordinate)
             Catch ex As System.Exception
                 MsgBox(ex.Message, MsgBoxStyle.OkOnly, System.Reflection.MethodBase.GetCurrentMethod.Name)
             End Try
@@ -679,11 +679,11 @@ Public Class CRegistry
             oReg = New KB_Utilities.CRegistry
 
             ' Reading through vGetValueName seeds the value as a single space when it is missing.
-            intKillWithoutPrompt = Val(vGetValueName(gHKEY_CURRENT_USER, "Software\Adobe\Acrobat Reader\6.0\AVAlert\cCheckbox\", "iexitWithExternalDocsOpen"))
+            intKillWithoutPrompt = Val(vGetValueName(gHKEY_CURRENT_USER, gADOBE_AVALERT, gIEXITWITHEXTERNALDOCSOPEN))
             ' Only a stored 0, or a value that was missing and seeded as a space, is changed to 1.
             ' Any other value is left as it is.
             If (intKillWithoutPrompt = 0) Then
-                SetValueName(gHKEY_CURRENT_USER, "Software\Adobe\Acrobat Reader\6.0\AVAlert\cCheckbox\", "iexitWithExternalDocsOpen", 1)
+                SetValueName(gHKEY_CURRENT_USER, gADOBE_AVALERT, gIEXITWITHEXTERNALDOCSOPEN, 1)
             End If
 
         Catch ex As System.Exception

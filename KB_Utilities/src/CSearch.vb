@@ -60,7 +60,7 @@ Public Class CSearch
                 colTemp = New Collection
 
                 ' Each access creates its own CRegistry, so nothing is cached between reads.
-                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "Hide_KB")
+                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_HIDEKB_VALUENAME)
                 ' The list is stored as one string with ";" after every name, e.g. "Set A;Set B;".
                 ' Splitting that gives "Set A", "Set B" and a trailing empty piece. A book set
                 ' name containing ";" would come back as two entries.
@@ -115,7 +115,7 @@ Public Class CSearch
 
                 ' The whole list is rewritten as a single value. Single entries are never added or
                 ' removed in place.
-                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "Hide_KB", strTemp)
+                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_HIDEKB_VALUENAME, strTemp)
 
             Catch ex As Exception
                 ' Set the error information into variables.
@@ -141,7 +141,7 @@ Public Class CSearch
 
             Try
                 Dim doCRegistry As New CRegistry
-                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "In Any Order")
+                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_INANYORDER_VALUENAME)
 
                 ' Only the exact text "True" or "False" is recognised. Any other stored value
                 ' leaves the property at its default of False, as does a failed read.
@@ -180,7 +180,7 @@ Public Class CSearch
 
                 End If
 
-                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "In Any Order", strTemp)
+                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_INANYORDER_VALUENAME, strTemp)
 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
@@ -206,7 +206,7 @@ Public Class CSearch
 
             Try
                 doCRegistry = New CRegistry
-                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "Show Advanced")
+                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_SHOWADVANCED_VALUENAME)
 
                 If strTemp = "True" Then
                     ShowAdvance = True
@@ -241,7 +241,7 @@ Public Class CSearch
 
                 End If
 
-                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "Show Advanced", strTemp)
+                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_SHOWADVANCED_VALUENAME, strTemp)
 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
@@ -267,7 +267,7 @@ Public Class CSearch
 
             Try
                 doCRegistry = New CRegistry
-                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "Match Case")
+                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_MATCHCASE_VALUENAME)
 
                 If strTemp = "True" Then
                     MatchCase = True
@@ -302,7 +302,7 @@ Public Class CSearch
 
                 End If
 
-                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "Match Case", strTemp)
+                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_MATCHCASE_VALUENAME, strTemp)
 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
@@ -328,7 +328,7 @@ Public Class CSearch
 
             Try
                 doCRegistry = New CRegistry
-                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "Any Part")
+                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_ANYPART_VALUENAME)
 
                 If strTemp = "True" Then
                     AnyPart = True
@@ -362,7 +362,7 @@ Public Class CSearch
 
                 End If
 
-                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "Any Part", strTemp)
+                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_ANYPART_VALUENAME, strTemp)
 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
@@ -387,7 +387,7 @@ Public Class CSearch
 
             Try
                 doCRegistry = New CRegistry
-                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "Fuzzy Search")
+                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_FUZZYSEARCH_VALUENAME)
 
                 If strTemp = "True" Then
                     FuzzySearch = True
@@ -422,7 +422,7 @@ Public Class CSearch
 
                 End If
 
-                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "Fuzzy Search", strTemp)
+                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_FUZZYSEARCH_VALUENAME, strTemp)
 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
@@ -446,7 +446,7 @@ Public Class CSearch
                 ' Option Strict Off lets the registry value convert to Integer implicitly. If it
                 ' is not numeric the conversion throws, the catch reports it, and the property
                 ' returns 0.
-                FuzzyLevel = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "Fuzzy Level")
+                FuzzyLevel = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_FUZZYLEVEL_VALUENAME)
 
                 Exit Property
 
@@ -466,7 +466,7 @@ Public Class CSearch
             Try
                 Dim doCRegistry As New CRegistry
                 ' The Integer goes to CRegistry unchanged; the getter converts it back on read.
-                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "Fuzzy Level", Value)
+                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_FUZZYLEVEL_VALUENAME, Value)
 
                 Exit Property
 
@@ -494,7 +494,7 @@ Public Class CSearch
 
             Try
                 doCRegistry = New CRegistry
-                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "By Release")
+                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_BYRELEASE_VALUENAME)
 
                 If strTemp = "True" Then
                     ByRelease = True
@@ -529,7 +529,7 @@ Public Class CSearch
 
                 End If
 
-                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "By Release", strTemp)
+                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_BYRELEASE_VALUENAME, strTemp)
 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
@@ -554,7 +554,7 @@ Public Class CSearch
                 ' The stored value name is "HitHilightColor", spelled differently from the
                 ' property. Settings are found only by this exact name, so changing it would
                 ' orphan existing values.
-                HitHighlightColor = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "HitHilightColor")
+                HitHighlightColor = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_HIGHLIGHT_VALUENAME)
 
                 Exit Property
 
@@ -573,7 +573,7 @@ Public Class CSearch
         Set(ByVal Value As Integer)
             Try
                 Dim doCRegistry As New CRegistry
-                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "HitHilightColor", Value)
+                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_HIGHLIGHT_VALUENAME, Value)
 
                 Exit Property
 
@@ -600,7 +600,7 @@ Public Class CSearch
                 Dim doCRegistry As New CRegistry
                 ' Stored under "MultiWordSearch", not the property name. Use the value name when
                 ' looking for stored data.
-                MultiWord = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "MultiWordSearch")
+                MultiWord = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_MULTIWORD_VALUENAME)
 
                 Exit Property
 
@@ -619,7 +619,7 @@ Public Class CSearch
         Set(ByVal Value As Integer)
             Try
                 Dim doCRegistry As New CRegistry
-                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "MultiWordSearch", Value)
+                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_MULTIWORD_VALUENAME, Value)
 
                 Exit Property
 
@@ -648,7 +648,7 @@ Public Class CSearch
 
             Try
                 doCRegistry = New CRegistry
-                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "ShowResultGrid")
+                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_RESULTGRID_VALUENAME)
 
                 If strTemp = "True" Then
                     ShowResultGrid = True
@@ -683,7 +683,7 @@ Public Class CSearch
 
                 End If
 
-                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "ShowResultGrid", strTemp)
+                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_RESULTGRID_VALUENAME, strTemp)
 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
@@ -708,7 +708,7 @@ Public Class CSearch
 
             Try
                 doCRegistry = New CRegistry
-                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "ShowKeywordIndexGrid")
+                strTemp = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_KEYWORDINDEXGRID_VALUENAME)
 
                 If strTemp = "True" Then
                     ShowKeywordIndexGrid = True
@@ -743,7 +743,7 @@ Public Class CSearch
 
                 End If
 
-                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "ShowKeywordIndexGrid", strTemp)
+                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_KEYWORDINDEXGRID_VALUENAME, strTemp)
 
             Catch ex As Exception
                 glngErrorNumber = Err.Number
@@ -767,7 +767,7 @@ Public Class CSearch
                 Dim doCRegistry As New CRegistry
                 ' Same implicit conversion as the other Integer properties. A value that cannot
                 ' convert gives 0 after the message box.
-                HitColumnWidth = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "HitColumnWidth")
+                HitColumnWidth = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_HIT_COLUMN_WIDTH)
 
                 Exit Property
 
@@ -787,7 +787,7 @@ Public Class CSearch
         Set(ByVal Value As Integer)
             Try
                 Dim doCRegistry As New CRegistry
-                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "HitColumnWidth", Value)
+                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_HIT_COLUMN_WIDTH, Value)
 
                 Exit Property
 
@@ -812,7 +812,7 @@ Public Class CSearch
         Get
             Try
                 Dim doCRegistry As New CRegistry
-                HitCountColumnWidth = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "HitCountColumnWidth")
+                HitCountColumnWidth = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_HIT_COUNT_COLUMN_WIDTH)
 
                 Exit Property
 
@@ -830,7 +830,7 @@ Public Class CSearch
         Set(ByVal Value As Integer)
             Try
                 Dim doCRegistry As New CRegistry
-                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "HitCountColumnWidth", Value)
+                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_HIT_COUNT_COLUMN_WIDTH, Value)
 
                 Exit Property
 
@@ -855,7 +855,7 @@ Public Class CSearch
         Get
             Try
                 Dim doCRegistry As New CRegistry
-                Dim strTemp As String = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "Exact Phrase")
+                Dim strTemp As String = doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_EXACTPHRASE_VALUENAME)
 
                 ' Unlike the other Boolean getters, anything other than "True" explicitly maps to
                 ' False here.
@@ -890,7 +890,7 @@ Public Class CSearch
 
                 End If
 
-                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "Exact Phrase", strTemp)
+                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_EXACTPHRASE_VALUENAME, strTemp)
 
 
             Catch ex As Exception
@@ -965,7 +965,7 @@ Public Class CSearch
                 Dim doCRegistry As New CRegistry
                 ' Relies on the same implicit conversion. A non-numeric value throws, is reported,
                 ' and leaves 0 as the result because no Return is reached.
-                Return doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "SearchResultLength")
+                Return doCRegistry.vGetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_SEARCH_RESULT_LENGTH)
 
             Catch ex As Exception
                 ' Shows only ex.Message and leaves the shared error globals untouched.
@@ -978,7 +978,7 @@ Public Class CSearch
         Set(ByVal value As Integer)
             Try
                 Dim doCRegistry As New CRegistry
-                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, "SearchResultLength", value)
+                doCRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Search_Key, gHKCU_SEARCH_SEARCH_RESULT_LENGTH, value)
 
             Catch ex As Exception
                 ' The caption here is "set_SearchResultLength"; no resource text is added.

@@ -333,8 +333,8 @@ Public Class CSystemInfo
                 
                 'Check the registry for My Document's location
                 MyDocsLocation = objRegistry.vGetValueName(enuHKEY_CURRENT_USER, _
-                                                    "Software\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", _
-                                                    "Personal")
+                                                    gHKCU_MYDOCS_KEY, _
+                                                    gHKCU_MYDOCS_VALUENAME)
                                                     
                 ' An empty registry value is treated as a failure, even though the read itself
                 ' raised no error.

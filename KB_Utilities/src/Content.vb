@@ -132,7 +132,7 @@ Public Class CContent
 
             Try
                 Dim reg As New CRegistry
-                strKey = reg.vGetValueName(HKEY_CURRENT_USER, gHKCU_Content_Key, "Hide_KB")
+                strKey = reg.vGetValueName(HKEY_CURRENT_USER, gHKCU_Content_Key, gHKCU_CONTENT_HIDEKB_VALUENAME)
                 x = Split(strKey, ";")
                 Dim i As Integer
                 For i = 0 To CShort(UBound(x))
@@ -167,7 +167,7 @@ Public Class CContent
                         strKey = strKey & Value.Item(i) & ";"
                     Next
                 End If
-                reg.SetValueName(HKEY_CURRENT_USER, gHKCU_Content_Key, "Hide_KB", strKey)
+                reg.SetValueName(HKEY_CURRENT_USER, gHKCU_Content_Key, gHKCU_CONTENT_HIDEKB_VALUENAME, strKey)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -187,7 +187,7 @@ Public Class CContent
 
             Try
                 Dim reg As New CRegistry
-                strKey = reg.vGetValueName(HKEY_CURRENT_USER, gHKCU_Content_Key, "Hide_Topic")
+                strKey = reg.vGetValueName(HKEY_CURRENT_USER, gHKCU_Content_Key, gHKCU_CONTENT_HIDETOPIC_VALUENAME)
                 x = Split(strKey, ";")
 
                 For i = 0 To UBound(x)
@@ -217,7 +217,7 @@ Public Class CContent
                     strKey = strKey & Value.Item(i) & ";"
                 Next
 
-                reg.SetValueName(HKEY_CURRENT_USER, gHKCU_Content_Key, "Hide_Topic", strKey)
+                reg.SetValueName(HKEY_CURRENT_USER, gHKCU_Content_Key, gHKCU_CONTENT_HIDETOPIC_VALUENAME, strKey)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -235,7 +235,7 @@ Public Class CContent
                 Dim reg As New CRegistry
                 Dim strKey As String
 
-                strKey = reg.vGetValueName(HKEY_CURRENT_USER, gHKCU_Content_Key, "Hide_Icons")
+                strKey = reg.vGetValueName(HKEY_CURRENT_USER, gHKCU_Content_Key, gHKCU_CONTENT_HIDEICONS_VALUENAME)
 
                 ' Only the exact, case-sensitive text "True" turns this on. A missing or different
                 ' value reads as False.
@@ -264,7 +264,7 @@ Public Class CContent
                     strKey = "False"
                 End If
 
-                reg.SetValueName(HKEY_CURRENT_USER, gHKCU_Content_Key, "Hide_Icons", strKey)
+                reg.SetValueName(HKEY_CURRENT_USER, gHKCU_Content_Key, gHKCU_CONTENT_HIDEICONS_VALUENAME, strKey)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -282,7 +282,7 @@ Public Class CContent
                 Dim reg As New CRegistry
                 Dim strKey As String
 
-                strKey = reg.vGetValueName(HKEY_CURRENT_USER, gHKCU_Content_Key, "Hide_Favorites")
+                strKey = reg.vGetValueName(HKEY_CURRENT_USER, gHKCU_Content_Key, gHKCU_CONTENT_HIDEFAVORITES_VALUENAME)
 
                 ' Same rule as HideIcons: only the exact text "True" reads as True.
                 If strKey = "True" Then
@@ -310,7 +310,7 @@ Public Class CContent
                     strKey = "False"
                 End If
 
-                reg.SetValueName(HKEY_CURRENT_USER, gHKCU_Content_Key, "Hide_Favorites", strKey)
+                reg.SetValueName(HKEY_CURRENT_USER, gHKCU_Content_Key, gHKCU_CONTENT_HIDEFAVORITES_VALUENAME, strKey)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description

@@ -81,8 +81,8 @@ Public Class cWebInfo
             Dim objCRegistry As New CRegistry
             Dim strAssemblyLocation As String = Nothing
 
-            strAssemblyLocation = CType(objCRegistry.vGetValueName(gHKEY_CURRENT_USER, "Software\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders", "Local AppData"), String)
-            strAssemblyLocation = strAssemblyLocation & "\assembly\dl2"
+            strAssemblyLocation = CType(objCRegistry.vGetValueName(gHKEY_CURRENT_USER, gHKCU_MYDOCS_KEY, gHKCU_ASSEMBLY_VALUENAME), String)
+            strAssemblyLocation = strAssemblyLocation & gASSEMBLY_FOLDER
             Return strAssemblyLocation
 
         Catch ex As System.Exception
@@ -101,7 +101,7 @@ Public Class cWebInfo
             Dim strWebServerAddress As String = m_strINIKeyString
 
 
-            Dim strArray() As String = strWebServerAddress.Split(CType("/", Char))
+            Dim strArray() As String = strWebServerAddress.Split("/"c)
             If (Not strArray Is Nothing) AndAlso (strArray.Length > 3) Then
 
 
