@@ -126,7 +126,7 @@ Public Class CFavOCXDemoteNode
             Dim lstrACROLocation As String
             Dim lobjXMLDOMDoc As XmlDocument
             Dim lobjSourceNode As XmlNode
-            Dim lobjFermionNode As XmlNode
+            Dim lobjMovedNode As XmlNode
             Dim lobjNode As XmlNode
             Dim lobjXMLSourceParentNode As XmlNode
             Dim lobjXMLPrevSiblingNode As XmlNode
@@ -229,9 +229,9 @@ Public Class CFavOCXDemoteNode
                         lobjImportedNewDemotedNode.Attributes.Item(0).InnerText = "H3"
                         For Each lobjNode In lobjImportedNewDemotedNode.ChildNodes.Cast(Of XmlNode)().ToList()
                             If lobjNode.Name = "Heading" Then
-                                lobjFermionNode = lobjNode
+                                lobjMovedNode = lobjNode
                                 lobjImportedNewDemotedNode.RemoveChild(lobjNode)
-                                lobjXMLPrevSiblingNode.AppendChild(lobjFermionNode)
+                                lobjXMLPrevSiblingNode.AppendChild(lobjMovedNode)
                             End If
                         Next
                     End If
@@ -462,7 +462,7 @@ Public Class CFavOCXDemoteNode
             Dim lobjImportedHeadingNode As XmlElement
             Dim lobjKBTOCTargetParentNode As XmlNode
             Dim lobjBookTypeNode As XmlNode
-            Dim lobjFermionNodeInMaster As XmlNode
+            Dim lobjNodeInMaster As XmlNode
             Dim lobjParentNode As XmlNode
             Dim lstrACROFilePath As String
             Dim lstrKBTOCFilePath As String
@@ -541,13 +541,13 @@ Public Class CFavOCXDemoteNode
                     ' Name, file and type here come from the book being demoted, not from the
                     ' previous book read above. Its type attribute, if any, becomes the new
                     ' heading's type.
-                    For Each lobjFermionNodeInMaster In lobjKBTOCTargetSourceFileNode.ChildNodes
-                        If lobjFermionNodeInMaster.Name = "Book_Name" Then
-                            lstrBookName = lobjFermionNodeInMaster.InnerText
-                        ElseIf lobjFermionNodeInMaster.Name = "Book_File" Then
-                            lstrACROFileName = lobjFermionNodeInMaster.InnerText
-                            If lobjFermionNodeInMaster.Attributes.Count > 0 Then
-                                lstrHeadingType = lobjFermionNodeInMaster.Attributes(0).InnerText
+                    For Each lobjNodeInMaster In lobjKBTOCTargetSourceFileNode.ChildNodes
+                        If lobjNodeInMaster.Name = "Book_Name" Then
+                            lstrBookName = lobjNodeInMaster.InnerText
+                        ElseIf lobjNodeInMaster.Name = "Book_File" Then
+                            lstrACROFileName = lobjNodeInMaster.InnerText
+                            If lobjNodeInMaster.Attributes.Count > 0 Then
+                                lstrHeadingType = lobjNodeInMaster.Attributes(0).InnerText
                             End If
                         End If
                     Next
@@ -557,9 +557,9 @@ Public Class CFavOCXDemoteNode
                     ' A clash raises before the append, which skips both saves below, so the
                     ' target file and KB_TOC keep their content on disk.
                     lstrXMLNodePathInXML = "Book_Master/Book_Headings/Heading[HName='" & lstrBookName & "']"
-                    lobjFermionNodeInMaster = lobjKBTOCDoc.SelectSingleNode(lstrXMLNodePathInXML)
+                    lobjNodeInMaster = lobjKBTOCDoc.SelectSingleNode(lstrXMLNodePathInXML)
 
-                    If lobjFermionNodeInMaster Is Nothing = False Then
+                    If lobjNodeInMaster Is Nothing = False Then
                         Err.Raise(vbObjectError + gERRNUM_DUPLICATE_NODES, _
                             "CFavOCXDemoteNode::DemoteBookWithOutChild()", GetResString(gERRNUM_DUPLICATE_NODES))
                     Else
@@ -599,21 +599,21 @@ Public Class CFavOCXDemoteNode
         Try
             DemoteNodeLevel = False
 
-            Dim lobjFermionNode As XmlNode
+            Dim lobjChildHeading As XmlNode
             Dim lobjNode As XmlNode
             Dim lobjImportedNode As XmlNode
 
             'Since we have hit a Heading node, all other heading nodes at the same level
             'and below does not need to be parsed as they will also be made a level deeper
-            For Each lobjFermionNode In objH1Node.ChildNodes
-                If lobjFermionNode.Name = "Heading" Then
+            For Each lobjChildHeading In objH1Node.ChildNodes
+                If lobjChildHeading.Name = "Heading" Then
                     ' The first attribute is assumed to be the level.
-                    lobjFermionNode.Attributes(0).InnerText = "H3"
-                    For Each lobjNode In lobjFermionNode.ChildNodes.Cast(Of XmlNode)().ToList()
+                    lobjChildHeading.Attributes(0).InnerText = "H3"
+                    For Each lobjNode In lobjChildHeading.ChildNodes.Cast(Of XmlNode)().ToList()
                         'Search for a heading node
                         If lobjNode.Name = "Heading" Then
                             lobjImportedNode = lobjNode
-                            lobjFermionNode.RemoveChild(lobjNode)
+                            lobjChildHeading.RemoveChild(lobjNode)
                             objH1Node.AppendChild(lobjImportedNode)
                         End If
                     Next

@@ -284,11 +284,11 @@ Public Class CFavOCXRepository
                     ' removed with all its contents, e.g. "{A1}\page.htm" removes
                     ' "KB_Favorites\{A1}". Absolute paths only lose their search words and titles.
                     If InStr(sLocation, ":") <= 0 And InStr(sLocation, "{") > 0 And InStr(sLocation, "\") > 0 Then
-                        Dim sForder As String
-                        sForder = Left(sLocation, InStr(sLocation, "\") - 1)
-                        sForder = sFolderLocation & sForder
-                        If oWI.CheckFolderExists(sForder) Then
-                            oFS.DeleteFolder(sForder, True)
+                        Dim sFolder As String
+                        sFolder = Left(sLocation, InStr(sLocation, "\") - 1)
+                        sFolder = sFolderLocation & sFolder
+                        If oWI.CheckFolderExists(sFolder) Then
+                            oFS.DeleteFolder(sFolder, True)
                         End If
                     End If
                 Next

@@ -54,11 +54,11 @@ Public Class CFavorites
             End Try
         End Get
         Set(ByVal value As Boolean)
-            Dim Registry As CRegistry
+            Dim lobjRegistry As CRegistry
             Dim strBoolean As String
 
             Try
-                Registry = New CRegistry
+                lobjRegistry = New CRegistry
 
                 ' The value is stored as the text "True" or "False" because the getters compare
                 ' against exactly these strings.
@@ -70,7 +70,7 @@ Public Class CFavorites
                     strBoolean = "False"
                 End If
 
-                Registry.SetValueName(HKEY_CURRENT_USER, gHKCU_Favorites_Key, gHKCU_FAVORITES_ICONS_VALUENAME, strBoolean)
+                lobjRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Favorites_Key, gHKCU_FAVORITES_ICONS_VALUENAME, strBoolean)
             Catch ex As Exception
                 glngErrorNumber = Err.Number
                 gstrErrorMessage = Err.Description
@@ -165,10 +165,10 @@ Public Class CFavorites
         End Get
         Set(ByVal value As String)
             Try
-                Dim Registry As CRegistry
-                Registry = New CRegistry
+                Dim lobjRegistry As CRegistry
+                lobjRegistry = New CRegistry
 
-                Registry.SetValueName(HKEY_CURRENT_USER, gHKCU_Favorites_Key, gHKCU_FAVORITES_LOCATION_VALUENAME, value)
+                lobjRegistry.SetValueName(HKEY_CURRENT_USER, gHKCU_Favorites_Key, gHKCU_FAVORITES_LOCATION_VALUENAME, value)
 
             Catch ex As Exception
                 glngErrorNumber = Err.Number

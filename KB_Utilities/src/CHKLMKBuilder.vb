@@ -32,7 +32,6 @@ Public Class CHKLMKBuilder
 					ClientPath = oReg.vGetValueName(HKEY_LOCAL_MACHINE, gHKLM_KB_KEY, gHKLM_KB_CLIENTPATH_VALUENAME)
 				Else
 					ClientPath = webInfo.GetWebServerName & "/KB_Client"
-					ClientPath = ClientPath
 					Exit Property
 				End If
 			Catch ex As Exception

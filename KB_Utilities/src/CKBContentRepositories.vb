@@ -652,7 +652,7 @@ Public Class CKBContentRepositories
         Dim i As Short
         Dim dTempDate As DateTime
         Dim dDate As DateTime
-        Dim objConent As CContent
+        Dim objContent As CContent
         Try
             GetBookSetNameForAcro = vbNullString
             xmlDoc = New XmlDocument
@@ -669,7 +669,7 @@ Public Class CKBContentRepositories
             xNodeList = xmlDoc.SelectNodes(strXPath)
 
             If xNodeList IsNot Nothing Then
-                objConent = New CContent
+                objContent = New CContent
                 For i = 0 To xNodeList.Count - 1
                     If i = 0 Then
                         GetBookSetNameForAcro = xNodeList.Item(i).InnerText
@@ -678,14 +678,14 @@ Public Class CKBContentRepositories
                         ' Rank after it, so entries made by this class keep that order. An empty
                         ' date counts as 01/01/1900, so any dated entry wins over it.
                         If Len(xNodeList.Item(i).Attributes(0).InnerText) > 0 Then
-                            dDate = CDate(objConent.strFormatDate(xNodeList.Item(i).Attributes(0).InnerText))
+                            dDate = CDate(objContent.strFormatDate(xNodeList.Item(i).Attributes(0).InnerText))
                         Else
                             dDate = CDate("01/01/1900")
                         End If
 
                     Else
                         If Len(xNodeList.Item(i).Attributes(0).InnerText) > 0 Then
-                            dTempDate = CDate(objConent.strFormatDate(xNodeList.Item(i).Attributes(0).InnerText))
+                            dTempDate = CDate(objContent.strFormatDate(xNodeList.Item(i).Attributes(0).InnerText))
                         Else
                             dTempDate = CDate("01/01/1900")
                         End If
@@ -919,7 +919,7 @@ Public Class CKBContentRepositories
         'This function will execute when a topic is deleted or moved from a KB.
 
         Dim colProdList As Collection
-        Dim hRef As CKBContentRepositories
+        Dim objRepositories As CKBContentRepositories
         Dim x As Integer
         Dim y As Integer
         Dim iXMLDoc As XmlDocument
@@ -935,10 +935,10 @@ Public Class CKBContentRepositories
             regKB = New CRegistry
 
             'Get a list of KBs.
-            hRef = New CKBContentRepositories
+            objRepositories = New CKBContentRepositories
             ' A new instance is created to list the products, and its constructor calls Main
             ' again.
-            colProdList = hRef.GetAvailableProducts
+            colProdList = objRepositories.GetAvailableProducts
 
             'For each KB, load the KB_LinkID XML Document, then find the occurance of the strLinkId and delete it.
             For x = 1 To colProdList.Count
