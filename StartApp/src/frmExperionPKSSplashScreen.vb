@@ -71,6 +71,7 @@ Friend Class frmExperionPKSSplashScreen
 		Dim iLength As Integer
 		Dim iRet As Integer
         Dim oRegistry As New KB_Utilities.CRegistry
+        Dim strVersion As String
         Dim SystemInfo As KB_Utilities.CSystemInfo
         Dim objDynHelp As New KB_Utilities.CDynHelp
 
@@ -196,8 +197,9 @@ Friend Class frmExperionPKSSplashScreen
 
 		bLoadCheck = False
 		SystemInfo = New KB_Utilities.CSystemInfo
+        strVersion = SystemInfo.FileVersion(msKBSTARTAPP)
         lblKB.Text = StartApp_General.objResource.getString("str" & gID_NAME)
-		lblVersion.Text = SystemInfo.FileVersion(msKBSTARTAPP)
+		lblVersion.Text = strVersion
 		lblVersion.ForeColor = Color.FromArgb(127, 127, 127)
 		lblCopyRight.Text = StartApp_General.objResource.getString("str" & gID_COPYRIGHT)
 		lblNotice.Font = Microsoft.VisualBasic.Compatibility.VB6.FontChangeSize(lblNotice.Font, 7)
