@@ -37,7 +37,6 @@ Public Class CKeywordsContentHandler
         Dim lMinKeywordIndex As Integer
         Dim iIndex As Integer
         Dim objTempNode As XmlNode
-        Dim blnEquivalent As Boolean
         Dim blnMarkForSelection As Boolean
         Dim sTempKeyword As String
         Dim sMinKeyword As String
@@ -96,59 +95,18 @@ Public Class CKeywordsContentHandler
                 'Raise a keyword Read event for this word
                 RaiseEvent evtKeywordRead(sMinKeywordAsSpelled)
 
-                'Eliminate max count word from all lists
-                'Check if all Nodes are same. Store the one with least value of word
-
-                blnEquivalent = True
+                ' Every list holding the picked word advances; the other lists keep their current
+                ' word for the next pass.
+                iIndex = 0
                 For Each objTemp In marrobjKeywordNode
                     objTempNode = CType(objTemp, XmlNode)
                     If Not (objTempNode Is Nothing) Then
-                        sTempKeyword = objTempNode.Attributes.GetNamedItem(msATT_KEYWORD_WORD).Value
-
-                        'Check for special characters
-                        sTempKeyword = KB_General.GNCheckSpecialCharecters(sTempKeyword)
-
-                        'Consider lowercase as GNcore does not have provision for case sensitive operations
-                        sTempKeyword = vb.LCase(sTempKeyword)
-
-                        ' Nodes that are Nothing are ignored, so a word still counts as shared
-                        ' when the other lists have run out.
-                        If (sTempKeyword <> sMinKeyword) Then
-                            blnEquivalent = False
-                        End If
-                    End If
-
-                    If Not (blnEquivalent) Then
-                        Exit For
-                    End If
-                Next
-
-                ' Every list holding the picked word advances; the other lists keep their current
-                ' word for the next pass.
-                If Not (blnEquivalent) Then
-                    'This sibling, although marked as equivalent, is not equivalent to all. Hence move it ahead one step
-                    iIndex = 0
-                    For Each objTemp In marrobjKeywordNode
-                        objTempNode = CType(objTemp, XmlNode)
-                        If Not (objTempNode Is Nothing) Then
-                            If vb.LCase(KB_General.GNCheckSpecialCharecters(objTempNode.Attributes.GetNamedItem(msATT_KEYWORD_WORD).Value)) = sMinKeyword Then
-                                marrobjKeywordNode(iIndex) = objTempNode.NextSibling
-                            End If
-                        End If
-                        iIndex = iIndex + 1
-                    Next
-                Else
-                    'Every Node has the same word. Select this one and increment all nodes to next sibling
-                    iIndex = 0
-                    ' Every unfinished list holds the same word, so all step past it together.
-                    For Each objTemp In marrobjKeywordNode
-                        objTempNode = CType(objTemp, XmlNode)
-                        If Not (objTempNode Is Nothing) Then
+                        If vb.LCase(KB_General.GNCheckSpecialCharecters(objTempNode.Attributes.GetNamedItem(msATT_KEYWORD_WORD).Value)) = sMinKeyword Then
                             marrobjKeywordNode(iIndex) = objTempNode.NextSibling
                         End If
-                        iIndex = iIndex + 1
-                    Next
-                End If
+                    End If
+                    iIndex = iIndex + 1
+                Next
             Loop
         Catch excep As Exception
             ' An exception stops the merge, so subscribers may already have received part of the
