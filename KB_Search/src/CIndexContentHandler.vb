@@ -191,7 +191,7 @@ Public Class CIndexContentHandler
 
     Private Sub AddToResultColl(ByVal sKBLink As String, ByVal iHits As Integer)
         Dim iInsertPos As Integer
-        Dim objHitInfo As CSearchHitInfo, objExistingHitInfo As CSearchHitInfo
+        Dim objHitInfo As CSearchHitInfo
         Dim sKey As String
         On Error GoTo L0
         If Not mcolWordResult Is Nothing Then
@@ -219,14 +219,8 @@ Public Class CIndexContentHandler
             End If
         End If
         Exit Sub
-' Reached when Add finds the key in use. The stored entry takes the summed count in place, and the
-' new object is not added.
+' The stored entry leaves before Add, so Add never finds the key in use.
 L0:
-        If Err.Number = gERR_DUPLICATE_KEY Then ' the key is already present
-            objExistingHitInfo = CType(mcolWordResult.Item(sKey), CSearchHitInfo)
-            objExistingHitInfo.Hits = iHits
-            Resume Next
-        End If
         Err.Raise(Err.Number, "CIndexContentHandler :: AddToResultColl")
     End Sub
 
