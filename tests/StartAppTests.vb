@@ -54,7 +54,7 @@ Public Class HitListMenuTests
         Dim keywordsView As KB_Search.CKeywordsView = Descendants(search).OfType(Of KB_Search.CKeywordsView)().Single()
         Dim keywords As ListView = keywordsView.Controls.OfType(Of ListView)().Single()
         ' The start takes the test host's command line for a link and answers with messages. The
-        ' keyword list, which loads on its own thread once shown, is held back until the start and the
+        ' keyword list, which loads from its timer once shown, is held back until the start and the
         ' window's activation are over, and then loads while the window waits, as on a user's start.
         keywordsView.Visible = False
         Using TestKB.AnsweringDialogs()

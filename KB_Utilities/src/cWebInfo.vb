@@ -176,18 +176,18 @@ Public Class cWebInfo
             Dim strtitle As String
             Dim intStartPos As Integer
 
-            objProcessArray = System.Diagnostics.Process.GetProcessesByName("StartApp")
+            objProcessArray = System.Diagnostics.Process.GetProcessesByName(gSTARTAPP_PROCESS)
 
             If Not (objProcessArray Is Nothing) Then
                 If (objProcessArray.GetLength(0) > 0) Then
 
-                    objIEProcessArray = System.Diagnostics.Process.GetProcessesByName("IEXPLORE")
+                    objIEProcessArray = System.Diagnostics.Process.GetProcessesByName(gIE_PROCESS)
 
                     For Each objProcess In objIEProcessArray
                         ' Processes with no main window have an empty title, so they are never
                         ' killed.
                         strtitle = objProcess.MainWindowTitle.ToString
-                        intStartPos = InStr(strtitle, "Web Based Knowledge Builder")
+                        intStartPos = InStr(strtitle, gWEBKB_TITLE)
                         If intStartPos > 0 Then
                             MsgBox("StartApp is already running an instance of KB, hence WEB KB will now close")
                             objProcess.Kill()
